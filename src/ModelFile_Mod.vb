@@ -18,7 +18,9 @@ End Class
 ''' the GasTranSettings dictionary; "[PIPES]", "[JUNCTIONS]", "[DESIGNALERTS]" and "[FORCESETS]"
 ''' one comma-separated record per line (Pipe_Cls.BuildData, JunctionCommon.BuildData,
 ''' DesignAlertGroup.BuildData, and ID, name, applied, from pipe and length, to pipe and length,
-''' length units). Numbers are written with a period for the decimal point.
+''' length units); "[PIPERESULTS]" and "[PIPECOSTS]" each pipe's steady-result and cost archives
+''' (Pipe_Cls.ArchiveOutput, ArchiveCostOutput), read back into the pipe the record's first field
+''' numbers. Numbers are written with a period for the decimal point.
 ''' </summary>
 Module ModelFile_Mod
 
@@ -28,7 +30,7 @@ Module ModelFile_Mod
     ''' <summary>Full path of the open model's file; "" while the model has never been saved.</summary>
     Friend ModelFilePath As String = ""
 
-    Private ReadOnly SectionNames() As String = {"[SYSTEM]", "[TRANSIENT]", "[SECTIONING]", "[SOLVER]", "[PFA]", "[PIPES]", "[JUNCTIONS]", "[DESIGNALERTS]", "[FORCESETS]"}
+    Private ReadOnly SectionNames() As String = {"[SYSTEM]", "[TRANSIENT]", "[SECTIONING]", "[SOLVER]", "[PFA]", "[PIPES]", "[JUNCTIONS]", "[DESIGNALERTS]", "[FORCESETS]", "[PIPERESULTS]", "[PIPECOSTS]"}
 
     Private Const AllFields As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
@@ -81,6 +83,14 @@ Module ModelFile_Mod
                 AddFields(Record, .ForceSetID, .Name, .Apply, .FromPipeTag, .FromPipeLength, .ToPipeTag, .ToPipeLength, ForceSetManager.ForceSetLengthUnits)
             End With
             Text.AppendLine(Record.ToString)
+        Next
+        Text.AppendLine("[PIPERESULTS]")
+        For i As Integer = 1 To MaxPipeIndex
+            Text.AppendLine(PipeObj(i).ArchiveOutput())
+        Next
+        Text.AppendLine("[PIPECOSTS]")
+        For i As Integer = 1 To MaxPipeIndex
+            Text.AppendLine(PipeObj(i).ArchiveCostOutput())
         Next
         File.WriteAllText(FilePath, Text.ToString)
         SetModelFile(FilePath)
@@ -188,10 +198,22 @@ Module ModelFile_Mod
                                              .ToPipeTag = ReadInteger(Line, Index), .ToPipeLength = ReadSingle(Line, Index)}
                 Model.ForceSets.ForceSetLengthUnits = ReadText(Line, Index)
                 Model.ForceSets.AddForceSet(FS)
+            Case "[PIPERESULTS]"
+                ArchivedPipe(Model, Line).UnarchiveOutput(Line)
+            Case "[PIPECOSTS]"
+                ArchivedPipe(Model, Line).UnarchiveCostOutput(Line)
             Case Else
                 Throw New ModelFileException("the line is in no section")
         End Select
     End Sub
+
+    ''' <summary>The pipe of the model whose number is the archive record's first field.</summary>
+    Private Function ArchivedPipe(ByVal Model As ModelData, ByVal Line As String) As Pipe_Cls
+        Dim Number As Integer = ReadInteger(Line, 1)
+        Dim Pipe As Pipe_Cls = Model.Pipes.Find(Function(P) P IsNot Nothing AndAlso P.Number = Number)
+        If Pipe Is Nothing Then Throw New ModelFileException("there is no pipe " & Number)
+        Return Pipe
+    End Function
 
     ''' <summary>
     ''' Pipe_Cls.ParseData and DesignAlertGroup.ParseData report nothing, so what they read is

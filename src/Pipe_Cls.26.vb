@@ -32,52 +32,34 @@ Partial Friend Class Pipe_Cls
         Dim InputInteger As Integer 'Temp integer when reading the archived string
         Dim ErrFlag As Integer
         'if here then good data from dynamic element instance - start reading
-        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag) 'read past status flag
+        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag) 'read past pipe number
 
         GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past flow
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past inlet press
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read pipe LHS temp
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read pipe rhs temp
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past downstream press
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past speed of propagation
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'total snow plug mass
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'length of snow plug
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past snow plug velocity
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past distance traveled
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past insulation temp
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'ambient temp
-        ' Fields must be read in the order they were saved, since each read starts where the last
-        ' one ended. The local flow regime is the fourteenth number after the status flag, so
-        ' adding or removing a field shifts every later read.
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'local flow regime
-
-        If InputType = -1 Then
-            ReturnStringValue = InputNumber.ToString
-            Exit Sub
-        End If
-
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read inlet demand pressure
+        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read inlet press
 
         If InputType = -2 Then
             ReturnStringValue = InputNumber.ToString
             Exit Sub
         End If
 
-        'if here then no other singular paramters requested
-        'read reaulirements for no-flow calcs
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past upstream pressure
-        GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag) 'read past flow tolerance
-        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag) 'read number of segments
+        ' Fields must be read in the order ArchiveOutput wrote them, since each read starts where
+        ' the last one ended: the outlet pressure, then the other seven inlet/outlet pairs.
+        For i As Integer = 1 To 15
+            GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag)
+        Next i
+        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag) 'read number of concentrations
 
-        ' A segment count of zero or less skips this loop.
+        ' A concentration count of zero or less skips this loop.
         For i As Integer = 1 To InputInteger
             GetDoubleData(ArchiveString, LocationPoint, SeparatorType, InputNumber, ErrFlag)
         Next i
+        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag) 'read past model status
+        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag) 'local flow regime (choke status)
 
-        'last items are solver properties
-        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag)
-        ' The solver properties are read only to move past them and are not returned.
-        GetIntegerData(ArchiveString, LocationPoint, SeparatorType, InputInteger, ErrFlag)
+        If InputType = -1 Then
+            ReturnStringValue = InputInteger.ToString
+            Exit Sub
+        End If
 
         ReturnStringValue = GetSpecialOutputTextNA()
         ReturnErrFlag = -1

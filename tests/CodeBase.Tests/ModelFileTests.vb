@@ -42,6 +42,7 @@ Public Class ModelFileTests
     Public Sub ExampleOpenedSavedAndOpenedAgainIsTheSameModel()
         ModelFile_Mod.OpenModelFile(Example)
         Dim First As String = Path.Combine(Folder, "first.xstm"), Second As String = Path.Combine(Folder, "second.xstm")
+        PipeObj(2).OutputPressureStag(1) = 95.5
         ModelFile_Mod.SaveModelFile(First)
         ModelFile_Mod.OpenModelFile(First)
         ModelFile_Mod.SaveModelFile(Second)
@@ -52,6 +53,7 @@ Public Class ModelFileTests
         Assert.Equal(2, MaxPipeIndex)
         Assert.Equal(3, MaxJctIndex)
         Assert.Equal(1000.0F, PipeObj(1).LengthTotal)
+        Assert.Equal(95.5, PipeObj(2).OutputPressureStag(1))
         Assert.True(PipeObj(2).IsPipeDefined(False, True))
         Assert.Equal({1, -2}, {JctObj(2).PipeIndexSigned(1), JctObj(2).PipeIndexSigned(2)})
         Assert.Equal(600.0F, JctObj(2).JValve.SteadyCv)

@@ -270,6 +270,13 @@ Public Class PipeTests
 
         Assert.Equal(Archive, P.ArchiveOutput())
         Assert.Equal(114.7, P.OutputPressureStag(1), 5)
+        ' The value picker reads the same layout: -2 the inlet pressure, -1 the choke status.
+        Dim Value As String = Nothing, Err As Integer
+        P.GetArchiveOutputValue(P.ArchiveOutput(), -2, Value, Err)
+        Assert.Equal("114.7", Value)
+        P.GetArchiveOutputValue(P.ArchiveOutput(), -1, Value, Err)
+        Assert.Equal("1", Value)
+        Assert.Equal(0, Err)
     End Sub
 
     <Fact>
