@@ -25,7 +25,7 @@ Public Class AS_Sectioning_xStreamUC
                    AdvancedTransientDataIn As AnalysisSetup.MiscData, FluidDataIn As AnalysisSetup.FluidPropertiesData)
 
         '   This call is required by the Windows Form Designer.
-        If AllPipesJctsDefined Then ShortestPipeLength = PipeObj(Solvegastransloop.FindShortestPipe).LengthTotalFeet
+        If AllPipesJctsDefined Then ShortestPipeLength = PipeObj(SolverGasTransLoop.FindShortestPipe).LengthTotalFeet
         InitializeComponent()
 
         ' Edits go to new instances filled from the inputs. The passed-in objects are not assigned
@@ -76,7 +76,7 @@ Public Class AS_Sectioning_xStreamUC
             If (.MaxTempEst > GetSpecialOutputFlags(3, False)) Then
                 TXT_Sectioning_Custom_MaxTemp.Text = .MaxTempEst
             End If
-            If UnitsExist(.MaxTempEst_Units) Then CMB_Sectioning_Custom_MaxTempUnits.RENVEVIAListSetSelectedItem(.MaxTempEst_Units, True)
+            If UnitsExist(.MaxTempEst_Units) Then CMB_Sectioning_Custom_MaxTempUnits.AFTListSetSelectedItem(.MaxTempEst_Units, True)
 
             If .OutputResolution = SolverGasTranSettings.OutputResolutionEnum.AllStations Then
                 OPT_Transient_OutputResolution_Complete.Checked = True
@@ -173,7 +173,7 @@ Public Class AS_Sectioning_xStreamUC
             ' TempOK stays False for empty or unparsable text. Every estimate that needs the
             ' temperature checks it.
             TempOK = Double.TryParse(TXT_Sectioning_Custom_MaxTemp.Text, MaxTemp)
-            MaxTemp = ConvertTemperature(MaxTemp, CMB_Sectioning_Custom_MaxTempUnits.Text, "")
+            MaxTemp = ConvertTemperature(MaxTemp, CMB_Sectioning_Custom_MaxTempUnits.Text, "deg. R")
         End If
         If Not String.IsNullOrEmpty(TXT_Sectioning_Custom_MinSections.Text) Then
             MinSectionsOK = Integer.TryParse(TXT_Sectioning_Custom_MinSections.Text, MinSections)
@@ -320,7 +320,7 @@ Public Class AS_Sectioning_xStreamUC
                         Case Is = 4     ' Water
                             FluidData.FluidRg = 0.11022720348367009
 
-                        Case Is = 1       ' GasDyn
+                        Case Is = 1, DataFluidModel.XStream       ' GasDyn, the program's own gas model
                             SetupTPLimits()
                             SetupSolverOnlyArrays_Arrow(False)
                             FluidData.FluidRg = 1.9858532979618 / ComponentData.SystemData.ProjectFluid(1).MolecularWeight
@@ -365,7 +365,7 @@ Public Class AS_Sectioning_xStreamUC
 
         '-----Total Steps--------------------------------------------------------------------------------------------------------------------
 
-        If AllPipesJctsDefined AndAlso MinSectionsOK AndAlso FluidInitialized AndAlso TempOK AndAlso GridCourant AndAlso TotalTimeDefined Then
+        If AllPipesJctsDefined AndAlso MinSectionsOK AndAlso FluidInitialized AndAlso TempOK AndAlso GridCourant AndAlso TotalTimeDefined AndAlso TimeStep > 0.0 Then
             ' Example: 120 s / 0.005 s = 24,000 steps. Times 500 stations that is 12,000,000
             ' computations. Long is used because this product easily passes the Integer range.
             Dim TotalSteps As Long = CodeBase.NearLong(TotalTime / TimeStep, False)

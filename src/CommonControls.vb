@@ -57,4 +57,48 @@ Module CommonControls
         Return R
     End Function
 
+
+    ''' <summary>Disposes the controls inside Parent (and theirs), first taking off their undefined marks.</summary>
+    Friend Sub DisposeControls(ByVal Parent As Control)
+        For Each Child As Control In Parent.Controls.Cast(Of Control).ToArray()
+            DisposeControls(Child)
+            Graphics.HideControlUndefinedIcon(Child)
+            Child.Dispose()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Selects the item whose text is Text (with MatchCase the same case only). A text not in the
+    ''' list is added and selected with AddIfMissing; otherwise FirstIfMissing selects the first
+    ''' item and without it the selection stays.
+    ''' </summary>
+    Friend Sub Change_ComboBox_ListIndex(ByVal Combo As ComboBox, ByVal Text As String, ByVal AddIfMissing As Boolean, ByVal MatchCase As Boolean, ByVal FirstIfMissing As Boolean)
+        For i As Integer = 0 To Combo.Items.Count - 1
+            If String.Equals(Combo.Items(i).ToString, Text, If(MatchCase, StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)) Then
+                Combo.SelectedIndex = i
+                Exit Sub
+            End If
+        Next
+        If AddIfMissing Then
+            Combo.SelectedIndex = Combo.Items.Add(Text)
+        ElseIf FirstIfMissing AndAlso Combo.Items.Count > 0 Then
+            Combo.SelectedIndex = 0
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Sets the widths of the columns from FirstCol to fit their texts plus ExtraPixels (of the
+    ''' fixed rows only with HeaderOnly); with ShrinkOnly a column never grows.
+    ''' </summary>
+    Friend Sub SizeGridGeneric(ByVal Grid As C1FlexGridClassic, ByVal ExtraPixels As Integer, ByVal FirstCol As Integer, ByVal HeaderOnly As Boolean, ByVal ShrinkOnly As Boolean)
+        For C As Integer = FirstCol To Grid.Cols - 1
+            Dim Widest As Integer = 0
+            For R As Integer = 0 To If(HeaderOnly, Grid.FixedRows, Grid.Rows) - 1
+                Widest = Math.Max(Widest, TextRenderer.MeasureText(CStr(Grid.Cell(CellPropertySettings.flexcpText, R, C)), Grid.Font).Width)
+            Next
+            Dim Twips As Integer = (Widest + ExtraPixels) * 15
+            Grid.ColWidth(C) = If(ShrinkOnly, Math.Min(Grid.ColWidth(C), Twips), Twips)
+        Next
+    End Sub
+
 End Module

@@ -283,4 +283,34 @@ Module CommonNumbers
         Return Result
     End Function
 
+
+    Friend Enum ValidationDataType
+        Float
+        Int
+    End Enum
+
+    ''' <summary>
+    ''' True when Value is a number of DataType (in the user's culture) between Min and Max, each
+    ''' bound included when its flag says so. A bound that is not a number does not limit.
+    ''' </summary>
+    Friend Function ValueOK(ByVal Value As String, ByVal Min As Object, ByVal MinInclusive As Boolean, ByVal Max As Object, ByVal MaxInclusive As Boolean,
+                            ByVal DataType As ValidationDataType) As Boolean
+        Dim Number As Double
+        If DataType = ValidationDataType.Int Then
+            Dim Whole As Integer
+            If Not Integer.TryParse(Value, Globalization.NumberStyles.Integer, Globalization.CultureInfo.CurrentCulture, Whole) Then Return False
+            Number = Whole
+        ElseIf Not Double.TryParse(Value, Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Number) Then
+            Return False
+        End If
+        Dim Bound As Double
+        If Double.TryParse(CStr(Min), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Bound) Then
+            If Number < Bound OrElse (Number = Bound AndAlso Not MinInclusive) Then Return False
+        End If
+        If Double.TryParse(CStr(Max), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, Bound) Then
+            If Number > Bound OrElse (Number = Bound AndAlso Not MaxInclusive) Then Return False
+        End If
+        Return True
+    End Function
+
 End Module

@@ -129,4 +129,10 @@ Module CommonStrings
         Return -1
     End Function
 
+
+    ''' <summary>Text in parentheses; with LeadingSpace a space goes in front.</summary>
+    Friend Function AddParen(ByVal Text As String, ByVal LeadingSpace As Boolean) As String
+        Return If(LeadingSpace, " (", "(") & Text & ")"
+    End Function
+
 End Module

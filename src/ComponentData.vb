@@ -308,12 +308,74 @@ Module ComponentData
         Friend AllowedMismatchAvgPressure_Absolute_Units As String
         Friend AllowedMismatchAvgPressure_Relative As Double
         Friend AllowedMismatchAvgPressure_ToleranceType As SolverGasTranSettings.ToleranceType
+        ''' <summary>Index of the junction the pulse is applied at (PFAPulseLocationTag is its tag).</summary>
+        Friend PFAPulseLocationJctIndex As Integer
+        ''' <summary>Tag of the reciprocating compressor analysed (-1 none).</summary>
+        Friend ReciprocatingCompressorTag As Integer
+        Friend PFAFilterType As Integer
+        ''' <summary>The model's last pulsation summary succeeded.</summary>
+        Friend PulsationSummarySuccessful_xStream As Boolean
+
+        Friend Sub CopyMeFrom(ByVal Source As PFAParamsStruct)
+            PulsationFrequencyAnalysisMode = Source.PulsationFrequencyAnalysisMode
+            UsePulsationSteadying = Source.UsePulsationSteadying
+            IsReciprocatingCompressorAnalysis = Source.IsReciprocatingCompressorAnalysis
+            EvaluatingAPI618 = Source.EvaluatingAPI618
+            PFACutoffFrequency = Source.PFACutoffFrequency
+            PFACutoffFequencyType = Source.PFACutoffFequencyType
+            MinNumFequencySamples = Source.MinNumFequencySamples
+            PFAUseFiltering = Source.PFAUseFiltering
+            PFAFilterOrder = Source.PFAFilterOrder
+            PFAFilterRipple = Source.PFAFilterRipple
+            PFAGraphFrequencyResolution = Source.PFAGraphFrequencyResolution
+            PFAPulseSource = Source.PFAPulseSource
+            PFAPulseLocationTag = Source.PFAPulseLocationTag
+            PFAPulseMagnitudeType = Source.PFAPulseMagnitudeType
+            PFAPulseMagnitudeValue = Source.PFAPulseMagnitudeValue
+            PFAUserPulseMagnitudeValue = Source.PFAUserPulseMagnitudeValue
+            PFAPulseMagnitudeUnits = Source.PFAPulseMagnitudeUnits
+            PFAPulseStartTime = Source.PFAPulseStartTime
+            PFAPulseStartTimeUnits = Source.PFAPulseStartTimeUnits
+            PFAPumpSpeed = Source.PFAPumpSpeed
+            PFAPumpSpeedBuffer = Source.PFAPumpSpeedBuffer
+            PFAPumpNumHeads = Source.PFAPumpNumHeads
+            PFAScenarioRPM = Source.PFAScenarioRPM
+            PFAPumpBore = Source.PFAPumpBore
+            PFAPumpBoreUnits = Source.PFAPumpBoreUnits
+            PFAPumpStroke = Source.PFAPumpStroke
+            PFAPumpStrokeUnits = Source.PFAPumpStrokeUnits
+            PFAPumpRodLength = Source.PFAPumpRodLength
+            PFAPumpRodLengthUnits = Source.PFAPumpRodLengthUnits
+            PFAPumpClearance = Source.PFAPumpClearance
+            PFAPumpClearanceUnits = Source.PFAPumpClearanceUnits
+            PFAPumpMinRPM = Source.PFAPumpMinRPM
+            PFAPumpMinRPMUnits = Source.PFAPumpMinRPMUnits
+            PFAPumpSuctionPress = Source.PFAPumpSuctionPress
+            PFAPumpSuctionPressUnits = Source.PFAPumpSuctionPressUnits
+            PFAPumpDischargePress = Source.PFAPumpDischargePress
+            PFAPumpDischargePressUnits = Source.PFAPumpDischargePressUnits
+            PFAStepsToEliminateWHTransients = Source.PFAStepsToEliminateWHTransients
+            RevolutionsOrStepsPerSettlingBlock = Source.RevolutionsOrStepsPerSettlingBlock
+            MaximumSettlingBlocks = Source.MaximumSettlingBlocks
+            SuccessiveSettlingBlocksRequired = Source.SuccessiveSettlingBlocksRequired
+            AllowedMismatchAvgPressure_Absolute = Source.AllowedMismatchAvgPressure_Absolute
+            AllowedMismatchAvgPressure_Absolute_Units = Source.AllowedMismatchAvgPressure_Absolute_Units
+            AllowedMismatchAvgPressure_Relative = Source.AllowedMismatchAvgPressure_Relative
+            AllowedMismatchAvgPressure_ToleranceType = Source.AllowedMismatchAvgPressure_ToleranceType
+            PFAPulseLocationJctIndex = Source.PFAPulseLocationJctIndex
+            ReciprocatingCompressorTag = Source.ReciprocatingCompressorTag
+            PFAFilterType = Source.PFAFilterType
+            PulsationSummarySuccessful_xStream = Source.PulsationSummarySuccessful_xStream
+        End Sub
     End Structure
 
     Friend Structure SectioningProperties
         Friend MaxTempEst As Single
         Friend MaxtempEst_Units As String
         Friend TimeStep As Single
+        Friend OutputResolution As SolverGasTranSettings.OutputResolutionEnum
+        ''' <summary>Radial thermal nodes per pipe wall or insulation layer.</summary>
+        Friend RadialNodesPerLayer As Integer
     End Structure
 
     Friend Structure TransientControlStyle
@@ -345,6 +407,46 @@ Module ComponentData
         ''' <summary>The most OnError checkpoints kept (the latest); 0 keeps all.</summary>
         Friend CheckpointOnErrorFileLimit As Integer
         Friend CheckpointWriteAtEndOfRun As Boolean
+        ''' <summary>Start time in TimeUnits (StartTimeSeconds in seconds).</summary>
+        Friend StartTime As Single
+        ''' <summary>Discrete gas cavity model: the PSI weighting and the initial void fraction at its reference pressure.</summary>
+        Friend PSI As Single
+        Friend VoidFraction As Single
+        Friend VoidFractionReferencePressure As Single
+        Friend VoidFractionReferencePressureUnits As String
+        Friend TransientFrictionModel As GlobalDeclarations.transientFrictionModelEnum
+
+        Friend Sub CopyMeFrom(ByVal Source As TransientControlStyle)
+            StartTimeSeconds = Source.StartTimeSeconds
+            StopTimeSeconds = Source.StopTimeSeconds
+            StopTime = Source.StopTime
+            TimeUnits = Source.TimeUnits
+            TimeStep = Source.TimeStep
+            TimeStepSeconds = Source.TimeStepSeconds
+            TimeStepUnits = Source.TimeStepUnits
+            Frequency = Source.Frequency
+            TotalTimeSteps = Source.TotalTimeSteps
+            CavitationModel = Source.CavitationModel
+            DifferenceMethod = Source.DifferenceMethod
+            UseDirectOverallReactionMethod = Source.UseDirectOverallReactionMethod
+            CheckpointCreateAtTimeOpt = Source.CheckpointCreateAtTimeOpt
+            CheckpointCreateAtStepOpt = Source.CheckpointCreateAtStepOpt
+            CheckpointCreateAtPeriodicStepOpt = Source.CheckpointCreateAtPeriodicStepOpt
+            CheckpointCreateForFinalStepsOpt = Source.CheckpointCreateForFinalStepsOpt
+            CheckpointSpecifiedTime = Source.CheckpointSpecifiedTime
+            CheckpointSpecifiedTimeUnits = Source.CheckpointSpecifiedTimeUnits
+            CheckpointSpecifiedStep = Source.CheckpointSpecifiedStep
+            CheckpointSpecifiedStepInterval = Source.CheckpointSpecifiedStepInterval
+            CheckpointSpecifiedFinalStepCount = Source.CheckpointSpecifiedFinalStepCount
+            CheckpointOnErrorFileLimit = Source.CheckpointOnErrorFileLimit
+            CheckpointWriteAtEndOfRun = Source.CheckpointWriteAtEndOfRun
+            StartTime = Source.StartTime
+            PSI = Source.PSI
+            VoidFraction = Source.VoidFraction
+            VoidFractionReferencePressure = Source.VoidFractionReferencePressure
+            VoidFractionReferencePressureUnits = Source.VoidFractionReferencePressureUnits
+            TransientFrictionModel = Source.TransientFrictionModel
+        End Sub
     End Structure
 
     ''' <summary>The user's program preferences.</summary>
@@ -382,6 +484,74 @@ Module ComponentData
         Friend AltLossFactorMethod_DEAD As Integer
         ''' <summary>1-based; the model's fluid is ProjectFluid(1).</summary>
         Friend ProjectFluid() As Fluid = {Nothing, New Fluid}
+        ''' <summary>Units the ambient pressure is shown in; AmbientPressure is PAmbientPSIA in them.</summary>
+        Friend AmbientPressureUnits As String = "atm"
+        Friend AmbientPressSubZeroDensityUnits As String = "lbm/ft3"
+        ''' <summary>Reynolds numbers up to which the flow is laminar and from which it is turbulent.</summary>
+        Friend ReTransLam As Single = 2300
+        Friend ReTransTurb As Single = 4000
+        ''' <summary>1 mole fractions, 2 mass fractions (library mixtures).</summary>
+        Friend FractionUnitsType As Integer = 1
+
+        Friend Property AmbientPressure As Single
+            Get
+                Return CSng(Units_Mod.ConvertPressure(PAmbientPSIA, "psia", AmbientPressureUnits, PAmbientPSIA))
+            End Get
+            Set(ByVal value As Single)
+                PAmbientPSIA = CSng(Units_Mod.ConvertPressure(value, AmbientPressureUnits, "psia", PAmbientPSIA))
+            End Set
+        End Property
+
+        ''' <summary>Density of the air below zero elevation in AmbientPressSubZeroDensityUnits.</summary>
+        Friend Property AmbientPressSubZeroDensity As Single
+            Get
+                Return CSng(AmbientPressSubZeroDenity_Lbm_p_ft3 * Units_Mod.GetConversionFactor(8, "lbm/ft3", AmbientPressSubZeroDensityUnits))
+            End Get
+            Set(ByVal value As Single)
+                AmbientPressSubZeroDenity_Lbm_p_ft3 = CSng(value * Units_Mod.GetConversionFactor(8, AmbientPressSubZeroDensityUnits, "lbm/ft3"))
+            End Set
+        End Property
+
+        Friend ReadOnly Property NumberOfProjectFluids As Integer
+            Get
+                Return ProjectFluid.Length - 1
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Copies Source's values of one Analysis Setup section (EnvironmentalProperties: the ambient
+        ''' pressure and its variation, gravity and the Reynolds limits; ALL_SECTIONS_IN_GROUP: every
+        ''' value). With NewTable the ambient pressure table is copied into a table of this object's
+        ''' own, else the two share Source's table.
+        ''' </summary>
+        Friend Sub CopyMeFrom(ByVal Source As SystemProperties, ByVal Part As AnalysisSetup.Section, ByVal NewTable As Boolean)
+            If Source Is Nothing Then Exit Sub
+            If Part = AnalysisSetup.Section.ALL_SECTIONS_IN_GROUP Then
+                DatabaseSource = Source.DatabaseSource
+                StateModel = Source.StateModel
+                VariableProperties = Source.VariableProperties
+                ViscosityData = Source.ViscosityData
+                AltLossFactorMethod_DEAD = Source.AltLossFactorMethod_DEAD
+                ProjectFluid = Source.ProjectFluid
+                FractionUnitsType = Source.FractionUnitsType
+            End If
+            If Part = AnalysisSetup.Section.ALL_SECTIONS_IN_GROUP Or Part = AnalysisSetup.Section.EnvironmentalProperties Then
+                PAmbientPSIA = Source.PAmbientPSIA
+                AmbientPressureUnits = Source.AmbientPressureUnits
+                AmbientPressureVariation = Source.AmbientPressureVariation
+                AmbientPressSubZeroDenity_Lbm_p_ft3 = Source.AmbientPressSubZeroDenity_Lbm_p_ft3
+                AmbientPressSubZeroDensityUnits = Source.AmbientPressSubZeroDensityUnits
+                If NewTable Then
+                    AmbientPressureTable = New RawDataSet
+                    AmbientPressureTable.CopyMeFrom(Source.AmbientPressureTable)
+                Else
+                    AmbientPressureTable = Source.AmbientPressureTable
+                End If
+                Gravity = Source.Gravity
+                ReTransLam = Source.ReTransLam
+                ReTransTurb = Source.ReTransTurb
+            End If
+        End Sub
     End Class
 
     ''' <summary>Preferred units and input defaults.</summary>
@@ -467,6 +637,91 @@ Module ComponentData
         Friend IsothermalTemperatureDegR As Double
         ''' <summary>Thermal sections new pipes take.</summary>
         Friend NumPipeThermSections As Integer = 1
+        ''' <summary>Thermal sections of heat exchangers.</summary>
+        Friend NumHEXThermSections As Integer = 10
+        ''' <summary>Pipe increments: a count of segments (LengthSegmentUnits "None") or a length, and the largest Mach change.</summary>
+        Friend LengthSegments As Single = 10
+        Friend LengthSegmentUnits As String = "None"
+        Friend MachSize As Single = 0.01
+        Friend IsothermalTemperatureUnits As String = "deg. R"
+        ''' <summary>Convergence: 0 absolute, 1 relative, 2 both, for pressure, temperature/enthalpy and flow.</summary>
+        Friend PressureType As Integer = 1
+        Friend RelPressure As Single = 0.0001
+        Friend AbsPressure As Single = 0.0001
+        Friend TemperatureEnthalpyType As Integer = 1
+        Friend RelTemperatureEnthalpy As Single = 0.0001
+        Friend AbsTemperatureEnthalpy As Single = 0.0001
+        Friend FlowType As Integer = 1
+        Friend RelFlow As Single = 0.0001
+        Friend AbsFlow As Single = 0.0001
+        ''' <summary>0 automatic relaxation, 1 the factors below.</summary>
+        Friend RelaxationType As Integer
+        Friend FlowRelaxation As Single = 1
+        Friend PressureRelaxation As Single = 0.5
+        Friend ResistanceRelaxation As Single = 1
+        Friend MaxIterations As Integer = 50000
+        Friend MaxIterBetweenFlowChangeLowering As Integer = 2500
+        Friend Max_Local_Iterations As Integer = 200
+        ''' <summary>Pressure and temperature limits of the solution; -10000 is not set.</summary>
+        Friend MaxPressureLimit As Single = -10000
+        Friend MinPressureLimit As Single = -10000
+        Friend MaxTemperatureLimit As Single = -10000
+        Friend MinTemperatureLimit As Single = -10000
+        Friend MaxMinPressureLimitUnits As String = "None"
+        Friend MaxMinTemperatureLimitUnits As String = "None"
+        Friend EnergyBalance As Boolean = True
+        Friend FlowBalance As Boolean = True
+        Friend CheckRelaxResistance As Boolean = True
+        Friend ResistanceTol As Single = 0.001
+        Friend DisableEnthalpyMatchLogic As Boolean
+        Friend UseImprovedStagStaticMethod As Boolean
+        Friend PressureMinAllowed As Single = 0.0001
+
+        ''' <summary>The groups of settings GetSolutionControlParameterValue describes.</summary>
+        Friend Enum SolutionControlParameterID
+            SysPropIDSolutionMethod
+            SysPropIDTolerance
+            SysPropIDGeneral
+        End Enum
+
+        Friend Sub CopyMeFrom(ByVal Source As SolutionInfo)
+            If Source Is Nothing Then Exit Sub
+            For Each F As Reflection.FieldInfo In GetType(SolutionInfo).GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+                F.SetValue(Me, F.GetValue(Source))
+            Next
+        End Sub
+
+        ''' <summary>One group of the settings as text, its items on separate lines (MultiLine) or separated by "; ".</summary>
+        Friend Function GetSolutionControlParameterValue(ByVal ID As SolutionControlParameterID, ByVal MultiLine As Boolean) As String
+            Dim Items As New List(Of String)
+            Select Case ID
+                Case SolutionControlParameterID.SysPropIDSolutionMethod
+                    Items.Add("Method " & SolutionMethod)
+                    If SolutionMethod = 7 Then Items.Add("Isothermal Temperature = " & IsothermalTemperatureDegR & " deg. R")
+                Case SolutionControlParameterID.SysPropIDTolerance
+                    Items.Add(ToleranceText("Pressure", PressureType, RelPressure, AbsPressure))
+                    Items.Add(ToleranceText("Temperature/Enthalpy", TemperatureEnthalpyType, RelTemperatureEnthalpy, AbsTemperatureEnthalpy))
+                    Items.Add(ToleranceText("Flow", FlowType, RelFlow, AbsFlow))
+                Case SolutionControlParameterID.SysPropIDGeneral
+                    If RelaxationType = 1 Then
+                        Items.Add("Relaxation: Flow = " & FlowRelaxation & ", Pressure = " & PressureRelaxation & ", Resistance = " & ResistanceRelaxation)
+                    Else
+                        Items.Add("Relaxation: Automatic")
+                    End If
+                    Items.Add("Maximum Iterations = " & MaxIterations)
+                    Items.Add("Iterations Between Flow Relaxation Changes = " & MaxIterBetweenFlowChangeLowering)
+                    Items.Add("Maximum Local Iterations = " & Max_Local_Iterations)
+            End Select
+            Return String.Join(If(MultiLine, vbNewLine, "; "), Items)
+        End Function
+
+        Private Shared Function ToleranceText(ByVal Name As String, ByVal ToleranceType As Integer, ByVal Relative As Single, ByVal Absolute As Single) As String
+            Select Case ToleranceType
+                Case 0 : Return Name & ": Absolute " & Absolute
+                Case 1 : Return Name & ": Relative " & Relative
+                Case Else : Return Name & ": Relative " & Relative & " and Absolute " & Absolute
+            End Select
+        End Function
     End Class
 
     ''' <summary>A cost or resistance database the model is connected to.</summary>
@@ -994,6 +1249,37 @@ Module ComponentData
         Dim Count As Integer = 0
         NumUndefinedInCategory.TryGetValue(Category, Count)
         NumUndefinedInCategory(Category) = Math.Max(0, Count + If(Defined, -1, 1))
+    End Sub
+
+    ''' <summary>The transient control of a new model: 0 to 10 seconds, no cavitation, simple time-varying friction, no checkpoints.</summary>
+    Friend Sub LoadTransientControlDefaults(ByRef Control As TransientControlStyle)
+        Control = New TransientControlStyle With {.StartTime = 0, .StartTimeSeconds = 0, .StopTime = 10, .StopTimeSeconds = 10, .TimeUnits = "seconds",
+            .TimeStepUnits = "seconds", .Frequency = 1, .CavitationModel = CavitationEnum.None, .VoidFractionReferencePressureUnits = "psia",
+            .TransientFrictionModel = GlobalDeclarations.transientFrictionModelEnum.TV_Simple,
+            .CheckpointCreateAtTimeOpt = CheckpointDiagFreq.Never, .CheckpointCreateAtStepOpt = CheckpointDiagFreq.Never,
+            .CheckpointCreateAtPeriodicStepOpt = CheckpointDiagFreq.Never, .CheckpointCreateForFinalStepsOpt = CheckpointDiagFreq.Never,
+            .CheckpointSpecifiedTimeUnits = "seconds", .CheckpointOnErrorFileLimit = 0, .CheckpointWriteAtEndOfRun = False}
+    End Sub
+
+    ''' <summary>The display text of a checkpoint option.</summary>
+    Friend Function Text(ByVal Option_ As CheckpointDiagFreq) As String
+        Select Case Option_
+            Case CheckpointDiagFreq.Always : Return "Always"
+            Case CheckpointDiagFreq.OnError : Return "On Error"
+            Case Else : Return "Never"
+        End Select
+    End Function
+
+    ''' <summary>The steady solution control of a new model; without IncludeLimits the pressure and temperature limits are kept.</summary>
+    Friend Sub LoadSolutionCtrlPrefDefaults(ByRef Control As SolutionInfo, ByVal IncludeLimits As Boolean)
+        Dim Defaults As New SolutionInfo
+        If Control Is Nothing Then Control = New SolutionInfo
+        If Not IncludeLimits Then
+            Defaults.MaxPressureLimit = Control.MaxPressureLimit : Defaults.MinPressureLimit = Control.MinPressureLimit
+            Defaults.MaxTemperatureLimit = Control.MaxTemperatureLimit : Defaults.MinTemperatureLimit = Control.MinTemperatureLimit
+            Defaults.MaxMinPressureLimitUnits = Control.MaxMinPressureLimitUnits : Defaults.MaxMinTemperatureLimitUnits = Control.MaxMinTemperatureLimitUnits
+        End If
+        Control.CopyMeFrom(Defaults)
     End Sub
 
 End Module

@@ -11,6 +11,7 @@ Module FORMMenus
 
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend WithEvents tb_Analysis_RunTransient As New ToolStripMenuItem("&Run Transient")
+    Friend WithEvents tb_Analysis_AnalysisSetup As New ToolStripMenuItem("Analysis &Setup...")
     Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...") With {.ShortcutKeys = Keys.Control Or Keys.O}
     Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save") With {.ShortcutKeys = Keys.Control Or Keys.S}
     Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
@@ -56,7 +57,7 @@ Module FORMMenus
         tb_Help_DBReview.DropDownItems.Add("&Other...")
         tb_File.DropDownItems.AddRange({tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_Exit})
         tb_Edit.DropDownItems.AddRange({tb_Edit_BackUp, tb_Edit_Restore})
-        tb_Analysis.DropDownItems.Add(tb_Analysis_RunTransient)
+        tb_Analysis.DropDownItems.AddRange({tb_Analysis_AnalysisSetup, tb_Analysis_RunTransient})
         tb_Help.DropDownItems.AddRange({tb_Help_About, tb_Help_Keyboard, tb_Help_Support, tb_Help_DBReview})
         tb_View.DropDownItems.Add(tb_View_ShowObjectStatus)
         tb_Developer.DropDownItems.AddRange({TB_DEVELOPER_PRINTINDEXES, TB_DEVELOPER_PRINTLEGS, TB_DEVELOPER_PRINTLEGTYPES})
@@ -131,6 +132,13 @@ Module FORMMenus
 
     Private Sub tb_Analysis_RunTransient_Click(sender As Object, e As EventArgs) Handles tb_Analysis_RunTransient.Click
         RunTransientFromMenu()
+    End Sub
+
+    ''' <summary>The Analysis Setup dialog on the open model; OK writes its sections to the model.</summary>
+    Private Sub tb_Analysis_AnalysisSetup_Click(sender As Object, e As EventArgs) Handles tb_Analysis_AnalysisSetup.Click
+        Using Dialog As New AnalysisSetup_Form
+            If Dialog.ShowDialog(FORMMDI) = DialogResult.OK Then FORMMDI.displayStatus("Analysis Setup applied to the model")
+        End Using
     End Sub
 
 End Module

@@ -28,4 +28,7 @@ Friend Class Fluid
     Friend SutherlandViscosity As Double
     Friend SutherlandTemperature As Double
     Friend SutherlandConstant As Double
+    ''' <summary>Library mixtures: the components' fractions (REFPROP) and the number of Chempak components (0 a pure fluid).</summary>
+    Friend RefPropComposition() As Double = {0}
+    Friend CPNumFluidsInMixture As Integer
 End Class

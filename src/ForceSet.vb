@@ -258,6 +258,30 @@ Friend Class ForceSetManager_Cls
     End Property
 
     ''' <summary>Adds a force set and returns its index.</summary>
+    ''' <summary>Makes this manager hold copies of Source's force sets (their input: ID, name, applied, ends) and its length units.</summary>
+    Friend Sub CopyMeFrom(ByVal Source As ForceSetManager_Cls)
+        If Source Is Me Then Exit Sub
+        ForceSetLengthUnits = Source.ForceSetLengthUnits
+        mvarSets.RemoveRange(1, mvarSets.Count - 1)
+        For i As Integer = 1 To Source.NumberofForceSets
+            With Source(i)
+                mvarSets.Add(New ForceSet With {.ForceSetID = .ForceSetID, .Name = .Name, .Apply = .Apply, .FromPipeTag = .FromPipeTag,
+                                                .FromPipeLength = .FromPipeLength, .ToPipeTag = .ToPipeTag, .ToPipeLength = .ToPipeLength})
+            End With
+        Next
+    End Sub
+
+    ''' <summary>True when Other holds the same force sets (same input, same order) in the same length units.</summary>
+    Friend Function IsEquivalentTo(ByVal Other As ForceSetManager_Cls) As Boolean
+        If Other Is Nothing OrElse Other.NumberofForceSets <> NumberofForceSets OrElse Other.ForceSetLengthUnits <> ForceSetLengthUnits Then Return False
+        For i As Integer = 1 To NumberofForceSets
+            Dim A As ForceSet = mvarSets(i), B As ForceSet = Other(i)
+            If A.ForceSetID <> B.ForceSetID OrElse A.Name <> B.Name OrElse A.Apply <> B.Apply OrElse A.FromPipeTag <> B.FromPipeTag OrElse
+               A.FromPipeLength <> B.FromPipeLength OrElse A.ToPipeTag <> B.ToPipeTag OrElse A.ToPipeLength <> B.ToPipeLength Then Return False
+        Next
+        Return True
+    End Function
+
     Friend Function AddForceSet(ByVal NewSet As ForceSet) As Integer
         mvarSets.Add(NewSet)
         Return NumberofForceSets

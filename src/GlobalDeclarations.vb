@@ -434,6 +434,8 @@ Module GlobalDeclarations
     Friend Enum pfaAccessEnum
         pfaAccessNone = 0
         pfaAccessUse = 1
+        ''' <summary>The pulsation sections of the Analysis Setup are optional.</summary>
+        pfaAccessIgnore = 2
     End Enum
 
     Friend Enum pulsationFreqAnalysisModeEnum
@@ -455,6 +457,11 @@ Module GlobalDeclarations
         alternateLossMethodEquivLength_English = 1
         alternateLossMethodEquivLength_Metric = 2
     End Enum
+
+    ''' <summary>Whether this application has the Analysis Setup section: every section the Section enum names.</summary>
+    Friend Function IsAnalysisSetupSectionValidForApp(ByVal Part As AnalysisSetup.Section) As Boolean
+        Return [Enum].IsDefined(GetType(AnalysisSetup.Section), Part) AndAlso Part <> AnalysisSetup.Section.ALL_SECTIONS_IN_GROUP
+    End Function
 
     ''' <summary>Model-data report settings the pipes copy (TransferMDSettings, GetMDParamDictionary). Kept last: a pipe reads the globals above when made.</summary>
     Friend GeneralPipeDataObj As New Pipe_Cls

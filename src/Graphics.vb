@@ -33,4 +33,23 @@ Module Graphics
         End Function
     End Class
 
+
+    ''' <summary>Marks input controls whose value is missing or not valid.</summary>
+    Private ReadOnly UndefinedIcons As New ErrorProvider With {.BlinkStyle = ErrorBlinkStyle.NeverBlink}
+
+    ''' <summary>Shows the undefined mark beside Control (on the side Direction points from; Left puts it left) with Message as its tip.</summary>
+    Friend Sub ShowControlUndefinedIcon(ByVal Control As Control, ByVal Direction As ArrowDirection, ByVal Reserved As Object, ByVal Message As String)
+        UndefinedIcons.SetIconAlignment(Control, If(Direction = ArrowDirection.Left, ErrorIconAlignment.MiddleLeft, ErrorIconAlignment.MiddleRight))
+        UndefinedIcons.SetError(Control, If(String.IsNullOrEmpty(Message), "Undefined", Message))
+    End Sub
+
+    Friend Sub HideControlUndefinedIcon(ByVal Control As Control)
+        UndefinedIcons.SetError(Control, "")
+    End Sub
+
+    ''' <summary>True when Control carries no undefined mark.</summary>
+    Friend Function ControlDefined(ByVal Control As Control) As Boolean
+        Return UndefinedIcons.GetError(Control) = ""
+    End Function
+
 End Module

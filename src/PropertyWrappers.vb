@@ -117,3 +117,15 @@ Partial Module SolveMod
         Throw LibraryNotAvailable("Chempak")
     End Function
 End Module
+
+Partial Module SolveMod
+    ''' <summary>Fluids of the model the property library did not find: the system's, mixture components', and the heat-transfer (convection) fluids.</summary>
+    Friend SystemFluidIRsNotFound As New List(Of Integer)
+    Friend MixtureFluidIRsNotFound As New List(Of Integer)
+    Friend ConvectionFluidsNotFound As New List(Of Integer)
+
+    ''' <summary>Sets up the library's composition arrays of the model's fluids: refused (the library is not here).</summary>
+    Friend Sub ConfigureProjectFluidCompositionArrays(ByVal FluidIndex As Integer)
+        Throw LibraryNotAvailable("REFPROP")
+    End Sub
+End Module

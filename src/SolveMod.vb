@@ -710,4 +710,21 @@ Module SolveMod
 
 #End Region
 
+    ''' <summary>True when the model has pipes and every pipe has its required data.</summary>
+    Friend Function AreAllObjDefined() As Boolean
+        If MaxPipeIndex < 1 Then Return False
+        For i As Integer = 1 To MaxPipeIndex
+            If Not PipeObj(i).IsPipeDefined(False) Then Return False
+        Next
+        Return True
+    End Function
+
+    ''' <summary>True when the model's fluid is given: its molecular weight for the program's own gas model, a fluid at all for a library.</summary>
+    Friend Function IsFluidAllDefined() As Boolean
+        With ComponentData.SystemData
+            If .ProjectFluid.Length < 2 OrElse .ProjectFluid(1) Is Nothing Then Return False
+            Return .DatabaseSource <> DataFluidModel.XStream OrElse .ProjectFluid(1).MolecularWeight > 0
+        End With
+    End Function
+
 End Module

@@ -12,6 +12,27 @@ Module SteadySolverStandIn
     Private Const SegmentsPerPipe As Integer = 10
 
     ''' <summary>
+    ''' The solver arrays the fluid properties read: the temperature from pressure and density reads
+    ''' pipe 1's gas constant, so every pipe gets it (from the fluid's molecular weight) before any
+    ''' property is asked for. KeepResults leaves pipes that already have one as they are.
+    ''' </summary>
+    Friend Sub SetupSolverOnlyArrays_Arrow(ByVal KeepResults As Boolean)
+        For Pipe As Integer = 1 To MaxPipeIndex
+            If KeepResults AndAlso PipeObj(Pipe).OutputRg(1) > 0 Then Continue For
+            PipeObj(Pipe).OutputRg(1) = GasProperties_Mod.UniversalGasConstant / ComponentData.SystemData.ProjectFluid(1).MolecularWeight
+            PipeObj(Pipe).OutputRg(2) = PipeObj(Pipe).OutputRg(1)
+        Next
+    End Sub
+
+    ''' <summary>The fluid's temperature limits (deg. R) the run warns against, from the fluid's data when given.</summary>
+    Friend Sub SetupTPLimits()
+        With ComponentData.SystemData.ProjectFluid(1)
+            If .MaxTemp > 0 Then ComponentData.GasTranSettings.MaximumAFTFluidTemp = Units_Mod.ConvertTemperature(.MaxTemp, .TemperatureUnits, "deg. R")
+            If .MinTemp > 0 Then ComponentData.GasTranSettings.MinimumAFTFluidTemp = Units_Mod.ConvertTemperature(.MinTemp, .TemperatureUnits, "deg. R")
+        End With
+    End Sub
+
+    ''' <summary>
     ''' Fills SolveMod.InternalPipeResults and ActualPipeResultsSegments, each pipe's steady
     ''' outputs (flow, inlet and outlet static and stagnation state, Mach, sonic velocity, gamma,
     ''' Z, gas constant, density), the pipe legs, and sets up the wall material properties.
@@ -39,12 +60,7 @@ Module SteadySolverStandIn
 
         ReDim InternalPipeResults(MaxPipeIndex, SegmentsPerPipe)
         ReDim ActualPipeResultsSegments(MaxPipeIndex)
-        ' The temperature from pressure and density reads pipe 1's gas constant, so every pipe
-        ' has it (from the fluid's molecular weight) before any property is asked for.
-        For Pipe As Integer = 1 To MaxPipeIndex
-            PipeObj(Pipe).OutputRg(1) = GasProperties_Mod.GasConstant(0)
-            PipeObj(Pipe).OutputRg(2) = PipeObj(Pipe).OutputRg(1)
-        Next
+        SetupSolverOnlyArrays_Arrow(False)
         For Pipe As Integer = 1 To MaxPipeIndex
             With PipeObj(Pipe)
                 Dim UpJ As Integer = JctIndexFromTag(.UpstreamJctLabel), DnJ As Integer = JctIndexFromTag(.DownstreamJctLabel)

@@ -437,4 +437,23 @@ Module Units_Mod
 
 #End Region
 
+
+    ''' <summary>Fills Combo with the names of the units of unit family Family (aliases left out).</summary>
+    Friend Sub LoadUnitsInCombo(ByVal Combo As ComboBox, ByVal Family As Integer)
+        Combo.BeginUpdate()
+        Combo.Items.Clear()
+        For Each Def As UnitDef In UnitFamily(Family).UnitDefs.Values.Distinct()
+            Combo.Items.Add(Def.Name)
+        Next
+        Combo.EndUpdate()
+    End Sub
+
+    Friend Sub Load_Time_Units(ByVal Combo As ComboBox)
+        LoadUnitsInCombo(Combo, 24)
+    End Sub
+
+    Friend Sub Load_Temperature_Units(ByVal Combo As ComboBox)
+        LoadUnitsInCombo(Combo, 7)
+    End Sub
+
 End Module

@@ -9,7 +9,7 @@ Namespace AnalysisSetup
     Friend Class SolutionControlData
         Inherits DataSection
 
-        Friend gq As ComponentData.SolutionInfo
+        Friend gq As New ComponentData.SolutionInfo
         Friend GTS_MOCSolution_Local As New SolverGasTranSettings 'transient solver parameters
 
 
@@ -355,7 +355,7 @@ Namespace AnalysisSetup
         Inherits DataSection
 
         'Just the Ambient Properties
-        Friend gs As ComponentData.SystemProperties
+        Friend gs As New ComponentData.SystemProperties
 
         Public Sub New()
             ' Only the EnvironmentalProperties part of the global system data is copied in.

@@ -387,6 +387,8 @@ Namespace AnalysisSetup
                 If .ExitCdA_Tol <= -1 Then ParamsPopulated = False
                 If .ExitCv_Tol <= -1 Then ParamsPopulated = False
 
+                If .FiniteTankMassDens_Tol <= -1 Then ParamsPopulated = False
+                If .FiniteTankEnerDens_Tol <= -1 Then ParamsPopulated = False
                 If .FiniteTankPStag_Tol <= -1 Then ParamsPopulated = False
                 If .FiniteTankTStag_Tol <= -1 Then ParamsPopulated = False
 

@@ -154,7 +154,7 @@ Namespace AnalysisSetup
                 .MaxTempEst = MaxTempEst
                 .MaxtempEst_Units = MaxTempEst_Units
                 .OutputResolution = OutputResolution
-                .RadialNodesPerLayer = RadialNodesPerLayer
+                .RadialNodesPerLayer = GTS_Sectioning_Local.RadialNodesPerLayer
             End With
 
             'Transfer solution input data to GasTran solver
@@ -169,8 +169,6 @@ Namespace AnalysisSetup
                 .AllowableRelativeConsMassError = GTS_Sectioning_Local.AllowableRelativeConsMassError
                 .AllowableRelativeConsEnergyError = GTS_Sectioning_Local.AllowableRelativeConsEnergyError
                 .EstimatedMaxMachNumber = GTS_Sectioning_Local.EstimatedMaxMachNumber
-                ' The dialog copy gets RadialNodesPerLayer from the field above, but the solver
-                ' gets it from GTS_Sectioning_Local, so the two can differ.
                 .RadialNodesPerLayer = GTS_Sectioning_Local.RadialNodesPerLayer
                 .OutputResolution = OutputResolution
             End With

@@ -399,7 +399,7 @@ Friend Class TransientData
                         mysb.AppendLine(DataSection.GetDifferenceStringForInput("Initial Void Fraction", .gp.VoidFraction, Me.gp.VoidFraction))
                     End If
                     If Not (.VoidReferenceString = Me.VoidReferenceString) Then
-                        mysb.AppendLine(DataSection.GetDifferenceStringForInput("Cavitation Model", .VoidReferenceString, Me.VoidReferenceString))
+                        mysb.AppendLine(DataSection.GetDifferenceStringForInput("Void Fraction Reference Pressure", .VoidReferenceString, Me.VoidReferenceString))
                     End If
                 End If
 
@@ -455,7 +455,7 @@ Friend Class TransientData
                 If SubSection = Section.ALL_SECTIONS_IN_GROUP Or SubSection = Section.TransientSolverInitiation Then
 
                     If Not (Me.UseSettlingCriteria = .UseSettlingCriteria) Then
-                        mysb.AppendLine(DataSection.GetDifferenceStringForInput("Delay start of tranisent simulation until artificial transients resolved", .UseSettlingCriteria, Me.UseSettlingCriteria))
+                        mysb.AppendLine(DataSection.GetDifferenceStringForInput("Delay start of transient simulation until artificial transients resolved", .UseSettlingCriteria, Me.UseSettlingCriteria))
                     End If
                     If Not (Me.HaltOnExcessiveSteadyToSettledChanges = .HaltOnExcessiveSteadyToSettledChanges) Then
                         mysb.AppendLine(DataSection.GetDifferenceStringForInput("Do not proceed to the transient simulation if mismatch is greater than allowed", .HaltOnExcessiveSteadyToSettledChanges, Me.HaltOnExcessiveSteadyToSettledChanges))
@@ -531,10 +531,10 @@ Friend Class TransientData
     ''' gives "5 sec", and -1 gives "Undefined (sec)".
     ''' </summary>
     Private Function StopTimeString() As String
-        If gp.StopTime = -1.0 Then
-            Return "Undefined (" & gp.TimeUnits & ")"
+        If StopTime = -1.0 Then
+            Return "Undefined (" & TimeUnits & ")"
         Else
-            Return gp.StopTime.ToString & " " & gp.TimeUnits
+            Return StopTime.ToString & " " & TimeUnits
         End If
     End Function
     ''' <summary>

@@ -4,6 +4,7 @@
 Namespace C1.Win.C1FlexGrid
 
     Public Enum TextAlignEnum
+        LeftCenter = 1
         LeftBottom = 2
         CenterTop = 3
         CenterBottom = 5
@@ -28,7 +29,7 @@ Namespace C1.Win.C1FlexGrid.Classic
         flexUnchecked = 2
     End Enum
 
-    Public Class C1FlexGridClassic
+    Partial Public Class C1FlexGridClassic
         Inherits Control
 
         Private Const TwipsPerPixel As Integer = 15
@@ -328,6 +329,7 @@ Namespace C1.Win.C1FlexGrid.Classic
         ' ---- display ----
 
         Private Function ColPixels(c As Integer) As Integer
+            If ExtendLastCol AndAlso c = Cols - 1 Then Return Math.Max(mColWidth(c) \ TwipsPerPixel, Width - OtherColsPixels(c))
             Return Math.Max(mColWidth(c) \ TwipsPerPixel, 1)
         End Function
 
@@ -355,6 +357,7 @@ Namespace C1.Win.C1FlexGrid.Classic
             Dim f As TextFormatFlags = TextFormatFlags.WordBreak
             If a Is Nothing Then Return f Or TextFormatFlags.Left Or TextFormatFlags.VerticalCenter
             Select Case CType(a, TextAlignEnum)
+                Case TextAlignEnum.LeftCenter : f = f Or TextFormatFlags.Left Or TextFormatFlags.VerticalCenter
                 Case TextAlignEnum.LeftBottom : f = f Or TextFormatFlags.Left Or TextFormatFlags.Bottom
                 Case TextAlignEnum.CenterTop : f = f Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.Top
                 Case TextAlignEnum.CenterBottom : f = f Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.Bottom
@@ -374,7 +377,7 @@ Namespace C1.Win.C1FlexGrid.Classic
                     Dim rc As New Rectangle(x, y, w, h)
                     Dim cell As GridCell = CellAt(r, c)
                     Dim fixedCell As Boolean = r < mFixedRows OrElse c < mFixedCols
-                    Dim selected As Boolean = Not fixedCell AndAlso
+                    Dim selected As Boolean = Not fixedCell AndAlso HighLight <> C1.Win.C1FlexGrid.HighLightEnum.Never AndAlso
                         r >= Math.Min(mRow, mRowSel) AndAlso r <= Math.Max(mRow, mRowSel) AndAlso
                         c >= Math.Min(mCol, mColSel) AndAlso c <= Math.Max(mCol, mColSel)
                     Dim back As Color = If(fixedCell, SystemColors.Control, If(selected, SystemColors.Highlight, BackColor))
@@ -416,6 +419,7 @@ Namespace C1.Win.C1FlexGrid.Classic
                             Row = r
                             Col = c
                             Dim cell As GridCell = CellAt(r, c)
+                            If Editable = EditableSettings.flexEDNone Then Return
                             If cell.Checked = CellCheckedSettings.flexChecked Then
                                 cell.Checked = CellCheckedSettings.flexUnchecked
                             ElseIf cell.Checked = CellCheckedSettings.flexUnchecked Then
