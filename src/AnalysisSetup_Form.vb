@@ -24,10 +24,18 @@ Friend Class AnalysisSetup_Form
     Friend ReadOnly Tabs As New TabControl With {.Dock = DockStyle.Fill}
     Friend ReadOnly StatusList As New ListView With {.View = View.Details, .Dock = DockStyle.Fill, .FullRowSelect = True, .HideSelection = False}
     Friend ReadOnly DifferencesBox As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Vertical, .Dock = DockStyle.Fill}
+    Friend ReadOnly OKButton As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Width = 90}
+    Friend ReadOnly CancelDialogButton As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Width = 90}
     Private ReadOnly OriginalAnalysisType As GlobalDeclarations.analysisTypeEnum
+    Private ShownSection As Integer
+    ''' <summary>The pipes' gas constants (inlet, outlet) when the dialog opens: the sectioning estimate sets them up, and Cancel puts them back.</summary>
+    Private ReadOnly OriginalGasConstants As New List(Of Double())
 
     Friend Sub New()
         OriginalAnalysisType = FORMMDI.AnalysisType
+        For i As Integer = 1 To MaxPipeIndex
+            OriginalGasConstants.Add({PipeObj(i).OutputRg(1), PipeObj(i).OutputRg(2)})
+        Next
         For Each Pass As List(Of DataSection) In {Initial, Edited}
             Pass.AddRange({New TransientData, New PipeSectioningData, New MiscData, New PulsationData, New ForcesData,
                            New SolutionControlData, New EnvironmentalPropertiesData, New GoalSeekData, New CostData})
@@ -44,11 +52,9 @@ Friend Class AnalysisSetup_Form
 
         StatusList.Columns.Add("Section", 260)
         StatusList.Columns.Add("Status", 140)
-        Dim OKButton As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Width = 90}
-        Dim CancelButton_ As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Width = 90}
         Dim CheckButton As New Button With {.Text = "Check Status", .Width = 110}
         Dim Buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 36}
-        Buttons.Controls.AddRange({CancelButton_, OKButton, CheckButton})
+        Buttons.Controls.AddRange({CancelDialogButton, OKButton, CheckButton})
         Dim Side As New SplitContainer With {.Dock = DockStyle.Left, .Orientation = Orientation.Horizontal, .Width = 410}
         Side.Panel1.Controls.Add(StatusList)
         Side.Panel2.Controls.Add(DifferencesBox)
@@ -56,7 +62,7 @@ Friend Class AnalysisSetup_Form
         Controls.Add(Side)
         Controls.Add(Buttons)
         AcceptButton = OKButton
-        CancelButton = CancelButton_
+        CancelButton = CancelDialogButton
         Text = "Analysis Setup - " & ProjectName
         ClientSize = New Size(1250, 900)
         StartPosition = FormStartPosition.CenterParent
@@ -64,7 +70,9 @@ Friend Class AnalysisSetup_Form
 
         AddHandler CheckButton.Click, Sub() RefreshStatus()
         AddHandler Tabs.SelectedIndexChanged, Sub() RefreshStatus()
-        AddHandler StatusList.SelectedIndexChanged, Sub() ShowDifferences()
+        AddHandler StatusList.SelectedIndexChanged, Sub()
+                                                        If StatusList.SelectedIndices.Count > 0 Then ShowDifferences(StatusList.SelectedIndices(0))
+                                                    End Sub
         RefreshStatus()
     End Sub
 
@@ -104,7 +112,7 @@ Friend Class AnalysisSetup_Form
 
     ''' <summary>Takes the panels' current values and lists each section's status; a section that differs from the model is marked.</summary>
     Friend Sub RefreshStatus()
-        Dim Selected As Integer = If(StatusList.SelectedIndices.Count > 0, StatusList.SelectedIndices(0), 0)
+        Dim Selected As Integer = If(StatusList.SelectedIndices.Count > 0, StatusList.SelectedIndices(0), ShownSection)
         Try
             TransferPanels()
         Catch ex As Exception
@@ -119,7 +127,7 @@ Friend Class AnalysisSetup_Form
         Next
         StatusList.EndUpdate()
         StatusList.Items(Selected).Selected = True
-        ShowDifferences()
+        ShowDifferences(Selected)
     End Sub
 
     Friend Shared Function StatusText(ByVal Value As Status) As String
@@ -131,9 +139,9 @@ Friend Class AnalysisSetup_Form
         End Select
     End Function
 
-    Private Sub ShowDifferences()
-        If StatusList.SelectedIndices.Count = 0 Then Exit Sub
-        Dim i As Integer = StatusList.SelectedIndices(0)
+    ''' <summary>Section i's status and its changes from the model, below the list.</summary>
+    Private Sub ShowDifferences(ByVal i As Integer)
+        ShownSection = i
         Dim Differences As String = Edited(i).GetMyDifferencesListRelativeTo(Initial(i)).ToString.Trim
         DifferencesBox.Text = SectionNames(i) & ": " & StatusText(Edited(i).Status()) & vbNewLine & vbNewLine &
             If(Differences = "", "No changes from the model.", "Changes from the model:" & vbNewLine & Differences)
@@ -155,6 +163,10 @@ Friend Class AnalysisSetup_Form
             Next
         Else
             FORMMDI.AnalysisType = OriginalAnalysisType
+            For i As Integer = 1 To OriginalGasConstants.Count
+                PipeObj(i).OutputRg(1) = OriginalGasConstants(i - 1)(0)
+                PipeObj(i).OutputRg(2) = OriginalGasConstants(i - 1)(1)
+            Next
         End If
     End Sub
 

@@ -1,0 +1,160 @@
+Imports System.IO
+Imports System.Windows.Forms
+
+''' <summary>
+''' Analysis > Analysis Setup on example (a): the panels, the data sections' status and differences,
+''' OK and Cancel. Each test puts the open model back afterwards.
+''' </summary>
+Public Class AnalysisSetupTests
+    Implements IDisposable
+
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "AnalysisSetupTests_" & Guid.NewGuid().ToString("N"))
+
+    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
+    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
+    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
+    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
+    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
+    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
+    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+    Private ReadOnly SavedForm As MDI_Form = FORMMDI
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder)
+        FORMMDI = New MDI_Form
+        ModelFile_Mod.OpenModelFile(FindExample("a-reservoir-valve.xstm"))
+        FileIO_Mod.LastCalcDir = Folder
+        ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileName = ""
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
+        TransOutFile.CloseFile(True)
+        FORMMDI.Dispose()
+        FORMMDI = SavedForm
+        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
+        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
+        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
+        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
+        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
+        SolutionStage = SolutionStageEnum.NotStarted
+        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+        Directory.Delete(Folder, True)
+    End Sub
+
+    Private Shared Function FindExample(ByVal Name As String) As String
+        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", Name))
+            Dir = Dir.Parent
+        Loop
+        Return Path.Combine(Dir.FullName, "examples", Name)
+    End Function
+
+    ''' <summary>Shows the dialog as the menu does, makes the edits once it is up, then presses Button.</summary>
+    Private Shared Function RunDialog(ByVal Edit As Action(Of AnalysisSetup_Form), ByVal Press As Func(Of AnalysisSetup_Form, Button)) As DialogResult
+        Using Dialog As New AnalysisSetup_Form
+            AddHandler Dialog.Shown, Sub()
+                                         Edit(Dialog)
+                                         Press(Dialog).PerformClick()
+                                     End Sub
+            Return Dialog.ShowDialog(FORMMDI)
+        End Using
+    End Function
+
+    Private Function SavedModelText() As String
+        Dim FilePath As String = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".xstm")
+        ModelFile_Mod.SaveModelFile(FilePath)
+        Return File.ReadAllText(FilePath)
+    End Function
+
+    <Fact>
+    Public Sub DurationAndModeEditsGoToTheModelOnOKAndIntoItsFile()
+        Dim Result As DialogResult = RunDialog(
+            Sub(Dialog)
+                Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = "5"
+                Dialog.SimulationDurationPanel.OPT_SimMode_ArrowSteady.Checked = True
+                ' The initiation panel holds its own copy of the transient data; its edit must survive too.
+                Dialog.TransientInitiationPanel.CHK_HaltIfSteadyToResolvedMismatchExcessive.Checked = False
+            End Sub, Function(Dialog) Dialog.OKButton)
+
+        Assert.Equal(DialogResult.OK, Result)
+        Assert.Equal(5.0F, ComponentData.TransientControl.StopTime)
+        Assert.Equal(5.0F, ComponentData.TransientControl.StopTimeSeconds)
+        Assert.Equal(SolverGasTranSettings.SimulationModeEnum.ArrowSteady, ComponentData.GasTranSettings.SimulationMode)
+        Assert.Equal(GlobalDeclarations.analysisTypeEnum.analysisTypeSteady, FORMMDI.AnalysisType)
+        Assert.False(ComponentData.GasTranSettings.HaltOnExcessiveSteadyToSettledChanges)
+
+        Dim FilePath As String = Path.Combine(Folder, "edited.xstm")
+        ModelFile_Mod.SaveModelFile(FilePath)
+        ModelFile_Mod.OpenModelFile(FilePath)
+        Assert.Equal(5.0F, ComponentData.TransientControl.StopTime)
+        Assert.Equal(SolverGasTranSettings.SimulationModeEnum.ArrowSteady, ComponentData.GasTranSettings.SimulationMode)
+    End Sub
+
+    <Fact>
+    Public Sub SectioningSummaryGivesTheShortestPipeSectionAndTheTimeStepTheRunUses()
+        Dim Estimate As Double
+        Using Dialog As New AnalysisSetup_Form
+            With Dialog.SectioningPanel
+                Assert.Equal("Shortest Pipe: 500.00 feet", .LBL_SecSum_ShortestPipe.Text)
+                Assert.Equal("Ideal Section: 50.00 feet", .LBL_SecSum_IdealSection.Text)
+                Dim StepText As String = .LBL_SecSum_TimeStep.Text.Replace("Estimated Time Step: ", "").Replace(" seconds", "")
+                Estimate = Double.Parse(StepText, Globalization.CultureInfo.InvariantCulture)
+                Assert.Equal("Pipe", .GRD_SectioningDetails.TextMatrix(0, 0))
+                Assert.Equal("20", .GRD_SectioningDetails.TextMatrix(1, 2))
+                Assert.Equal("10", .GRD_SectioningDetails.TextMatrix(2, 2))
+            End With
+        End Using
+
+        Using Closer As New Timer With {.Interval = 100}
+            AddHandler Closer.Tick, Sub()
+                                        For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                            If F.GetType().Name = "MessageBoxForm" Then F.Close()
+                                        Next
+                                    End Sub
+            Closer.Start()
+            RunTransient_Mod.RunTransientFromMenu()
+        End Using
+        Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
+        Assert.Equal(50.0, ComponentData.GasTranSettings.IdealSectionLength, 4)
+        Assert.InRange(ComponentData.TransientControl.TimeStepSeconds / Estimate, 0.99999, 1.00001)
+    End Sub
+
+    <Fact>
+    Public Sub EmptyRequiredValueMakesTheSectionUndefinedAndIsListedAsAChange()
+        Using Dialog As New AnalysisSetup_Form
+            Assert.Equal("Defined", Dialog.StatusList.Items(0).SubItems(1).Text)
+            Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = ""
+            Dialog.SectioningPanel.TXT_Sectioning_Custom_MinSections.Text = ""
+            Dialog.RefreshStatus()
+
+            Assert.Equal(AnalysisSetup.Status.Undefined, Dialog.Edited(0).Status(AnalysisSetup.Section.SimulationDuration))
+            Assert.Equal("Transient Control *", Dialog.StatusList.Items(0).Text)
+            Assert.Equal("Undefined", Dialog.StatusList.Items(0).SubItems(1).Text)
+            Assert.Contains("Stop Time changed from: '3 seconds' to 'Undefined (seconds)'", Dialog.DifferencesBox.Text)
+
+            Assert.Equal(AnalysisSetup.Status.Undefined, Dialog.Edited(1).Status(AnalysisSetup.Section.PipeSectioning))
+            Assert.Equal("Undefined", Dialog.StatusList.Items(1).SubItems(1).Text)
+            Assert.Contains("Minimum Sections In Shortest Pipe", Dialog.Edited(1).GetMyDifferencesListRelativeTo(Dialog.Initial(1)).ToString)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CancelLeavesTheModelUnchanged()
+        Dim Before As String = SavedModelText()
+        Dim AnalysisTypeBefore = FORMMDI.AnalysisType
+        Dim Result As DialogResult = RunDialog(
+            Sub(Dialog)
+                Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = "7"
+                Dialog.SimulationDurationPanel.OPT_SimMode_ArrowSteady.Checked = True
+                Dialog.SectioningPanel.TXT_Sectioning_Custom_MinSections.Text = "20"
+                Dialog.AdvancedPanel.TXT_Adv_MachChoke.Text = "0.5"
+                Dialog.RefreshStatus()
+            End Sub, Function(Dialog) Dialog.CancelDialogButton)
+
+        Assert.Equal(DialogResult.Cancel, Result)
+        Assert.Equal(AnalysisTypeBefore, FORMMDI.AnalysisType)
+        Assert.Equal(Before, SavedModelText())
+    End Sub
+
+End Class
