@@ -16,6 +16,8 @@ Friend Class AFTDiagramLabel
     Friend Property Font As Font = Control.DefaultFont
     Friend Property SCLabelText As String = ""
     Friend Property SCLabelColor As Color = Color.Black
+    ''' <summary>What the label belongs to (on the Visual Report: minus the pipe index, or the junction index).</summary>
+    Friend Property Tag As Object
 
     Friend Property Text As String
         Get
@@ -51,9 +53,14 @@ Friend Class AFTDiagramLabel
     End Property
 
     Public Overrides Sub Paint(g As System.Drawing.Graphics)
-        TextRenderer.DrawText(g, mText, Font, New Point(CInt(Left), CInt(Top)), TextColor)
+        ' DrawString, unlike TextRenderer, follows the view's zoom and scroll.
+        Using TextBrush As New SolidBrush(TextColor)
+            g.DrawString(mText, Font, TextBrush, Left, Top)
+        End Using
         If Not String.IsNullOrEmpty(SCLabelText) Then
-            TextRenderer.DrawText(g, SCLabelText, Font, New Point(CInt(Left + Width), CInt(Top)), SCLabelColor)
+            Using SymbolBrush As New SolidBrush(SCLabelColor)
+                g.DrawString(SCLabelText, Font, SymbolBrush, Left + Width, Top)
+            End Using
         End If
     End Sub
 

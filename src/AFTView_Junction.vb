@@ -18,8 +18,12 @@ Friend Class AFTView_Junction
         End Set
     End Property
 
+    ''' <summary>Drawn with a highlight frame (while objects are dragged).</summary>
+    Friend AFTPaintSelected As Boolean
+
     Public Overrides Sub Paint(g As System.Drawing.Graphics)
         Image.Paint(g)
+        If AFTPaintSelected Then g.DrawRectangle(Pens.Orange, Rectangle.Round(Bounds))
     End Sub
 
 End Class

@@ -101,4 +101,12 @@ Module CommonControls
         Next
     End Sub
 
+    ''' <summary>
+    ''' Gives a window the program's dialog font (the system's message-box font) at the size its
+    ''' designer chose; its controls take it over unless they set their own.
+    ''' </summary>
+    Friend Sub SetFonts(ByVal Window As Form)
+        Window.Font = New Font(SystemFonts.MessageBoxFont.FontFamily, Window.Font.SizeInPoints, Window.Font.Style)
+    End Sub
+
 End Module

@@ -103,6 +103,12 @@ Module Common_Mod
         Return appNumbers.appNumberCurrent
     End Function
 
+    ''' <summary>The name of the application with that number (this program's own name for its own number).</summary>
+    Friend Function GetAppNameFromNumber(ByVal Number As appNumbers) As String
+        If Number = GetAppNumber("") Then Return AppName
+        Return Number.ToString.Substring("appNumber".Length)
+    End Function
+
     ''' <summary>The program's major version, the number after the name in AppNameVer ("xStream 3" gives 3).</summary>
     Friend Function GetAppVersion(ByRef ErrorText As String) As Single
         ErrorText = ""

@@ -19,6 +19,7 @@ Module ComponentData
     Friend PipeTagRegister As New TagRegister
     Friend AddLossMgr As New AddLossManager
     Friend DesignAlertMgr As New DesignAlertMgr_Cls
+    Friend AnnotationMgr As New AnnotationManager
     ''' <summary>Design-alert IDs of older files that were converted: old ID to the IDs of the sets made from it.</summary>
     Friend ConvertedAlertIDs As New Dictionary(Of Integer, List(Of Integer))
     ''' <summary>Cost and resistance databases, 1-based (entry 0 unused).</summary>
@@ -454,6 +455,10 @@ Module ComponentData
         Friend AutoSaveMinutes As Integer
         ''' <summary>Auto-save on (nonzero) or off; a transient run turns it off while it runs.</summary>
         Friend AutoSave As Integer
+        ''' <summary>Movie format the animation is saved in last ("MP4" or "WMV").</summary>
+        Friend GraphAnimationFilePreference As String
+        ''' <summary>The Visual Report window is shown (Output > Visual Report) or hidden (its hide link).</summary>
+        Friend ShowVisualReportWindow As Boolean
     End Structure
 
     ''' <summary>How one transient output parameter is archived.</summary>

@@ -4,6 +4,9 @@
 Module FORMMDIControls
 
     Friend MdiControlsGraph1 As New MdiControlsGraph
+    ''' <summary>The tabs of the main window's layer panel, and its Layers tab.</summary>
+    Friend tabTop As New DevExpress.XtraTab.XtraTabControl With {.Dock = DockStyle.Fill}
+    Friend tbLayers As New DevExpress.XtraTab.XtraTabPage With {.Text = "Layers"}
 
     Friend Class MdiControlsGraph
         Inherits UserControl

@@ -24,6 +24,23 @@ Module FORMMenus
     Friend tb_Help_HowtoOrder As New ToolStripMenuItem("How to Order")
     Friend tb_Help_ChangeDemoOption As New ToolStripMenuItem("Change Demo Option")
 
+    ''' <summary>Output > Visual Report: the report of the open model's output file.</summary>
+    Friend WithEvents tb_Window_VisualReport As New ToolStripMenuItem("&Visual Report", New Bitmap(16, 16))
+    ''' <summary>The Visual Report's toolbar, docked in the report window (AddToolBar).</summary>
+    Friend tsb_Visual_Report As New DevExpress.XtraBars.Bar
+    Friend WithEvents tsbPointVR As New DevExpress.XtraBars.BarCheckItem With {.Caption = "Select", .Checked = True}
+    Friend WithEvents tsbPanVR As New DevExpress.XtraBars.BarCheckItem With {.Caption = "Pan"}
+    Friend WithEvents tb_VR_Create_Annotation As New DevExpress.XtraBars.BarCheckItem With {.Caption = "Annotate"}
+    Friend tb_Edit_CreateAnnotation As New ToolStripMenuItem("Create &Annotation")
+    Friend WithEvents tb_VR_Parameter As New DevExpress.XtraBars.BarListItem With {.Caption = "Parameter", .ItemIndex = 0}
+    Friend WithEvents tb_VR_DataType As New DevExpress.XtraBars.BarListItem With {.Caption = "Show", .ItemIndex = 0}
+    Friend WithEvents TB_VR_LEGEND As New DevExpress.XtraBars.BarCheckItem With {.Caption = "Legend", .Checked = True}
+    Friend WithEvents tb_VR_Copy As New DevExpress.XtraBars.BarButtonItem With {.Caption = "Copy"}
+    Friend TB_VR_FONTS As New DevExpress.XtraBars.BarButtonItem With {.Caption = "Fonts"}
+    Friend TB_VR_FONT_INC As New DevExpress.XtraBars.BarButtonItem With {.Caption = "Larger Font"}
+    Friend TB_VR_FONT_DEC As New DevExpress.XtraBars.BarButtonItem With {.Caption = "Smaller Font"}
+    Friend TB_ZOOMHEADER_VR As New DevExpress.XtraBars.BarButtonItem With {.Caption = "Zoom"}
+
     Friend tb_View As New ToolStripMenuItem("&View")
     ''' <summary>Toggle: labels of objects with undefined data are drawn in the "undefined" colour.</summary>
     Friend tb_View_ShowObjectStatus As New ToggleMenuItem("Show Object &Status")
@@ -62,9 +79,48 @@ Module FORMMenus
         tb_View.DropDownItems.Add(tb_View_ShowObjectStatus)
         tb_Developer.DropDownItems.AddRange({TB_DEVELOPER_PRINTINDEXES, TB_DEVELOPER_PRINTLEGS, TB_DEVELOPER_PRINTLEGTYPES})
         tb_Developer.Visible = Not EXE_Mode
+        tb_Output.DropDownItems.Add(tb_Window_VisualReport)
         Bar.Items.AddRange({tb_File, tb_Edit, tb_View, tb_Analysis, tb_Output, tb_Developer, tb_Help})
         Return Bar
     End Function
+
+    ''' <summary>The Visual Report toolbar: select, pan, annotate, the main window's magnifier button, parameter, what is shown, legend, copy.</summary>
+    Friend Sub BuildVisualReportBar(ByVal Magnifier As DevExpress.XtraBars.BarItem)
+        tsb_Visual_Report.Items.Clear()
+        tsb_Visual_Report.ItemLinks.Clear()
+        tb_VR_DataType.Strings.Clear()
+        tb_VR_DataType.Strings.AddRange([Enum].GetNames(GetType(Graphics.PipeAnimationTypeEnum)))
+        For Each Item As DevExpress.XtraBars.BarItem In {tsbPointVR, tsbPanVR, tb_VR_Create_Annotation, Magnifier, tb_VR_Parameter, tb_VR_DataType, TB_VR_LEGEND, tb_VR_Copy}
+            tsb_Visual_Report.AddItem(Item)
+        Next
+    End Sub
+
+    ''' <summary>Docks a toolbar at the top of a window's bar dock.</summary>
+    Friend Sub AddToolBar(ByVal Dock As DevExpress.XtraBars.StandaloneBarDockControl, ByVal ToolBar As DevExpress.XtraBars.Bar)
+        ToolBar.Dock = DockStyle.Top
+        Dock.Controls.Add(ToolBar)
+    End Sub
+
+    ''' <summary>Shows the toolbar of the primary window in use: 5 is the Visual Report.</summary>
+    Friend Sub ChangeMenus(ByVal WindowType As Integer)
+        tsb_Visual_Report.Visible = (WindowType = 5)
+    End Sub
+
+    ''' <summary>
+    ''' Zooms a diagram: Zoom 1 or -1 one step in or out, "Fit" the whole drawing into the window,
+    ''' any other text that scale in percent ("100" full size).
+    ''' </summary>
+    Friend Sub DoZoom(ByVal Zoom As Object, ByVal Diagram As Northwoods.Go.GoView)
+        If TypeOf Zoom Is String Then
+            If Zoom = "Fit" Then
+                Diagram.RescaleToFit()
+            Else
+                Diagram.DocScale = CSng(Zoom) / 100
+            End If
+        Else
+            Diagram.DocScale *= If(Zoom > 0, 1.25F, 0.8F)
+        End If
+    End Sub
 
     Private Sub tb_File_Exit_Click(sender As Object, e As EventArgs) Handles tb_File_Exit.Click
         FORMMDI.Close()
@@ -138,6 +194,50 @@ Module FORMMenus
     Private Sub tb_Analysis_AnalysisSetup_Click(sender As Object, e As EventArgs) Handles tb_Analysis_AnalysisSetup.Click
         Using Dialog As New AnalysisSetup_Form
             If Dialog.ShowDialog(FORMMDI) = DialogResult.OK Then FORMMDI.displayStatus("Analysis Setup applied to the model")
+        End Using
+    End Sub
+
+    ''' <summary>Output > Visual Report: the open model's pipes coloured from its output file.</summary>
+    Private Sub tb_Window_VisualReport_Click(sender As Object, e As EventArgs) Handles tb_Window_VisualReport.Click
+        GeneralPref.ShowVisualReportWindow = True
+        FORMMDI.ShowHideVisualReportWindow()
+        FORMVisual.LoadModel()
+    End Sub
+
+    Private Sub tsbPointVR_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles tsbPointVR.ItemClick
+        FORMVisual.VisualReportMode = visualReportModeEnum.visualReportModeNone
+    End Sub
+
+    Private Sub tsbPanVR_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles tsbPanVR.ItemClick
+        FORMVisual.VisualReportMode = visualReportModeEnum.visualReportModePan
+    End Sub
+
+    ''' <summary>The next click on the report places a new annotation.</summary>
+    Private Sub tb_VR_Create_Annotation_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles tb_VR_Create_Annotation.ItemClick
+        GoCurrentAnnotation = Nothing
+        FORMVisual.VisualReportMode = visualReportModeEnum.visualReportModeAnnotate
+    End Sub
+
+    Private Sub tb_VR_Parameter_ListItemClick(sender As Object, e As DevExpress.XtraBars.ListItemClickEventArgs) Handles tb_VR_Parameter.ListItemClick
+        Graphics.VisualOutput.AnimateParameter = Graphics.VisualOutputParameters(e.Index).Param
+        Graphics.VisualOutput.AnimateParameterUnits = Graphics.VisualOutputParameters(e.Index).Units
+        FORMVisual.ShowVisualOutput()
+    End Sub
+
+    Private Sub tb_VR_DataType_ListItemClick(sender As Object, e As DevExpress.XtraBars.ListItemClickEventArgs) Handles tb_VR_DataType.ListItemClick
+        Graphics.VisualOutput.AnimateDataType = CType(e.Index, Graphics.PipeAnimationTypeEnum)
+        FORMVisual.ShowVisualOutput()
+    End Sub
+
+    Private Sub TB_VR_LEGEND_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles TB_VR_LEGEND.ItemClick
+        FORMVisual.ShowVisualOutput()
+    End Sub
+
+    ''' <summary>Puts a picture of the report's diagram on the clipboard.</summary>
+    Private Sub tb_VR_Copy_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles tb_VR_Copy.ItemClick
+        Using Picture As New Bitmap(FORMVisual.DiagramVR.Width, FORMVisual.DiagramVR.Height)
+            FORMVisual.DiagramVR.DrawToBitmap(Picture, New Rectangle(Point.Empty, Picture.Size))
+            Clipboard.SetImage(Picture)
         End Using
     End Sub
 

@@ -22,6 +22,31 @@ Module GlobalDeclarations
     Friend EXE_Mode As Boolean
 
     Friend FORMMDI As MDI_Form
+    ''' <summary>The Visual Report window (Output > Visual Report) and its magnifier.</summary>
+    Friend FORMVisual As VisualReport_Form
+    Friend FormMagnifierVR As RENVEVIAView_Magnifier_Form
+
+    ''' <summary>What a click on the Visual Report diagram does.</summary>
+    Friend Enum visualReportModeEnum
+        visualReportModeNone
+        visualReportModeAnnotate
+        visualReportModePan
+        visualReportModeSelecting
+        visualReportModeGroupDrag
+    End Enum
+
+    ''' <summary>State of the Visual Report's pipe colour animation.</summary>
+    Friend Enum AnimationModeEnum
+        AnimationModeStop
+        AnimationModeRun
+        AnimationModePause
+    End Enum
+
+    ''' <summary>The main window's primary windows (a window's Tag).</summary>
+    Friend Enum PrimaryWindowEnum
+        WORKSPACE_WINDOW
+        VISUAL_REPORT_WINDOW
+    End Enum
 
     ''' <summary>Model objects, 1-based (index 0 unused).</summary>
     Friend PipeObj As New List(Of Pipe_Cls) From {Nothing}

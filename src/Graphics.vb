@@ -52,4 +52,91 @@ Module Graphics
         Return UndefinedIcons.GetError(Control) = ""
     End Function
 
+    ''' <summary>How the Visual Report colours the pipes.</summary>
+    Friend Enum PipeAnimationTypeEnum
+        ''' <summary>The parameter's value at the step shown.</summary>
+        Absolute
+        ''' <summary>The change of the value from step 0.</summary>
+        Relative
+        ''' <summary>The run's highest value.</summary>
+        Maximum
+        ''' <summary>The run's lowest value.</summary>
+        Minimum
+    End Enum
+
+    ''' <summary>The Visual Report's settings: parameter, its units, the colour scale's ends, pipes left out.</summary>
+    Friend Class VisualOutputSettings
+        Friend AnimateParameter As transFilePipeEnum = transFilePipeEnum.transFilePipePressureStatic
+        Friend AnimateParameterUnits As String = "psia"
+        Friend AnimateDataType As PipeAnimationTypeEnum = PipeAnimationTypeEnum.Absolute
+        Friend AnimateScaleMin As Single
+        Friend AnimateScaleMax As Single = 1
+        ''' <summary>Numbers of the pipes not coloured.</summary>
+        Friend AnimatePipeTagsDisabled As New List(Of Integer)
+        ''' <summary>Index of the picture shown behind the report (-1: none).</summary>
+        Friend CurrentVRImage As Integer = -1
+    End Class
+
+    Friend VisualOutput As New VisualOutputSettings
+
+    ''' <summary>The annotation being made or edited on the Visual Report.</summary>
+    Friend GoCurrentAnnotation As AFTView_Annotation
+    ''' <summary>The diagram object picked last.</summary>
+    Friend SelectedGoObject As Northwoods.Go.GoObject
+    ''' <summary>Junctions drawn highlighted while objects are dragged.</summary>
+    Friend TempJunctions As New List(Of AFTView_Junction)
+    ''' <summary>A workspace layer was made from the Visual Report's settings.</summary>
+    Friend ConvertedVRParamLayerCreated As Boolean
+
+    ''' <summary>
+    ''' A pixel position as a user coordinate on an axis from UserMin to UserMax that spans
+    ''' PixelSpan pixels.
+    ''' </summary>
+    Friend Function ConvertFromPixelsUserX(ByVal Pixel As Single, ByVal UserMin As Double, ByVal UserMax As Double, ByVal PixelSpan As Integer) As Double
+        Return UserMin + Pixel * (UserMax - UserMin) / PixelSpan
+    End Function
+
+    Friend Function ConvertFromPixelsUserY(ByVal Pixel As Single, ByVal UserMin As Double, ByVal UserMax As Double, ByVal PixelSpan As Integer) As Double
+        Return UserMin + Pixel * (UserMax - UserMin) / PixelSpan
+    End Function
+
+    ''' <summary>
+    ''' The colour of Value on a scale from ScaleMin (first colour) to ScaleMax (last colour),
+    ''' blended between neighbouring colours; values past the ends take the end colours.
+    ''' </summary>
+    Friend Function SelectColorFromSpectrum(ByVal Colors() As Color, ByVal Value As Single, ByVal ScaleMin As Single, ByVal ScaleMax As Single) As Color
+        Dim Fraction As Single = If(ScaleMax = ScaleMin, 0.5F, (Value - ScaleMin) / (ScaleMax - ScaleMin))
+        Fraction = Math.Max(0, Math.Min(1, Fraction)) * (Colors.Length - 1)
+        Dim Low As Integer = Math.Min(CInt(Math.Floor(Fraction)), Colors.Length - 2)
+        Dim T As Single = Fraction - Low
+        Dim A As Color = Colors(Low), B As Color = Colors(Low + 1)
+        Return Color.FromArgb(CInt(A.R + (CInt(B.R) - A.R) * T), CInt(A.G + (CInt(B.G) - A.G) * T), CInt(A.B + (CInt(B.B) - A.B) * T))
+    End Function
+
+    Friend Function Distance(ByVal A As PointF, ByVal B As PointF) As Single
+        Return CSng(Math.Sqrt((B.X - A.X) ^ 2 + (B.Y - A.Y) ^ 2))
+    End Function
+
+    ''' <summary>The point FromStart along the line from A towards B; a negative FromStart gives the midpoint.</summary>
+    Friend Function GetPointOnLine(ByVal A As PointF, ByVal B As PointF, ByVal FromStart As Single) As PointF
+        Dim Length As Single = Distance(A, B)
+        If FromStart < 0 OrElse Length = 0 Then Return New PointF((A.X + B.X) / 2, (A.Y + B.Y) / 2)
+        Return New PointF(A.X + (B.X - A.X) * FromStart / Length, A.Y + (B.Y - A.Y) * FromStart / Length)
+    End Function
+
+    ''' <summary>The parameters the Visual Report can colour the pipes by, with the units they are shown in.</summary>
+    Friend ReadOnly VisualOutputParameters As (Name As String, Param As transFilePipeEnum, Units As String)() = {
+        ("Static Pressure", transFilePipeEnum.transFilePipePressureStatic, "psia"),
+        ("Stagnation Pressure", transFilePipeEnum.transFilePipePressureStag, "psia"),
+        ("Static Temperature", transFilePipeEnum.transFilePipeTemperature, "deg. F"),
+        ("Velocity", transFilePipeEnum.transFilePipeVelocity, "feet/sec"),
+        ("Mass Flow Rate", transFilePipeEnum.transFilePipeMassFlow, "lbm/sec")}
+
+    Friend Function GetVisualOutputParameterName(ByVal Param As transFilePipeEnum) As String
+        For Each P In VisualOutputParameters
+            If P.Param = Param Then Return P.Name
+        Next
+        Return Param.ToString
+    End Function
+
 End Module

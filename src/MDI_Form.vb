@@ -2,7 +2,7 @@
 ''' The main window (GlobalDeclarations.FORMMDI): menu bar, the list of the open model's pipes and
 ''' junctions, status bar, the auto-save timer and worker, and the pipe and junction backup.
 ''' </summary>
-Friend Class MDI_Form
+Partial Friend Class MDI_Form
     Inherits Form
 
     Friend WithEvents TIM_AutoSave As New Timer With {.Interval = 60000}
@@ -37,6 +37,7 @@ Friend Class MDI_Form
         Controls.Add(PulsationMgrControl1)
         Controls.Add(Status)
         Controls.Add(Bar)
+        SetupVisualReportParts()
         MainMenuStrip = Bar
         ClientSize = New Size(900, 600)
         StartPosition = FormStartPosition.CenterScreen
@@ -140,5 +141,17 @@ Friend Class WorkspaceLayerManager
     Friend Function CurrentColorMapLayerID() As Integer
         Return ColorMapLayerID
     End Function
+
+    ''' <summary>
+    ''' Shows the settings of a layer in the main window's layer panel: Layer 1 the All Objects
+    ''' layer, 2 the layers made from the Visual Report; both colour the pipes as the Visual Report does.
+    ''' </summary>
+    Friend Sub ShowLayerOptionsFromVR(ByVal Layer As Integer)
+        With Graphics.VisualOutput
+            FORMMDI.LBL_LayerOptions.Text = If(Layer = 1, "All Objects layer", "Visual Report layers") & vbNewLine &
+                "Pipes coloured by " & GetVisualOutputParameterName(.AnimateParameter) & " (" & .AnimateParameterUnits & "), " &
+                .AnimateDataType.ToString & vbNewLine & "Colour scale " & .AnimateScaleMin.ToString("G5") & " to " & .AnimateScaleMax.ToString("G5")
+        End With
+    End Sub
 
 End Class

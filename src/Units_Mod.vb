@@ -14,6 +14,11 @@ Module Units_Mod
         whTimeUnit = 24
     End Enum
 
+    ''' <summary>Unit families addressed by kind.</summary>
+    Friend Enum UnitTypeEnum
+        Pressure = 6
+    End Enum
+
     ''' <summary>Unit family of a pipe dimension.</summary>
     Friend Enum DimType
         Diam = 10
@@ -455,5 +460,58 @@ Module Units_Mod
     Friend Sub Load_Temperature_Units(ByVal Combo As ComboBox)
         LoadUnitsInCombo(Combo, 7)
     End Sub
+
+#Region "Output units"
+
+    ''' <summary>
+    ''' A pressure in gauge units as the absolute pressure in the absolute unit of the same size
+    ''' (psig to psia, barG to bar ...); a pressure in absolute units stays as it is.
+    ''' </summary>
+    Friend Sub CnvToAbsPress(ByVal Value As Double, ByVal UnitsText As String, ByRef AbsValue As Single, ByRef AbsUnits As String)
+        Dim Def As UnitDef = FindUnit(6, UnitsText)
+        AbsUnits = Def.Name
+        If Def.Kind = UnitKind.Gauge Then
+            AbsUnits = UnitFamily(6).UnitDefs.Values.First(Function(U) U.Kind = UnitKind.Plain AndAlso U.Factor = Def.Factor).Name
+        End If
+        AbsValue = CSng(ConvertPressure(Value, UnitsText, AbsUnits))
+    End Sub
+
+    ''' <summary>Factor and offset taking a temperature in deg. R to UnitsText: T = Factor * R + Offset.</summary>
+    Friend Sub GetTemperatureConversionConstants(ByVal UnitsText As String, ByRef Factor As Single, ByRef Offset As Single)
+        Offset = CSng(ConvertTemperature(0, "deg. R", UnitsText))
+        Factor = CSng(ConvertTemperature(1, "deg. R", UnitsText) - Offset)
+    End Sub
+
+    Friend Function Convert_From_lbm(ByVal UnitsText As String) As Double
+        Select Case CommonStrings.ToUpperAFT(UnitsText).Trim
+            Case "", "LBM" : Return 1
+            Case "KG" : Return 1 / LbmPerKg
+            Case "G" : Return 1000 / LbmPerKg
+            Case "TONNE" : Return 0.001 / LbmPerKg
+        End Select
+        Throw New ArgumentException("Unknown mass units: " & UnitsText)
+    End Function
+
+    Friend Function Convert_From_Feet_Cubed(ByVal UnitsText As String) As Double
+        Select Case CommonStrings.ToUpperAFT(UnitsText).Trim
+            Case "", "FT3", "FEET3" : Return 1
+            Case "IN3" : Return 1728
+            Case "GAL" : Return 1 / FtCubedPerGallon
+            Case "M3" : Return 1 / FtCubedPerM3
+            Case "LITERS", "L" : Return 1000 / FtCubedPerM3
+        End Select
+        Throw New ArgumentException("Unknown volume units: " & UnitsText)
+    End Function
+
+    ''' <summary>A slope (length per length): feet/feet and its like are 1, Percent 100.</summary>
+    Friend Function Convert_From_FtPerFt(ByVal UnitsText As String) As Double
+        Return 1 / ToBase(22, If(CommonStrings.ToUpperAFT(UnitsText).Trim = "PERCENT", UnitsText, "Fraction"))
+    End Function
+
+    Friend Function Convert_From_lbm_p_sec_ft(ByVal UnitsText As String) As Double
+        Return 1 / ToBase(19, UnitsText)
+    End Function
+
+#End Region
 
 End Module

@@ -80,6 +80,30 @@ Partial Friend Class VisualReport_Form
         PipeAnimationMode = AnimationModeEnum.AnimationModeStop
     End Sub
 
+    ''' <summary>Plays the animation from the step shown; after a stop, from step 0.</summary>
+    Private Sub BTN_PlayAnimation_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BTN_PlayAnimation.ItemClick
+        If PipeAnimationBackgroundWorker.IsBusy Then Exit Sub
+        If PipeAnimationMode = AnimationModeEnum.AnimationModeStop Then PipeAnimationCurrentStep = 0
+        PipeAnimationMode = AnimationModeEnum.AnimationModeRun
+        PipeAnimationBackgroundWorker.RunWorkerAsync()
+    End Sub
+
+    Private Sub BTN_PauseAnimation_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BTN_PauseAnimation.ItemClick
+        If Not PipeAnimationBackgroundWorker.IsBusy Then Exit Sub
+        PausePipeAnimation()
+        PipeAnimationBackgroundWorker.CancelAsync()
+    End Sub
+
+    ''' <summary>Stops the animation; the display goes back to step 0 (when the run ends, or at once when paused).</summary>
+    Private Sub BTN_StopAnimation_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BTN_StopAnimation.ItemClick
+        StopPipeAnimation()
+        If PipeAnimationBackgroundWorker.IsBusy Then
+            PipeAnimationBackgroundWorker.CancelAsync()
+        Else
+            SetStep(0)
+        End If
+    End Sub
+
     ''' <summary>
     ''' Seconds slept between frames. Speeds 10 and above return 0, and GetStepSize then skips steps
     ''' instead. Example: speed 3 sleeps 400 ms on top of the fixed 50 ms, so a frame takes about
@@ -263,7 +287,7 @@ Partial Friend Class VisualReport_Form
                                             currSectionFinishFraction = 1.0
                                         End If
                                         If currSection > pipeW Then
-                                            Stop
+                                            Exit Do
                                         End If
                                     Else
                                         x += remainingDistanceToSolve / DSX
@@ -288,8 +312,8 @@ Partial Friend Class VisualReport_Form
                             Next
                         End If
                         ' Rounding in the walk can leave extra trailing sections. Drop the highest
-                        ' keys until there is exactly one entry per result point.
-                        While dicCoords.Count <> pipeW
+                        ' keys until there is at most one entry per result point.
+                        While dicCoords.Count > pipeW
                             dicCoords.Remove(dicCoords.Keys.Count - 1)
                         End While
 
@@ -359,7 +383,7 @@ Partial Friend Class VisualReport_Form
     ''' Starts at PipeAnimationCurrentStep, so a run resumed after a pause continues from where it
     ''' stopped.
     ''' </summary>
-    Private Sub PipeAnimationBackgroundWorker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
+    Private Sub PipeAnimationBackgroundWorker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles PipeAnimationBackgroundWorker.DoWork
 
         Dim i As Long = PipeAnimationCurrentStep
         Dim slope As Single = 1
@@ -524,13 +548,17 @@ Partial Friend Class VisualReport_Form
     ''' Updating PipeAnimationCurrentStep on each frame is what lets pause and resume continue from
     ''' the frame on screen.
     ''' </summary>
-    Private Sub PipeAnimationBackgroundWorker_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs)
+    Private Sub PipeAnimationBackgroundWorker_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles PipeAnimationBackgroundWorker.ProgressChanged
         CurrentOutput = DirectCast(e.UserState, PipeAnimationBackgroundWorkerOutput)
         With CurrentOutput
             For Each j As Integer In .ColorBlends.Keys
                 PipeObj(j).VRObject.ColorBlend = .ColorBlends(j)
             Next
             PipeAnimationCurrentStep = .TimeStep
+            ' The slider and the step and time boxes follow the frame shown.
+            TB_Step.EditValue = .TimeStep
+            TXT_Step.EditValue = CStr(.TimeStep)
+            TXT_Time.EditValue = CStr(TransientControl.StartTimeSeconds + .TimeStep * TransientControl.TimeStepSeconds)
         End With
 
 
@@ -539,7 +567,7 @@ Partial Friend Class VisualReport_Form
 
     Friend WithEvents TB_Speed As DevExpress.XtraBars.BarEditItem
     Friend WithEvents PipeAnimationBackgroundWorker As System.ComponentModel.BackgroundWorker
-    Private Sub PipeAnimationBackgroundWorker_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub PipeAnimationBackgroundWorker_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles PipeAnimationBackgroundWorker.RunWorkerCompleted
         If EXE_Mode = False Then
             If Not e.Error Is Nothing Then
                 ShowMessage(e.Error.ToString(), MessageBoxButtons.OK, MessageBoxIcon.Error, Me, HelpSource.HelpEnum.None, MessageBoxDefaultButton.Button1, "Error in PipeAnimationBackgroundWorker", 0)

@@ -84,7 +84,7 @@ Partial Friend Class VisualReport_Form
 
     End Sub
 
-    Private Sub RepositoryItemZoomTrackBar3_EditValueChanging(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ChangingEventArgs)
+    Private Sub RepositoryItemZoomTrackBar3_EditValueChanging(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ChangingEventArgs) Handles RepositoryItemZoomTrackBar3.EditValueChanging
         Dim Zoom_Slider As TrackBarControl = TryCast(sender, TrackBarControl)
         Dim NewValue As Integer = Convert.ToInt32(e.NewValue)
         ' Any value that is not a multiple of SmallChange is rejected, so the slider only stops on
@@ -92,11 +92,11 @@ Partial Friend Class VisualReport_Form
         e.Cancel = NewValue Mod Zoom_Slider.Properties.SmallChange <> 0
     End Sub
 
-    Private Sub RepositoryItemZoomTrackBar3_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+    Private Sub RepositoryItemZoomTrackBar3_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles RepositoryItemZoomTrackBar3.MouseDown
         TBStepMousedown = True
     End Sub
 
-    Private Sub TB_Step_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TB_Step_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TB_Step.EditValueChanged
         ' While the slider is being dragged, only the step number follows it. Colours are
         ' recomputed once, on mouse-up, because each recompute reopens the file and reads every
         ' pipe.
@@ -105,7 +105,7 @@ Partial Friend Class VisualReport_Form
         End If
     End Sub
 
-    Private Sub RepositoryItemZoomTrackBar3_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+    Private Sub RepositoryItemZoomTrackBar3_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles RepositoryItemZoomTrackBar3.MouseUp
         TBStepMousedown = False
         ' The step is taken again on release so the final slider position is used even if no
         ' change event fired after the drag.
@@ -124,6 +124,155 @@ Partial Friend Class VisualReport_Form
         End Select
         ' The diagram is repainted after the new blends are assigned so the paint uses them.
         DiagramVR.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Draws the open model on the report, each pipe as its VRObject: along the points the model
+    ''' gives it, else straight between its junctions (JunctionPlaces). Then the step slider spans
+    ''' the run's time steps and the pipes are coloured (ShowVisualOutput). Without an output file
+    ''' the report says so and draws nothing.
+    ''' </summary>
+    Friend Sub LoadModel()
+        If Not CommonFiles.FileExists(ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileNameFullPath) Then
+            ShowMessage("The model has no transient output: run the transient first (Analysis > Run Transient).", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Exit Sub
+        End If
+        For Each Lay As Northwoods.Go.GoLayer In DiagramVR.Document.Layers
+            For Each Obj As Northwoods.Go.GoObject In Lay.ToList
+                Lay.Remove(Obj)
+            Next
+        Next
+        LBL_ObjText.Clear()
+        Dim Places As Dictionary(Of Integer, PointF) = JunctionPlaces()
+        For J As Integer = 1 To MaxJctIndex
+            Dim Label As New AFTDiagramLabel With {.Text = "J" & JctObj(J).Number & " " & JctObj(J).Name, .Tag = J}
+            Label.Left = Places(J).X - Label.Width / 2
+            Label.Top = Places(J).Y + 8
+            LBL_ObjText.Add(Label)
+            DiagramVR.Document.Add(Label)
+        Next
+        For I As Integer = 1 To MaxPipeIndex
+            With PipeObj(I)
+                .VRObject = New AFTView_Pipe("P" & .Number) With {.AFTPipe = PipeObj(I)}
+                Dim Model As Northwoods.Go.GoStroke = .GoPipe.RealLink
+                If Model.PointsCount >= 2 Then
+                    For P As Integer = 0 To Model.PointsCount - 1
+                        .VRObject.RealLink.AddPoint(Model.GetPoint(P))
+                    Next
+                ElseIf .UpstreamJctIndex > 0 AndAlso .DownstreamJctIndex > 0 Then
+                    .VRObject.RealLink.AddPoint(Places(.UpstreamJctIndex))
+                    .VRObject.RealLink.AddPoint(Places(.DownstreamJctIndex))
+                End If
+                If .VRObject.RealLink.PointsCount < 2 Then Continue For
+                Dim Middle As PointF = GetPointOnLine(.VRObject.RealLink.GetPoint(0), .VRObject.RealLink.GetPoint(1), -1)
+                .VRObject.AFTLabel.Left = Middle.X - .VRObject.AFTLabel.Width / 2
+                .VRObject.AFTLabel.Top = Middle.Y - .VRObject.AFTLabel.Height - 4
+                .VRObject.AFTLabel.Tag = -I
+                LBL_ObjText.Add(.VRObject.AFTLabel)
+                DiagramVR.Document.LinksLayer.Add(.VRObject)
+            End With
+        Next
+        ContentExists = True
+        SB_PipeInfo.Caption = MaxPipeIndex & " pipes"
+        SB_JunctionInfo.Caption = MaxJctIndex & " junctions"
+        RepositoryItemZoomTrackBar3.Maximum = TransientControl.TotalTimeSteps
+        RepositoryItemZoomTrackBar3.SmallChange = Math.Max(1, TransientControl.Frequency)
+        GeneratePointsForPipeColoring()
+        PipeAnimationMode = AnimationModeEnum.AnimationModeStop
+        PipeAnimationCurrentStep = 0
+        TB_Step.EditValue = 0
+        ShowVisualOutput()
+        DiagramVR.RescaleToFit()
+        tb_ZoomGlobalTrack.EditValue = CInt(DiagramVR.DocScale * 100)
+    End Sub
+
+    ''' <summary>
+    ''' Where each junction is drawn: the centre of its workspace icon when it has one, else a
+    ''' plain layout, in columns by the number of pipes from the first junction of its part of the
+    ''' network and in rows within a column.
+    ''' </summary>
+    Private Function JunctionPlaces() As Dictionary(Of Integer, PointF)
+        Dim Places As New Dictionary(Of Integer, PointF)
+        Dim Column As New Dictionary(Of Integer, Integer)
+        Dim NextRow As New Dictionary(Of Integer, Integer)
+        For First As Integer = 1 To MaxJctIndex
+            If Column.ContainsKey(First) Then Continue For
+            Dim Queue As New Queue(Of Integer)
+            Column(First) = 0
+            Queue.Enqueue(First)
+            While Queue.Count > 0
+                Dim J As Integer = Queue.Dequeue
+                For I As Integer = 1 To MaxPipeIndex
+                    With PipeObj(I)
+                        For Each Other As Integer In {If(.UpstreamJctIndex = J, .DownstreamJctIndex, 0), If(.DownstreamJctIndex = J, .UpstreamJctIndex, 0)}
+                            If Other > 0 AndAlso Not Column.ContainsKey(Other) Then
+                                Column(Other) = Column(J) + 1
+                                Queue.Enqueue(Other)
+                            End If
+                        Next
+                    End With
+                Next
+                Dim Row As Integer = 0
+                NextRow.TryGetValue(Column(J), Row)
+                NextRow(Column(J)) = Row + 1
+                Places(J) = New PointF(80 + 180 * Column(J), 80 + 110 * Row)
+                Dim Icon As RectangleF = JctObj(J).GoJunction.Bounds
+                If Not Icon.IsEmpty Then Places(J) = New PointF(Icon.X + Icon.Width / 2, Icon.Y + Icon.Height / 2)
+            End While
+        Next
+        Return Places
+    End Function
+
+    ''' <summary>
+    ''' Colours the pipes as Graphics.VisualOutput says: the colour scale spans the run's lowest to
+    ''' highest value of the parameter (for changes from step 0, that range either way); the
+    ''' animation bar shows for values at a step, the legend when its button is down.
+    ''' </summary>
+    Friend Sub ShowVisualOutput()
+        With Graphics.VisualOutput
+            SetAnimateScale()
+            barAnimate.Visible = (.AnimateDataType = PipeAnimationTypeEnum.Absolute OrElse .AnimateDataType = PipeAnimationTypeEnum.Relative)
+            SBR_Text.Caption = GetVisualOutputParameterName(.AnimateParameter) & " (" & .AnimateParameterUnits & "), " & .AnimateDataType.ToString
+            DiagramVR.Document.Remove(Legend)
+            Legend.Colors = PipeAnimationColors
+            Legend.Title = SBR_Text.Caption
+            Legend.ScaleMin = .AnimateScaleMin
+            Legend.ScaleMax = .AnimateScaleMax
+            If FORMMenus.TB_VR_LEGEND.Checked Then
+                Dim Drawing As RectangleF = DiagramVR.Document.Bounds
+                Legend.Bounds = New RectangleF(Drawing.Left, Drawing.Bottom + 30, 220, 52)
+                DiagramVR.Document.Add(Legend)
+            End If
+        End With
+        DiagramVRRefresh()
+    End Sub
+
+    ''' <summary>The run's lowest and highest value of the parameter over all pipes, in its units, as the colour scale's ends.</summary>
+    Private Sub SetAnimateScale()
+        Dim Low As Single = Single.MaxValue, High As Single = Single.MinValue
+        Dim NumPts As Integer
+        Dim Vals() As Single
+        TransOutFile.OpenFile(False, -1, False, False)
+        Try
+            With Graphics.VisualOutput
+                For PipeIndex As Integer = 1 To MaxPipeIndex
+                    If Not TransOutFile.GetPipeWHValuesForEntirePipe(CType(-1, transFilePipeEnum), PipeObj(PipeIndex).Number, 0, NumPts, Vals, -1) Then Continue For
+                    For I As Integer = 0 To NumPts - 1
+                        Low = Math.Min(Low, TransOutFile.GetMaxMinTransWHSummaryValue(.AnimateParameter, PipeObj(PipeIndex).Number, I, MaxMinEnum.MinFlag, .AnimateParameterUnits, False))
+                        High = Math.Max(High, TransOutFile.GetMaxMinTransWHSummaryValue(.AnimateParameter, PipeObj(PipeIndex).Number, I, MaxMinEnum.MaxFlag, .AnimateParameterUnits, False))
+                    Next
+                Next
+                If High < Low Then Exit Sub
+                If .AnimateDataType = PipeAnimationTypeEnum.Relative Then
+                    High -= Low
+                    Low = -High
+                End If
+                .AnimateScaleMin = Low
+                .AnimateScaleMax = High
+            End With
+        Finally
+            TransOutFile.CloseFile(False)
+        End Try
     End Sub
 
     Private Sub CalculatePipeValuesForMaxOrMin()
@@ -391,11 +540,11 @@ Partial Friend Class VisualReport_Form
         Friend ColorBlends As Dictionary(Of Integer, ColorBlend)
     End Structure
 
-    Private Sub RenveviaLabelPoweredBy1_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs)
+    Private Sub RenveviaLabelPoweredBy1_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles RenveviaLabelPoweredBy1.ItemClick
         Process.Start("https://www.vendor.example/PSIM")
     End Sub
 
-    Private Sub BTN_AlertText_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs)
+    Private Sub BTN_AlertText_ItemClick(ByVal sender As Object, ByVal e As ItemClickEventArgs) Handles BTN_AlertText.ItemClick
         FORMMDI.BTN_AlertText_Click(sender, e)
     End Sub
 
@@ -486,7 +635,7 @@ Partial Friend Class VisualReport_Form
     End Sub
 
 
-    Private Sub txt_Step_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txt_Step_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TXT_Step.EditValueChanged
         ' with PipeAnimationMode <> AnimationModeEnum.AnimationModeRun then must be caused by manual edit
         If PipeAnimationMode = AnimationModeEnum.AnimationModeStop Or PipeAnimationMode = AnimationModeEnum.AnimationModePause Then
             If ManualEdit Then
@@ -509,7 +658,7 @@ Partial Friend Class VisualReport_Form
 
     End Sub
 
-    Private Sub txt_Time_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txt_Time_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TXT_Time.EditValueChanged
         ' with PipeAnimationMode <> AnimationModeEnum.AnimationModeRun then must be caused by manual edit
         If PipeAnimationMode = AnimationModeEnum.AnimationModeStop Or PipeAnimationMode = AnimationModeEnum.AnimationModePause Then
             If ManualEdit Then
@@ -541,7 +690,7 @@ Partial Friend Class VisualReport_Form
         Call CalculatePipeValuesAnimate(PipeAnimationCurrentStep)
     End Function
 
-    Private Sub RepositoryItemTextEdit5_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+    Private Sub RepositoryItemTextEdit5_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles RepositoryItemTextEdit5.KeyPress
         Select Case e.KeyChar
             ' Digits, minus, both decimal separators and Backspace (character 8) are accepted.
             ' Only these keys set ManualEdit, so the step and time handlers act only on typed

@@ -27,6 +27,28 @@ Partial Friend Class VisualReport_Form
     Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
     Friend WithEvents LinkLBL_HideVisualReport As System.Windows.Forms.LinkLabel
 
+    Private mvarContentExists As Boolean
+    Private mvarVisualReportMode As visualReportModeEnum
+    Private mvarAnnotationCreationEnabled As Boolean
+    ''' <summary>Index of the annotation the mouse went down on (0: none).</summary>
+    Private AnnotationObject As Integer
+    Private AnchorX, AnchorY As Single
+    Private DragX, DragY As Single
+    Private FirstGraphic, EscapeKeyPressed, ReadyToUpdate As Boolean
+    Friend Zoom As Double
+    Friend MarginLeft, MarginRight, MarginTop, MarginBottom As Single
+    Friend FitToPage, AllBW, PrintBWIcons, PrintBackgroundPicture, PrintGrid As Integer
+    Friend MaxImageControlIndex As Integer
+    ''' <summary>The diagram's pipe and junction labels (Tag: minus the pipe index, or the junction index).</summary>
+    Friend ReadOnly LBL_ObjText As New List(Of AFTDiagramLabel)
+    ''' <summary>The colour scale, low to high values.</summary>
+    Friend PipeAnimationColors() As Color = {Color.Blue, Color.Cyan, Color.Lime, Color.Yellow, Color.Red}
+    ''' <summary>The time step shown (a solver step; the file holds every Frequency-th).</summary>
+    Friend PipeAnimationCurrentStep As Long
+    Friend PipeAnimationMode As AnimationModeEnum = AnimationModeEnum.AnimationModeStop
+    ''' <summary>The colour scale drawn under the diagram (Legend button).</summary>
+    Friend ReadOnly Legend As New GoAFTLegend
+
     Friend Sub ClearAnnotationIndex()
         ' Zero is the no-annotation value that the mouse handlers test for.
         AnnotationObject = 0
@@ -153,7 +175,7 @@ Partial Friend Class VisualReport_Form
         mvarAnnotationCreationEnabled = False
     End Sub
 
-    Private Sub Form_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs)
+    Private Sub Form_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim KeyCode As Integer = eventArgs.KeyCode
         ' Modifier bits sit above the low word of KeyData, so dividing by &H10000 leaves them as a
         ' small number: Shift gives 1, Control gives 2, Alt gives 4, and Ctrl+Shift gives 3.
@@ -222,8 +244,13 @@ Partial Friend Class VisualReport_Form
         End If
     End Sub
 
+    ''' <summary>The zoom slider sets the diagram's scale to its value in percent, as Ctrl+0 sets 100.</summary>
+    Private Sub tb_ZoomGlobalTrack_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tb_ZoomGlobalTrack.EditValueChanged
+        FORMMenus.DoZoom(CStr(tb_ZoomGlobalTrack.EditValue), DiagramVR)
+    End Sub
+
     'Set Toolbar and fonts
-    Friend Sub Form_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Friend Sub Form_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         CommonControls.SetFonts(Me)
         Dim bmp1 As Bitmap
         Dim hico1 As IntPtr
@@ -263,10 +290,10 @@ Partial Friend Class VisualReport_Form
         Next
     End Sub
 
-    Private Sub Form_LostFocus(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub Form_LostFocus(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.LostFocus
         ' On losing focus the mode returns to None and the report toolbar is hidden.
         Me.VisualReportMode = visualReportModeEnum.visualReportModeNone
-        FORMMDI.tsb_Visual_Report.Visible = False
+        FORMMenus.tsb_Visual_Report.Visible = False
 
         'UPGRADE_TODO: Couldn't resolve default property of object LBL_Directions.Text. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         LBL_Directions.Text = "In AFT " & GetAppNameFromNumber(CType(Common_Mod.GetAppNumber(""), appNumbers)) & Str(Common_Mod.GetAppVersion("")) & ", Visual Report is now incorporated into the Workspace through the Workspace Layers feature set."
@@ -281,7 +308,7 @@ Partial Friend Class VisualReport_Form
         If ConvertedVRParamLayerCreated Then LinkLBL_VRLayers.Visible = True
     End Sub
 
-    Private Sub Form_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub Form_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Resize
         Try
         Catch ex As Exception
         End Try
@@ -296,7 +323,7 @@ Partial Friend Class VisualReport_Form
 
 #End Region
 
-    Private Sub vw_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs)
+    Private Sub vw_MouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles DiagramVR.MouseDown
         Dim tempX, tempY As Single
 
         ' Both axes map at the same ratio, 6345 over 423 and 3435 over 229, which is 15 user units
@@ -314,8 +341,7 @@ Partial Friend Class VisualReport_Form
 
         With eventArgs
             'Repositioning from dragging
-            'UPGRADE_WARNING: Couldn't resolve default property of object eventSender state. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-            If eventSender.Button = System.Windows.Forms.MouseButtons.Left Then
+            If eventArgs.Button = System.Windows.Forms.MouseButtons.Left Then
 
                 ' The 2 is the same form-type code passed as ParentFormType in the mouse-up
                 ' handler.
@@ -411,7 +437,7 @@ Partial Friend Class VisualReport_Form
 
     End Sub
 
-    Private Sub VisualForm_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub VisualForm_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         'draw simple border
         e.Graphics.DrawLine(Pens.Black, 0, 0, 0, Me.Height)
         ' Width minus 1 is the last visible pixel column. Only the left, right and bottom edges
@@ -437,16 +463,32 @@ Partial Friend Class VisualReport_Form
         Next
     End Sub
 
-    Private Sub vw_DragDrop1(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    ''' <summary>The diagram's cursor for the mode: a hand to pan, a cross to place an annotation.</summary>
+    Private Sub SetCursor()
+        Select Case mvarVisualReportMode
+            Case visualReportModeEnum.visualReportModePan : DiagramVR.Cursor = Cursors.Hand
+            Case visualReportModeEnum.visualReportModeAnnotate : DiagramVR.Cursor = Cursors.Cross
+            Case Else : DiagramVR.Cursor = Cursors.Default
+        End Select
+    End Sub
+
+    ''' <summary>Keeps the places of the annotations on the diagram in the model's annotations.</summary>
+    Private Sub StoreTextLocations()
+        For i As Integer = 1 To ComponentData.AnnotationMgr.Count
+            ComponentData.AnnotationMgr.StoreLocation(i)
+        Next
+    End Sub
+
+    Private Sub vw_DragDrop1(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles DiagramVR.DragDrop
         DiagramVR.Selection.Clear()
         StoreTextLocations()
     End Sub
 
-    Private Sub vw_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub vw_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles DiagramVR.DragOver
 
     End Sub
 
-    Private Sub vw_MouseUp1(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub vw_MouseUp1(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DiagramVR.MouseUp
         ' A middle-button release only restores the default tool and skips all selection and
         ' annotation handling.
         If e.Button = MouseButtons.Middle Then
@@ -561,7 +603,7 @@ Partial Friend Class VisualReport_Form
         StoreTextLocations()
     End Sub
 
-    Private Sub vw_ObjectGotSelection(ByVal sender As Object, ByVal e As Northwoods.Go.GoSelectionEventArgs)
+    Private Sub vw_ObjectGotSelection(ByVal sender As Object, ByVal e As Northwoods.Go.GoSelectionEventArgs) Handles DiagramVR.ObjectGotSelection
         Select Case True
             ' Only text, annotations, annotation lines and the legend may stay selected. Anything
             ' else is removed from the selection as soon as it is selected.

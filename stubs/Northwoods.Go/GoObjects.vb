@@ -161,6 +161,41 @@ Namespace Northwoods.Go
         End Sub
     End Class
 
+    ''' <summary>Walks a collection's objects (a copy taken when the walk starts).</summary>
+    Public Class GoCollectionEnumerator
+        Implements IEnumerator(Of GoObject)
+
+        Private ReadOnly mItems As IEnumerator(Of GoObject)
+
+        Friend Sub New(items As List(Of GoObject))
+            mItems = items.ToList.GetEnumerator
+        End Sub
+
+        Public ReadOnly Property Current As GoObject Implements IEnumerator(Of GoObject).Current
+            Get
+                Return mItems.Current
+            End Get
+        End Property
+
+        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
+            Get
+                Return mItems.Current
+            End Get
+        End Property
+
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            Return mItems.MoveNext
+        End Function
+
+        Public Sub Reset() Implements IEnumerator.Reset
+            mItems.Reset()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            mItems.Dispose()
+        End Sub
+    End Class
+
     Public Class GoCollection
         Implements IEnumerable(Of GoObject)
 
@@ -177,12 +212,16 @@ Namespace Northwoods.Go
             Return obj
         End Function
 
-        Public Function GetEnumerator() As IEnumerator(Of GoObject) Implements IEnumerable(Of GoObject).GetEnumerator
-            Return Items.GetEnumerator
+        Public Function GetEnumerator() As GoCollectionEnumerator
+            Return New GoCollectionEnumerator(Items)
+        End Function
+
+        Private Function GetEnumerator0() As IEnumerator(Of GoObject) Implements IEnumerable(Of GoObject).GetEnumerator
+            Return GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator
+            Return GetEnumerator()
         End Function
     End Class
 
@@ -196,11 +235,93 @@ Namespace Northwoods.Go
             mView = view
         End Sub
 
+        ''' <summary>Selects the object; the view then raises ObjectGotSelection.</summary>
         Public Overrides Function Add(obj As GoObject) As GoObject
+            If Items.Contains(obj) Then Return obj
             MyBase.Add(obj)
             mView.Invalidate()
+            mView.RaiseObjectGotSelection(obj)
             Return obj
         End Function
+
+        Public Sub Remove(obj As GoObject)
+            If Items.Remove(obj) Then mView.Invalidate()
+        End Sub
+
+        Public Sub Clear()
+            Items.Clear()
+            mView.Invalidate()
+        End Sub
+
+        ''' <summary>The first object selected; Nothing when none is.</summary>
+        Public ReadOnly Property First As GoObject
+            Get
+                Return If(Items.Count = 0, Nothing, Items(0))
+            End Get
+        End Property
+    End Class
+
+    Public Class GoSelectionEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property GoObject As GoObject
+
+        Public Sub New(obj As GoObject)
+            GoObject = obj
+        End Sub
+    End Class
+
+    ''' <summary>Text drawn at its bounds' top left.</summary>
+    Public Class GoText
+        Inherits GoObject
+
+        Public Property Text As String = ""
+
+        Public Overrides Sub Paint(g As System.Drawing.Graphics)
+            g.DrawString(Text, Control.DefaultFont, Brushes.Black, Bounds.Location)
+        End Sub
+    End Class
+
+    ''' <summary>What a view does with the mouse: the view hands it every press, move and release.</summary>
+    Public Interface IGoTool
+        Sub Start()
+        Sub [Stop]()
+        Sub DoMouseDown(e As MouseEventArgs)
+        Sub DoMouseMove(e As MouseEventArgs)
+        Sub DoMouseUp(e As MouseEventArgs)
+    End Interface
+
+    ''' <summary>A view's default tool: a left press selects the front-most selectable object under it, or clears the selection.</summary>
+    Public Class GoToolSelecting
+        Implements IGoTool
+
+        Private ReadOnly mView As GoView
+
+        Public Sub New(view As GoView)
+            mView = view
+        End Sub
+
+        Public Sub Start() Implements IGoTool.Start
+        End Sub
+
+        Public Sub [Stop]() Implements IGoTool.Stop
+        End Sub
+
+        Public Sub DoMouseDown(e As MouseEventArgs) Implements IGoTool.DoMouseDown
+            If e.Button <> MouseButtons.Left OrElse Not mView.AllowSelect Then Return
+            Dim At As PointF = mView.ConvertViewToDoc(e.Location)
+            Dim Hit As GoCollection = mView.PickObjectsInRectangle(True, False, New RectangleF(At.X - 2, At.Y - 2, 4, 4), GoPickInRectangleStyle.SelectableOnly, Nothing, 1)
+            mView.Selection.Clear()
+            For Each Obj As GoObject In Hit
+                mView.Selection.Add(Obj)
+            Next
+        End Sub
+
+        Public Sub DoMouseMove(e As MouseEventArgs) Implements IGoTool.DoMouseMove
+        End Sub
+
+        Public Sub DoMouseUp(e As MouseEventArgs) Implements IGoTool.DoMouseUp
+        End Sub
     End Class
 
     ''' <summary>An ordered list of a document's objects; the first is drawn first (backmost).</summary>
@@ -271,21 +392,119 @@ Namespace Northwoods.Go
         Public Sub Add(obj As GoObject)
             DefaultLayer.Add(obj)
         End Sub
+
+        ''' <summary>Takes the object out of the layer holding it (nothing happens for Nothing).</summary>
+        Public Sub Remove(obj As GoObject)
+            If obj IsNot Nothing AndAlso obj.Layer IsNot Nothing Then obj.Layer.Remove(obj)
+        End Sub
+
+        ''' <summary>The box around all the objects.</summary>
+        Public ReadOnly Property Bounds As RectangleF
+            Get
+                Dim All As RectangleF = RectangleF.Empty
+                For Each Lay As GoLayer In Layers
+                    For Each Obj As GoObject In Lay
+                        All = If(All.IsEmpty, Obj.Bounds, RectangleF.Union(All, Obj.Bounds))
+                    Next
+                Next
+                Return All
+            End Get
+        End Property
     End Class
 
-    ''' <summary>A control that shows a document.</summary>
+    ''' <summary>
+    ''' A control that shows a document: a document point P is drawn at (P - DocPosition) * DocScale.
+    ''' The mouse goes to Tool.
+    ''' </summary>
     Public Class GoView
         Inherits Control
 
         Private mDocument As GoDocument
+        Private mDocScale As Single = 1
+        Private mDocPosition As PointF
+        Private mTool As IGoTool
 
         Public ReadOnly Property Selection As GoSelection
+        Public Property DefaultTool As IGoTool
+        Public Property AllowSelect As Boolean = True
+        Public Event ObjectGotSelection As EventHandler(Of GoSelectionEventArgs)
 
         Public Sub New()
             SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.UserPaint Or ControlStyles.ResizeRedraw, True)
             BackColor = Color.White
             Selection = New GoSelection(Me)
             Document = New GoDocument
+            DefaultTool = New GoToolSelecting(Me)
+            mTool = DefaultTool
+        End Sub
+
+        Public Property Tool As IGoTool
+            Get
+                Return mTool
+            End Get
+            Set(value As IGoTool)
+                mTool = If(value, DefaultTool)
+            End Set
+        End Property
+
+        ''' <summary>Drawing scale: 1 draws a document unit as one pixel.</summary>
+        Public Property DocScale As Single
+            Get
+                Return mDocScale
+            End Get
+            Set(value As Single)
+                If value <= 0 Then Return
+                mDocScale = value
+                Invalidate()
+            End Set
+        End Property
+
+        ''' <summary>The document point at the view's top left corner.</summary>
+        Public Property DocPosition As PointF
+            Get
+                Return mDocPosition
+            End Get
+            Set(value As PointF)
+                mDocPosition = value
+                Invalidate()
+            End Set
+        End Property
+
+        Public Function ConvertViewToDoc(p As Point) As PointF
+            Return New PointF(p.X / mDocScale + mDocPosition.X, p.Y / mDocScale + mDocPosition.Y)
+        End Function
+
+        ''' <summary>Scrolls by lines (a tenth of the view each) across and down.</summary>
+        Public Sub ScrollLine(dx As Single, dy As Single)
+            DocPosition = New PointF(mDocPosition.X + dx * Width / 10 / mDocScale, mDocPosition.Y + dy * Height / 10 / mDocScale)
+        End Sub
+
+        ''' <summary>Scales and scrolls so that the whole document fills the view, with a margin.</summary>
+        Public Sub RescaleToFit()
+            Dim All As RectangleF = mDocument.Bounds
+            If All.IsEmpty OrElse Width <= 0 OrElse Height <= 0 Then Return
+            All.Inflate(20, 20)
+            mDocScale = Math.Min(Width / All.Width, Height / All.Height)
+            DocPosition = New PointF(All.X - (Width / mDocScale - All.Width) / 2, All.Y - (Height / mDocScale - All.Height) / 2)
+        End Sub
+
+        Friend Sub RaiseObjectGotSelection(obj As GoObject)
+            RaiseEvent ObjectGotSelection(Me, New GoSelectionEventArgs(obj))
+        End Sub
+
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            mTool.DoMouseDown(e)
+        End Sub
+
+        Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
+            MyBase.OnMouseMove(e)
+            mTool.DoMouseMove(e)
+        End Sub
+
+        Protected Overrides Sub OnMouseUp(e As MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            mTool.DoMouseUp(e)
         End Sub
 
         Public Property Document As GoDocument
@@ -320,6 +539,8 @@ Namespace Northwoods.Go
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
+            e.Graphics.ScaleTransform(mDocScale, mDocScale)
+            e.Graphics.TranslateTransform(-mDocPosition.X, -mDocPosition.Y)
             For Each lay As GoLayer In mDocument.Layers
                 For Each obj As GoObject In lay
                     obj.Paint(e.Graphics)

@@ -1,0 +1,125 @@
+Imports System.IO
+Imports System.Drawing
+
+''' <summary>
+''' Output > Visual Report after a run of example (a): pipe colours from the output file, the step
+''' slider and the zoom slider. The example is run once (in a folder of its own) for all the tests.
+''' </summary>
+Public Class VisualReportTests
+    Implements IClassFixture(Of VisualReportTests.ExampleRun)
+
+    ''' <summary>Example (a) opened from a folder of its own, run as Analysis > Run Transient runs it, and its Visual Report loaded.</summary>
+    Public Class ExampleRun
+        Implements IDisposable
+
+        Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "VisualReportTests_" & Guid.NewGuid().ToString("N"))
+        Friend ReadOnly Report As VisualReport_Form
+
+        ' The open model before the run, put back afterwards.
+        Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
+        Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
+        Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
+        Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
+        Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
+        Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
+        Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+
+        Public Sub New()
+            Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+            Do Until File.Exists(Path.Combine(Dir.FullName, "examples", "a-reservoir-valve.xstm"))
+                Dir = Dir.Parent
+            Loop
+            Directory.CreateDirectory(Folder)
+            Dim Model As String = Path.Combine(Folder, "a.xstm")
+            File.Copy(Path.Combine(Dir.FullName, "examples", "a-reservoir-valve.xstm"), Model)
+            SetVersionInfo()
+            FORMMDI = New MDI_Form
+            ModelFile_Mod.OpenModelFile(Model)
+            RunTransient_Mod.RunTransientFromMenu()
+            Report = New VisualReport_Form
+            FORMVisual = Report
+            Report.LoadModel()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            TransOutFile.CloseFile(True)
+            CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
+            Report.Dispose()
+            FORMVisual = Nothing
+            FORMMDI.Dispose()
+            FORMMDI = Nothing
+            PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
+            ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
+            ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
+            ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
+            ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
+            ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+            Directory.Delete(Folder, True)
+        End Sub
+    End Class
+
+    Private ReadOnly Run As ExampleRun
+
+    Public Sub New(ByVal Run As ExampleRun)
+        Me.Run = Run
+    End Sub
+
+    ''' <summary>Pipe 1's static pressure at its valve end (its last result point) at a step, from the output file.</summary>
+    Private Shared Function ValveEndPressure(ByVal AtStep As Long) As Single
+        Dim NumPts As Integer
+        Dim Vals() As Single = Nothing
+        TransOutFile.OpenFile(False, -1, False, False)
+        Try
+            Assert.True(TransOutFile.GetPipeWHValuesForEntirePipe(transFilePipeEnum.transFilePipePressureStatic, PipeObj(1).Number, AtStep, NumPts, Vals))
+        Finally
+            TransOutFile.CloseFile(False)
+        End Try
+        Return Vals(NumPts - 1)
+    End Function
+
+    <Fact>
+    Public Sub ValveEndColourChangesWithThePressureOnTheScale()
+        Dim Last As Long = ComponentData.TransientControl.TotalTimeSteps
+        Dim Colors() As Color
+        With Graphics.VisualOutput
+            Run.Report.SetStep(0)
+            Colors = PipeObj(1).VRObject.ColorBlend.Colors
+            Dim AtStart As Color = Colors(Colors.Length - 1)
+            Assert.Equal(Graphics.SelectColorFromSpectrum(Run.Report.PipeAnimationColors, ValveEndPressure(0), .AnimateScaleMin, .AnimateScaleMax).ToArgb, AtStart.ToArgb)
+
+            Run.Report.SetStep(Last)
+            Colors = PipeObj(1).VRObject.ColorBlend.Colors
+            Dim AtEnd As Color = Colors(Colors.Length - 1)
+            Dim EndPressure As Single = ValveEndPressure(Last)
+            Assert.Equal(Graphics.SelectColorFromSpectrum(Run.Report.PipeAnimationColors, EndPressure, .AnimateScaleMin, .AnimateScaleMax).ToArgb, AtEnd.ToArgb)
+            Assert.NotEqual(AtStart.ToArgb, AtEnd.ToArgb)
+            ' The valve has closed: the pressure at it has risen, so its colour has moved up the scale (towards red).
+            Assert.True(EndPressure > ValveEndPressure(0))
+            Assert.True(AtEnd.R > AtStart.R)
+            Assert.InRange(EndPressure, .AnimateScaleMin, .AnimateScaleMax)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub SetStepKeepsTheStepOnTheSlider()
+        Dim Last As Long = ComponentData.TransientControl.TotalTimeSteps
+        Assert.True(Last > 0)
+        Dim Wanted As Long = Last + 50
+        Run.Report.SetStep(Wanted)
+        Assert.Equal(Last, Wanted)
+        Assert.Equal(Last, Run.Report.PipeAnimationCurrentStep)
+        Assert.Equal(Last, CLng(Run.Report.TB_Step.EditValue))
+        Wanted = -3
+        Run.Report.SetStep(Wanted)
+        Assert.Equal(0L, Run.Report.PipeAnimationCurrentStep)
+    End Sub
+
+    <Fact>
+    Public Sub ZoomSliderSetsTheDiagramScale()
+        Run.Report.tb_ZoomGlobalTrack.EditValue = 250
+        Assert.Equal(2.5F, Run.Report.DiagramVR.DocScale)
+        Run.Report.tb_ZoomGlobalTrack.EditValue = 40
+        Assert.Equal(0.4F, Run.Report.DiagramVR.DocScale, 5)
+    End Sub
+
+End Class
