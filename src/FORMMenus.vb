@@ -17,6 +17,8 @@ Module FORMMenus
     Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
     Friend WithEvents tb_Edit_BackUp As New ToolStripMenuItem("&Back Up Model")
     Friend WithEvents tb_Edit_Restore As New ToolStripMenuItem("&Restore Model")
+    Friend WithEvents tb_Edit_GlobalPipeEdit As New ToolStripMenuItem("&Global Pipe Edit...")
+    Friend WithEvents tb_Output_ModelData As New ToolStripMenuItem("&Model Data")
     Friend WithEvents tb_Help_About As New ToolStripMenuItem("&About")
     Friend WithEvents tb_Help_Keyboard As New ToolStripMenuItem("&Keyboard Shortcuts")
     Friend WithEvents tb_Help_Support As New ToolStripMenuItem("&Technical Support")
@@ -73,7 +75,8 @@ Module FORMMenus
         Dim Bar As New MenuStrip
         tb_Help_DBReview.DropDownItems.Add("&Other...")
         tb_File.DropDownItems.AddRange({tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_Exit})
-        tb_Edit.DropDownItems.AddRange({tb_Edit_BackUp, tb_Edit_Restore})
+        tb_Edit.DropDownItems.AddRange({tb_Edit_BackUp, tb_Edit_Restore, New ToolStripSeparator, tb_Edit_GlobalPipeEdit})
+        tb_Output.DropDownItems.Add(tb_Output_ModelData)
         tb_Analysis.DropDownItems.AddRange({tb_Analysis_AnalysisSetup, tb_Analysis_RunTransient})
         tb_Help.DropDownItems.AddRange({tb_Help_About, tb_Help_Keyboard, tb_Help_Support, tb_Help_DBReview})
         tb_View.DropDownItems.Add(tb_View_ShowObjectStatus)
@@ -184,6 +187,22 @@ Module FORMMenus
             Next
         End If
         tb_Help_DBReview.DropDownItems.Add("&Other...", Nothing, Sub() DBReview())
+    End Sub
+
+    ''' <summary>The pipes selected in the main window's list are ticked (else the first pipe); the list shows the new values.</summary>
+    Private Sub tb_Edit_GlobalPipeEdit_Click(sender As Object, e As EventArgs) Handles tb_Edit_GlobalPipeEdit.Click
+        If MaxPipeIndex = 0 Then Exit Sub
+        Using Dialog As New GlobalPipeEdit_Form
+            Dim Chosen As List(Of Integer) = FORMMDI.SelectedPipeIndexes()
+            Dialog.ChoosePipes(If(Chosen.Count > 0, Chosen, New List(Of Integer) From {1}))
+            Dialog.ShowDialog(FORMMDI)
+        End Using
+        FORMMDI.RefreshModelList()
+    End Sub
+
+    Private Sub tb_Output_ModelData_Click(sender As Object, e As EventArgs) Handles tb_Output_ModelData.Click
+        Dim Window As New ModelData_Form
+        Window.Show(FORMMDI)
     End Sub
 
     Private Sub tb_Analysis_RunTransient_Click(sender As Object, e As EventArgs) Handles tb_Analysis_RunTransient.Click

@@ -11,6 +11,8 @@ Partial Friend Class MDI_Form
     Private ReadOnly StatusText As New ToolStripStatusLabel
     ''' <summary>The open model's pipes (number, name, length) and junctions (number, name, type); a pipe's tool tip is its FillPopUp text.</summary>
     Friend ModelList As New ListView With {.View = View.Details, .Dock = DockStyle.Fill, .FullRowSelect = True, .ShowItemToolTips = True}
+    ''' <summary>The pipe list's context menu: a parameter change by ID, renumber, rename, add a fitting, combine another pipe's losses.</summary>
+    Friend PipeMenu As New ContextMenuStrip
     ''' <summary>The copy Edit > Back Up Model keeps and Edit > Restore Model puts back.</summary>
     Friend BackupMgr As New BackupObjMgr
     Friend CMDialogSave As New SaveFileDialog With {.Filter = ModelFile_Mod.ModelFileFilter, .DefaultExt = ModelFile_Mod.ModelFileExtension}
@@ -33,6 +35,13 @@ Partial Friend Class MDI_Form
         ModelList.Columns.Add("Length / Type", 200)
         ModelList.Groups.Add("Pipes", "Pipes")
         ModelList.Groups.Add("Junctions", "Junctions")
+        PipeMenu.Items.Add("Change &Parameter...", Nothing, AddressOf PipeMenu_ChangeParameter)
+        PipeMenu.Items.Add("Re&number...", Nothing, AddressOf PipeMenu_Renumber)
+        PipeMenu.Items.Add("Re&name...", Nothing, AddressOf PipeMenu_Rename)
+        PipeMenu.Items.Add("Add &Fitting...", Nothing, AddressOf PipeMenu_AddFitting)
+        PipeMenu.Items.Add("&Combine Losses From Pipe...", Nothing, AddressOf PipeMenu_CombineLosses)
+        AddHandler PipeMenu.Opening, Sub(sender, e) e.Cancel = SelectedPipeIndexes().Count = 0
+        ModelList.ContextMenuStrip = PipeMenu
         Controls.Add(ModelList)
         Controls.Add(PulsationMgrControl1)
         Controls.Add(Status)
@@ -58,7 +67,7 @@ Partial Friend Class MDI_Form
         ModelList.Items.Clear()
         For i As Integer = 1 To MaxPipeIndex
             With PipeObj(i)
-                Dim Item As New ListViewItem({"P" & .Number, .Name, CommonStrings.ToSTR(.LengthTotal) & " " & .LengthUnits}, ModelList.Groups("Pipes"))
+                Dim Item As New ListViewItem({"P" & .Number, .Name, CommonStrings.ToSTR(.LengthTotal) & " " & .LengthUnits}, ModelList.Groups("Pipes")) With {.Tag = i}
                 Dim PopUp() As String = CType(.FillPopUp(GlobalDeclarations.PopUpConstants.popupAllData), String())
                 Item.ToolTipText = String.Join(vbNewLine, PopUp, 1, .NumPopUpLines)
                 ModelList.Items.Add(Item)
@@ -70,6 +79,94 @@ Partial Friend Class MDI_Form
             End With
         Next
         ModelList.EndUpdate()
+    End Sub
+
+    ''' <summary>The model indexes of the pipes selected in the list.</summary>
+    Friend Function SelectedPipeIndexes() As List(Of Integer)
+        Return ModelList.SelectedItems.Cast(Of ListViewItem).Where(Function(I) I.Tag IsNot Nothing).Select(Function(I) CInt(I.Tag)).ToList()
+    End Function
+
+    ''' <summary>
+    ''' A small dialog with a box per label, a drop-down of Choices(i) where it has any, starting
+    ''' at Defaults(i); the texts entered, or Nothing when cancelled.
+    ''' </summary>
+    Friend Function AskValues(ByVal Title As String, ByVal Labels() As String, ByVal Choices()() As String, ByVal Defaults() As String) As String()
+        Using Dialog As New Form With {.Text = Title, .FormBorderStyle = FormBorderStyle.FixedDialog, .MinimizeBox = False, .MaximizeBox = False,
+                                       .StartPosition = FormStartPosition.CenterParent, .ClientSize = New Size(460, 50 + 30 * Labels.Length)}
+            Dim Boxes As New List(Of ComboBox)
+            For i As Integer = 0 To Labels.Length - 1
+                Dim Box As New ComboBox With {.Location = New Point(130, 10 + 30 * i), .Width = 320, .Text = Defaults(i)}
+                If Choices(i) IsNot Nothing Then Box.Items.AddRange(Choices(i))
+                Dialog.Controls.Add(New Label With {.Text = Labels(i), .Location = New Point(10, 13 + 30 * i), .AutoSize = True})
+                Dialog.Controls.Add(Box)
+                Boxes.Add(Box)
+            Next
+            Dim OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(290, 15 + 30 * Labels.Length)}
+            Dim Cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(375, 15 + 30 * Labels.Length)}
+            Dialog.Controls.AddRange({OK, Cancel})
+            Dialog.AcceptButton = OK
+            Dialog.CancelButton = Cancel
+            If Dialog.ShowDialog(Me) <> DialogResult.OK Then Return Nothing
+            Return Boxes.Select(Function(B) B.Text).ToArray()
+        End Using
+    End Function
+
+    ''' <summary>Changes one parameter of the selected pipe (ChangePipeParams); a refused change is shown with its reason.</summary>
+    Private Sub PipeMenu_ChangeParameter(sender As Object, e As EventArgs)
+        Dim Pipe As Pipe_Cls = PipeObj(SelectedPipeIndexes()(0))
+        Dim Names() As String = [Enum].GetNames(GetType(ComponentData.ChangeParamsEnum)).Where(Function(N) N.StartsWith("prmPipe")).ToArray()
+        Dim Values() As String = AskValues("Change Parameter of P" & Pipe.Number, {"Parameter", "Change", "Value", "Units"},
+                                           {Names, [Enum].GetNames(GetType(ComponentData.ChangeCodeEnum)), Nothing, Nothing}, {Names(0), "chngSet", "", ""})
+        If Values Is Nothing Then Exit Sub
+        Dim Result As ChangeObjErrorEnum = Pipe.ChangePipeParams([Enum].Parse(GetType(ComponentData.ChangeParamsEnum), Values(0)), [Enum].Parse(GetType(ComponentData.ChangeCodeEnum), Values(1)),
+                                                                 CSng(Val(Values(2))), CInt(Val(Values(2))), Values(2), Nothing, If(Values(3) = "", Nothing, Values(3)))
+        If Result <> ChangeObjErrorEnum.chngerrNone Then
+            ShowMessage(Values(0) & " of P" & Pipe.Number & " was not changed: " & Result.ToString, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, Me)
+        End If
+        RefreshModelList()
+    End Sub
+
+    ''' <summary>The Number setter shows why a number is refused and keeps the old one.</summary>
+    Private Sub PipeMenu_Renumber(sender As Object, e As EventArgs)
+        Dim Pipe As Pipe_Cls = PipeObj(SelectedPipeIndexes()(0))
+        Dim Values() As String = AskValues("Renumber P" & Pipe.Number, {"New number"}, {Nothing}, {CStr(Pipe.Number)})
+        If Values Is Nothing Then Exit Sub
+        Pipe.Number = CInt(Val(Values(0)))
+        RefreshModelList()
+    End Sub
+
+    Private Sub PipeMenu_Rename(sender As Object, e As EventArgs)
+        Dim Pipe As Pipe_Cls = PipeObj(SelectedPipeIndexes()(0))
+        Dim Values() As String = AskValues("Rename P" & Pipe.Number, {"New name"}, {Nothing}, {Pipe.Name})
+        If Values Is Nothing Then Exit Sub
+        Pipe.Name = Values(0)
+        RefreshModelList()
+    End Sub
+
+    ''' <summary>Adds a fitting of the loss library (by its ID, the first word of the choice) to the selected pipe.</summary>
+    Private Sub PipeMenu_AddFitting(sender As Object, e As EventArgs)
+        Dim Pipe As Pipe_Cls = PipeObj(SelectedPipeIndexes()(0))
+        Dim Fittings As New List(Of String)
+        For i As Integer = 1 To ComponentData.AddLossMgr.NumAddLossItems
+            Fittings.Add(ComponentData.AddLossMgr.AddLossItem(i).RefID & " " & ComponentData.AddLossMgr.AddLossItem(i).AddLossType)
+        Next
+        Dim Values() As String = AskValues("Add Fitting to P" & Pipe.Number, {"Fitting", "Quantity"}, {Fittings.ToArray(), Nothing}, {Fittings(0), "1"})
+        If Values Is Nothing Then Exit Sub
+        Pipe.AddNewLossToPipe(CInt(Val(Values(0))), CInt(Val(Values(1))))
+        RefreshModelList()
+    End Sub
+
+    ''' <summary>Adds the fittings of another pipe (picked by its number) to the selected pipe.</summary>
+    Private Sub PipeMenu_CombineLosses(sender As Object, e As EventArgs)
+        Dim Pipe As Pipe_Cls = PipeObj(SelectedPipeIndexes()(0))
+        Dim Others As New List(Of String)
+        For i As Integer = 1 To MaxPipeIndex
+            If i <> Pipe.PipeIndex Then Others.Add(PipeObj(i).Number & " " & PipeObj(i).Name)
+        Next
+        Dim Values() As String = AskValues("Combine Losses Into P" & Pipe.Number, {"From pipe"}, {Others.ToArray()}, {""})
+        If Values Is Nothing Then Exit Sub
+        Pipe.CombineLossesFromPipe(PipeIndexFromTag(CInt(Val(Values(0)))))
+        RefreshModelList()
     End Sub
 
     ''' <summary>

@@ -20,7 +20,7 @@ Partial Friend Class Pipe_Cls
     ''' new item needs a number that is still unused. Changing an existing number changes the value
     ''' seen by every use of that member.
     ''' </summary>
-    Private Enum pipelistItems As Integer
+    Friend Enum pipelistItems As Integer
         pipelistName = 1
         pipelistShow = 2
         pipelistSpecial = 3

@@ -354,7 +354,7 @@ Namespace C1.Win.C1FlexGrid.Classic
         End Function
 
         Private Shared Function Flags(a As Object) As TextFormatFlags
-            Dim f As TextFormatFlags = TextFormatFlags.WordBreak
+            Dim f As TextFormatFlags = TextFormatFlags.WordBreak Or TextFormatFlags.NoPrefix
             If a Is Nothing Then Return f Or TextFormatFlags.Left Or TextFormatFlags.VerticalCenter
             Select Case CType(a, TextAlignEnum)
                 Case TextAlignEnum.LeftCenter : f = f Or TextFormatFlags.Left Or TextFormatFlags.VerticalCenter
