@@ -15,6 +15,7 @@ Friend Class ModelData_Form
     Friend Sub New()
         Text = "Model Data"
         ClientSize = New Size(1100, 700)
+        StartPosition = FormStartPosition.CenterScreen
         Dim Columns As New Panel With {.Dock = DockStyle.Right, .Width = 230}
         Dim Buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 34}
         Dim ApplyButton As New Button With {.Text = "Apply"}, DefaultsButton As New Button With {.Text = "Defaults"}

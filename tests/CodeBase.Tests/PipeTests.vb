@@ -196,6 +196,14 @@ Public Class PipeTests
     End Sub
 
     <Fact>
+    Public Sub RenumberToANumberInUseIsRefused()
+        Dim P = AddPipe(1), Q = AddPipe(2)
+        TransientRunTests.WatchMessageBoxes(Sub() Q.Number = 1)
+        Assert.Equal(2, Q.Number)
+        Assert.Equal({"Pipe P2 cannot be changed to P1."}, TransientRunTests.Shown)
+    End Sub
+
+    <Fact>
     Public Sub ModelDataRowFillsTheColumnsItsHeaderNames()
         Dim P = AddPipe(1)
         P.Name = "Probe"
@@ -216,7 +224,8 @@ Public Class PipeTests
 
     <Fact>
     Public Sub ModelDataValuesReadAsTheirGridCells()
-        Dim P = AddPipe(1)
+        Dim P = AddPipe(1, 30)
+        P.LengthUnits = "meters"
         P.UseTemperatureOverride = True : P.TemperatureOverride = 100 : P.TemperatureOverrideUnits = "deg. F"
         GlobalDeclarations.GeneralPipeDataObj.SetMDDefaults()
         GlobalDeclarations.GeneralPipeDataObj.SetMDParam(151, True)
@@ -227,7 +236,7 @@ Public Class PipeTests
         Dim Cell = Function(Header As String, Offset As Integer) CStr(Grid.Cell(CellPropertySettings.flexcpText, 1,
             Enumerable.Range(0, Grid.Cols).First(Function(C) CStr(Grid.Cell(CellPropertySettings.flexcpText, 0, C)) = Header) + Offset))
 
-        Assert.Equal("100 feet", Cell("Length", 0) & " " & Cell("Length", 1))
+        Assert.Equal("30 meters", Cell("Length", 0) & " " & Cell("Length", 1))
         Assert.Equal(Cell("Length", 0) & " " & Cell("Length", 1), P.GetMDParameterValue(ModelDataIDs.mdPIPE_Length))
         Assert.Equal("100 deg. F", Cell("Temperature" & vbNewLine & "Override", 0))
         Assert.Equal("100 deg. F", P.GetMDParameterValue(ModelDataIDs.mdPIPE_Temperature))
@@ -257,6 +266,22 @@ Public Class PipeTests
         Assert.False(Target.CopyDataFromGrid(Source, Grid))
         Assert.Equal(250.0!, Target.LengthTotal)
         Assert.Equal(0.19635, Target.Area(GlobalDeclarations.diaChangeEnum.diaInput), 5)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalEditSetsTheRoughnessOfTwoPipesAndRefusesABadValue()
+        Dim P1 = AddPipe(1), P2 = AddPipe(2), P3 = AddPipe(3)
+        Using Dialog As New GlobalPipeEdit_Form
+            Dialog.ChoosePipes({1, 2})
+            Dim Row = Enumerable.Range(0, Dialog.EditGrid.Rows).First(Function(R) CStr(Dialog.EditGrid.Cell(CellPropertySettings.flexcpText, R, 2)) = "Roughness")
+            Assert.False(Dialog.SetRowValue(Row, "-0.002", "inches"))
+            Assert.True(Dialog.SetRowValue(Row, "0.0025", "inches"))
+            Assert.Equal("Roughness: -0.002 inches refused (chngerrParamValueInvalid)", Dialog.Refusals.Items.Cast(Of String).Single())
+            Assert.Equal(0, Dialog.ApplyToPipes())
+        End Using
+        Assert.Equal({0.0025!, 0.0025!}, {P1.Roughness, P2.Roughness})
+        Assert.Equal("inches", P2.RoughnessUnits)
+        Assert.NotEqual(0.0025!, P3.Roughness)
     End Sub
 
     <Fact>

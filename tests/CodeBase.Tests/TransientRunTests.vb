@@ -283,7 +283,7 @@ Public Class TransientRunTests
 #Region "Running and reading"
 
     ''' <summary>The text of the message boxes shown during a run; each is closed at once, so a failing run cannot hang the tests.</summary>
-    Private Shared ReadOnly Shown As New List(Of String)
+    Friend Shared ReadOnly Shown As New List(Of String)
 
     Private Shared Sub CloseMessageBoxes(sender As Object, e As EventArgs)
         For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -294,7 +294,7 @@ Public Class TransientRunTests
         Next
     End Sub
 
-    Private Shared Sub WatchMessageBoxes(ByVal Run As Action)
+    Friend Shared Sub WatchMessageBoxes(ByVal Run As Action)
         Shown.Clear()
         Using Closer As New Timer With {.Interval = 100}
             AddHandler Closer.Tick, AddressOf CloseMessageBoxes
