@@ -292,6 +292,9 @@ Module ComponentData
         Friend PFAPumpStrokeUnits As String
         Friend PFAPumpRodLength As Single
         Friend PFAPumpRodLengthUnits As String
+        ''' <summary>Piston rod diameter; the crank end's area is the bore's less the rod's.</summary>
+        Friend PFAPumpRodDiameter As Single
+        Friend PFAPumpRodDiameterUnits As String
         ''' <summary>Clearance volume, percent of the swept volume.</summary>
         Friend PFAPumpClearance As Single
         Friend PFAPumpClearanceUnits As String

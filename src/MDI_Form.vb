@@ -216,15 +216,42 @@ Partial Friend Class MDI_Form
 
 End Class
 
-''' <summary>The pulsation frequency analysis panel of the main window: the frequency resolution of the spectra.</summary>
+''' <summary>
+''' The pulsation frequency analysis panel of the main window: the frequency resolution of the
+''' spectra, the pipe stations to pick (as "P1,0") and the picked station's frequency response
+''' (PFA_Mod.GetPFAFrequencyData): pressure per unit pulse flow for a natural-frequency
+''' evaluation, the pressure spectrum otherwise.
+''' </summary>
 Friend Class PulsationManagerControl
     Inherits UserControl
 
     Friend LBL_FreqRes As New Label With {.AutoSize = True, .Dock = DockStyle.Top}
+    Friend WithEvents LST_Stations As New ListBox With {.Dock = DockStyle.Top, .Height = 120}
+    Friend GRD_Response As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .RowHeadersVisible = False}
 
     Friend Sub New()
-        Width = 240
-        Controls.Add(LBL_FreqRes)
+        Width = 300
+        Controls.AddRange({GRD_Response, LST_Stations, LBL_FreqRes})
+    End Sub
+
+    ''' <summary>Lists every station of every pipe when the panel is shown.</summary>
+    Private Sub PulsationManagerControl_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Not Visible Then Return
+        LST_Stations.Items.Clear()
+        GRD_Response.DataSource = Nothing
+        For i As Integer = 1 To MaxPipeIndex
+            For Station As Integer = 0 To PipeObj(i).NSections
+                LST_Stations.Items.Add("P" & PipeObj(i).Number & "," & Station)
+            Next
+        Next
+    End Sub
+
+    Private Sub LST_Stations_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LST_Stations.SelectedIndexChanged
+        If LST_Stations.SelectedItem Is Nothing Then Return
+        Dim FlowUnits As String = If(ComponentData.PFAParameters.PulsationFrequencyAnalysisMode = pulsationFreqAnalysisModeEnum.NaturalFrequencyEvaluation,
+                                     ComponentData.PFAParameters.PFAPulseMagnitudeUnits, "None")
+        GRD_Response.DataSource = PFA_Mod.GetPFAFrequencyData(New List(Of String) From {CStr(LST_Stations.SelectedItem)},
+                                                              ComponentData.GetPreferredPressureUnits(1, False), FlowUnits)
     End Sub
 
 End Class

@@ -764,8 +764,8 @@ Friend Module PFA_Mod
     End Sub
 
     ''' <summary>
-    ''' Same as FFTPSIForGraphing, but copying starts at input element 0, so NumPts values are
-    ''' enough.
+    ''' Same as FFTPSIForGraphing: the input is an output-file range (element 0 unused), so
+    ''' copying starts at element 1 and the flow spectrum stays in step with the pressure spectrum.
     ''' </summary>
     Friend Sub FFTForcingFunctionForGraphing(ByVal DataToFFTIn() As Single, ByRef FrequencyList As List(Of Double), ByRef MagnitudeList As List(Of Double), ByRef ComplexDataArrayReturned() As ComplexDouble)
 
@@ -790,7 +790,7 @@ Friend Module PFA_Mod
         YValueAndImaginaryInputCBias = Array.ConvertAll(DataToFFTIn, Function(x) Double.Parse(x))
         DataToFFTIn = Nothing 'save memory
 
-        Array.Copy(YValueAndImaginaryInputCBias, 0, YValueAndImaginaryInputC, 0, NumPts)
+        Array.Copy(YValueAndImaginaryInputCBias, 1, YValueAndImaginaryInputC, 0, NumPts)
         YValueAndImaginaryInputCBias = Nothing
 
         ComplexDataArray = ComplexDouble.ComposeArray(YValueAndImaginaryInputC, ImaginaryInputCBias)
@@ -916,8 +916,8 @@ Friend Module PFA_Mod
     ''' <summary>
     ''' For each selection, reads the static pressure history and takes its spectrum. It then stores
     ''' either the pressure magnitudes (FlowUnits "None") or |pressure ÷ flow| per bin, the flow
-    ''' being mass flow at the section connected to the pulse junction. Entries must be plain
-    ''' "pipe,section" integers here; the "P" prefix is removed only when the view filter is built.
+    ''' being mass flow at the section connected to the pulse junction. Entries are "pipe,section"
+    ''' with or without the "P" prefix, as in the view filter.
     ''' </summary>
     Private Sub ProcessPipeStationPressureData(ByVal PipesAndSections As List(Of String), ByVal PressureUnits As String, ByVal FlowUnits As String) 'converted back from BuildDataTableForFrequencyResponse
 
@@ -936,7 +936,7 @@ Friend Module PFA_Mod
 
         For Each thing As String In PipesAndSections
             Dim pipeAndSection() As String = thing.Split(","c)
-            pipeNumList.Add(CInt(pipeAndSection(0)))
+            pipeNumList.Add(CInt(pipeAndSection(0).Trim.ToUpper.Replace("P", "")))
             pipeIndexList.Add(CInt(pipeAndSection(1)))
         Next
 
@@ -1345,7 +1345,7 @@ SkipPumpPressureComputations:
         Radius270degCrank_in = 0.5 * PumpLength_in
         ' 0.785398175 is π/4, so this is π·d²/4. A 4 in bore gives about 12.57 in².
         boreCrossSecArea_in2 = 0.785398175 * (ComponentData.PFAParameters.PFAPumpBore * Units_Mod.Convert_To_Feet(ComponentData.PFAParameters.PFAPumpBoreUnits) * 12) ^ 2
-        rodOuterDiameter_in = ComponentData.PFAParameters.PFAPumpBore * Units_Mod.Convert_To_Feet(ComponentData.PFAParameters.PFAPumpBoreUnits) * 12
+        rodOuterDiameter_in = ComponentData.PFAParameters.PFAPumpRodDiameter * Units_Mod.Convert_To_Feet(ComponentData.PFAParameters.PFAPumpRodDiameterUnits) * 12
         crossSecAreaOfRing_in2 = boreCrossSecArea_in2 - 0.785398175 * rodOuterDiameter_in ^ 2
         ' This is 2π·rpm/60 written as π·rpm/30; 300 rpm gives 31.42 rad/s.
         AngularVelocity = Math.PI * ComponentData.PFAParameters.PFAScenarioRPM / 30
@@ -2489,6 +2489,8 @@ SkipPumpPressureComputations:
                 If .PFAPumpStroke <= 0 Then ValidData = False
                 If UnitsExist(.PFAPumpRodLengthUnits) = False Then ValidData = False
                 If .PFAPumpRodLength <= 0 Then ValidData = False
+                If UnitsExist(.PFAPumpRodDiameterUnits) = False Then ValidData = False
+                If .PFAPumpRodDiameter <= 0 Then ValidData = False
                 If UnitsExist(.PFAPumpClearanceUnits) = False Then ValidData = False
                 If .PFAPumpClearance <= 0 Then ValidData = False
                 If UnitsExist(.PFAPumpSuctionPressUnits) = False Then ValidData = False
@@ -2557,11 +2559,10 @@ SkipPumpPressureComputations:
                                         )
                                 Else
                                     Dim firstTimeFlow As Single = .JPump.TransientData(0).YValue(1, 1)
-                                    ' YValue is 1-based, so NumDataPoints − 1 is the
-                                    ' second-to-last point. The comparisons use exact equality of
-                                    ' Single values.
+                                    ' YValue is 1-based, so NumDataPoints is the last point. The
+                                    ' comparisons use exact equality of Single values.
                                     Dim lastTimeFlow As Single =
-                                        .JPump.TransientData(0).YValue(.JPump.TransientData(0).NumDataPoints - 1, 1)
+                                        .JPump.TransientData(0).YValue(.JPump.TransientData(0).NumDataPoints, 1)
                                     If firstTimeFlow <> lastTimeFlow Or firstTimeFlow <> mvarInitialSteadyStateFlow Then
                                         tempList.Add("The transient data on the pump (" & pulseJunctionNumAndName &
                                                      ") where the pulse was applied is no longer valid.")
@@ -2591,7 +2592,7 @@ SkipPumpPressureComputations:
                                         Else
                                             Dim firstTimeFlow As Single = .TransientData(0).YValue(1, 1)
                                             Dim lastTimeFlow As Single =
-                                                .TransientData(0).YValue(.TransientData(0).NumDataPoints - 1, 1)
+                                                .TransientData(0).YValue(.TransientData(0).NumDataPoints, 1)
                                             If firstTimeFlow <> lastTimeFlow Or
                                                     firstTimeFlow <> mvarInitialSteadyStateFlow Then
                                                 tempList.Add("The transient data on the assigned flow (" &

@@ -16,6 +16,15 @@ Module RunTransient_Mod
         My.Forms.FORMSolutionProgress = Nothing
         FORMSolutionProgress.Show(FORMMDI)
         Application.DoEvents()
+        ' With the pulsation module's access, a pulsation analysis's input is checked first
+        ' (CheckPFADataIsConsistent lists what is wrong); its panel shows again after the run.
+        PFA_Mod.HideFreqSelectPanel()
+        Dim PFARun As Boolean = FORMMDI.pfaAccess = pfaAccessEnum.pfaAccessUse AndAlso
+            ComponentData.PFAParameters.PulsationFrequencyAnalysisMode <> pulsationFreqAnalysisModeEnum.None
+        If PFARun AndAlso Not PFA_Mod.CheckPFADataIsConsistent() Then
+            FORMSolutionProgress.Text = "Pulsation Data Errors"
+            Exit Sub
+        End If
         Try
             ' A cancel of an earlier run must not stop this one.
             SolveMod.SolverError = SolverErrorEnum.NO_ERRORS
@@ -38,6 +47,13 @@ Module RunTransient_Mod
             For Each Message As KeyValuePair(Of Single, String) In Solver3.TransientMessagesByTime
                 Solver3.AddMessageToIterateForm(Message.Value)
             Next
+
+            ' The API 618 check for a reciprocating compressor, API 674 otherwise; each posts its
+            ' messages from the pressure history kept in a steady pulsation run.
+            If PFARun AndAlso Complete Then
+                If ComponentData.PFAParameters.IsReciprocatingCompressorAnalysis Then PFA_Mod.CheckAPI618() Else PFA_Mod.CheckAPI674()
+                PFA_Mod.ShowFreqSelectPanel()
+            End If
 
             If Complete Then
                 FORMSolutionProgress.Text = "Transient Complete"
