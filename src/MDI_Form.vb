@@ -220,7 +220,9 @@ End Class
 ''' The pulsation frequency analysis panel of the main window: the frequency resolution of the
 ''' spectra, the pipe stations to pick (as "P1,0") and the picked station's frequency response
 ''' (PFA_Mod.GetPFAFrequencyData): pressure per unit pulse flow for a natural-frequency
-''' evaluation, the pressure spectrum otherwise.
+''' evaluation, the pressure spectrum otherwise. A natural-frequency evaluation also lists the
+''' forcing function, the spectrum of the pulse put into the run (low-pass filtered when the PFA
+''' data asks for filtering).
 ''' </summary>
 Friend Class PulsationManagerControl
     Inherits UserControl
@@ -228,6 +230,8 @@ Friend Class PulsationManagerControl
     Friend LBL_FreqRes As New Label With {.AutoSize = True, .Dock = DockStyle.Top}
     Friend WithEvents LST_Stations As New ListBox With {.Dock = DockStyle.Top, .Height = 120}
     Friend GRD_Response As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .RowHeadersVisible = False}
+
+    Friend Const ForcingFunctionItem As String = "Forcing function"
 
     Friend Sub New()
         Width = 300
@@ -239,6 +243,7 @@ Friend Class PulsationManagerControl
         If Not Visible Then Return
         LST_Stations.Items.Clear()
         GRD_Response.DataSource = Nothing
+        If ComponentData.PFAParameters.PulsationFrequencyAnalysisMode = pulsationFreqAnalysisModeEnum.NaturalFrequencyEvaluation Then LST_Stations.Items.Add(ForcingFunctionItem)
         For i As Integer = 1 To MaxPipeIndex
             For Station As Integer = 0 To PipeObj(i).NSections
                 LST_Stations.Items.Add("P" & PipeObj(i).Number & "," & Station)
@@ -248,11 +253,29 @@ Friend Class PulsationManagerControl
 
     Private Sub LST_Stations_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LST_Stations.SelectedIndexChanged
         If LST_Stations.SelectedItem Is Nothing Then Return
+        If CStr(LST_Stations.SelectedItem) = ForcingFunctionItem Then
+            GRD_Response.DataSource = ForcingFunctionSpectrum()
+            Return
+        End If
         Dim FlowUnits As String = If(ComponentData.PFAParameters.PulsationFrequencyAnalysisMode = pulsationFreqAnalysisModeEnum.NaturalFrequencyEvaluation,
                                      ComponentData.PFAParameters.PFAPulseMagnitudeUnits, "None")
         GRD_Response.DataSource = PFA_Mod.GetPFAFrequencyData(New List(Of String) From {CStr(LST_Stations.SelectedItem)},
                                                               ComponentData.GetPreferredPressureUnits(1, False), FlowUnits)
     End Sub
+
+    ''' <summary>Frequency (Argument) and magnitude (Value) of the pulse's spectrum, in the pulse's flow units.</summary>
+    Private Function ForcingFunctionSpectrum() As DataTable
+        Dim Units As String = ComponentData.PFAParameters.PFAPulseMagnitudeUnits
+        Dim Pulse As RawDataSet = PFA_Mod.GeneratePulse(Units)
+        Dim Spectrum As RawDataSet = If(ComponentData.PFAParameters.PFAUseFiltering, PFA_Mod.FFTLPF(PFA_Mod.LPF(Pulse, Units)), PFA_Mod.FFTPulse(Pulse))
+        Dim Table As New DataTable
+        Table.Columns.Add("Argument", GetType(Double))
+        Table.Columns.Add("Value", GetType(Double))
+        For Row As Integer = 1 To Spectrum.NumDataPoints
+            Table.Rows.Add(Spectrum.XValue(Row), Spectrum.YValue(Row, 1))
+        Next
+        Return Table
+    End Function
 
 End Class
 

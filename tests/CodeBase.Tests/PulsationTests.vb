@@ -176,6 +176,10 @@ Public Class PulsationTests
         ' The assigned flow is a closed end, the reservoir an open one: f = a / 4L, a = sqrt(gamma R T).
         Dim A As Double = Math.Sqrt(1.4 * 32.174 * 1545.35 / 28.964 * 530)
         Assert.InRange(PeakHz, A / 400 - 0.5, A / 400 + 0.5)
+        FORMMDI.PulsationMgrControl1.LST_Stations.SelectedItem = PulsationManagerControl.ForcingFunctionItem
+        Dim FF As DataTable = CType(FORMMDI.PulsationMgrControl1.GRD_Response.DataSource, DataTable)
+        ' The pulse is two samples 1 lbm/s above the steady flow: at low frequency its spectrum reads 2 x 2 x 1 / N.
+        Assert.Equal(4.0 / FF.Rows.Count, CDbl(FF.Rows(1)("Value")), 5)
     End Sub
 
     <Fact>
