@@ -264,10 +264,9 @@ Friend Class ForceSetManager_Cls
         ForceSetLengthUnits = Source.ForceSetLengthUnits
         mvarSets.RemoveRange(1, mvarSets.Count - 1)
         For i As Integer = 1 To Source.NumberofForceSets
-            With Source(i)
-                mvarSets.Add(New ForceSet With {.ForceSetID = .ForceSetID, .Name = .Name, .Apply = .Apply, .FromPipeTag = .FromPipeTag,
-                                                .FromPipeLength = .FromPipeLength, .ToPipeTag = .ToPipeTag, .ToPipeLength = .ToPipeLength})
-            End With
+            Dim S As ForceSet = Source(i)
+            mvarSets.Add(New ForceSet With {.ForceSetID = S.ForceSetID, .Name = S.Name, .Apply = S.Apply, .FromPipeTag = S.FromPipeTag,
+                                            .FromPipeLength = S.FromPipeLength, .ToPipeTag = S.ToPipeTag, .ToPipeLength = S.ToPipeLength})
         Next
     End Sub
 

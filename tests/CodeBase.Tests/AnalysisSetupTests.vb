@@ -69,6 +69,8 @@ Public Class AnalysisSetupTests
 
     <Fact>
     Public Sub DurationAndModeEditsGoToTheModelOnOKAndIntoItsFile()
+        Dim ForceSetsBefore As String = String.Join(";", Enumerable.Range(1, ForceSetManager.NumberofForceSets).Select(
+            Function(i) ForceSetManager(i).Name & "," & ForceSetManager(i).FromPipeTag & "," & ForceSetManager(i).ToPipeTag))
         Dim Result As DialogResult = RunDialog(
             Sub(Dialog)
                 Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = "5"
@@ -83,6 +85,9 @@ Public Class AnalysisSetupTests
         Assert.Equal(SolverGasTranSettings.SimulationModeEnum.ArrowSteady, ComponentData.GasTranSettings.SimulationMode)
         Assert.Equal(GlobalDeclarations.analysisTypeEnum.analysisTypeSteady, FORMMDI.AnalysisType)
         Assert.False(ComponentData.GasTranSettings.HaltOnExcessiveSteadyToSettledChanges)
+        ' The other sections are written back as they were: the force sets stay the same.
+        Assert.Equal(ForceSetsBefore, String.Join(";", Enumerable.Range(1, ForceSetManager.NumberofForceSets).Select(
+            Function(i) ForceSetManager(i).Name & "," & ForceSetManager(i).FromPipeTag & "," & ForceSetManager(i).ToPipeTag)))
 
         Dim FilePath As String = Path.Combine(Folder, "edited.xstm")
         ModelFile_Mod.SaveModelFile(FilePath)
