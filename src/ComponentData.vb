@@ -319,58 +319,6 @@ Module ComponentData
         Friend PFAFilterType As Integer
         ''' <summary>The model's last pulsation summary succeeded.</summary>
         Friend PulsationSummarySuccessful_xStream As Boolean
-
-        Friend Sub CopyMeFrom(ByVal Source As PFAParamsStruct)
-            PulsationFrequencyAnalysisMode = Source.PulsationFrequencyAnalysisMode
-            UsePulsationSteadying = Source.UsePulsationSteadying
-            IsReciprocatingCompressorAnalysis = Source.IsReciprocatingCompressorAnalysis
-            EvaluatingAPI618 = Source.EvaluatingAPI618
-            PFACutoffFrequency = Source.PFACutoffFrequency
-            PFACutoffFequencyType = Source.PFACutoffFequencyType
-            MinNumFequencySamples = Source.MinNumFequencySamples
-            PFAUseFiltering = Source.PFAUseFiltering
-            PFAFilterOrder = Source.PFAFilterOrder
-            PFAFilterRipple = Source.PFAFilterRipple
-            PFAGraphFrequencyResolution = Source.PFAGraphFrequencyResolution
-            PFAPulseSource = Source.PFAPulseSource
-            PFAPulseLocationTag = Source.PFAPulseLocationTag
-            PFAPulseMagnitudeType = Source.PFAPulseMagnitudeType
-            PFAPulseMagnitudeValue = Source.PFAPulseMagnitudeValue
-            PFAUserPulseMagnitudeValue = Source.PFAUserPulseMagnitudeValue
-            PFAPulseMagnitudeUnits = Source.PFAPulseMagnitudeUnits
-            PFAPulseStartTime = Source.PFAPulseStartTime
-            PFAPulseStartTimeUnits = Source.PFAPulseStartTimeUnits
-            PFAPumpSpeed = Source.PFAPumpSpeed
-            PFAPumpSpeedBuffer = Source.PFAPumpSpeedBuffer
-            PFAPumpNumHeads = Source.PFAPumpNumHeads
-            PFAScenarioRPM = Source.PFAScenarioRPM
-            PFAPumpBore = Source.PFAPumpBore
-            PFAPumpBoreUnits = Source.PFAPumpBoreUnits
-            PFAPumpStroke = Source.PFAPumpStroke
-            PFAPumpStrokeUnits = Source.PFAPumpStrokeUnits
-            PFAPumpRodLength = Source.PFAPumpRodLength
-            PFAPumpRodLengthUnits = Source.PFAPumpRodLengthUnits
-            PFAPumpClearance = Source.PFAPumpClearance
-            PFAPumpClearanceUnits = Source.PFAPumpClearanceUnits
-            PFAPumpMinRPM = Source.PFAPumpMinRPM
-            PFAPumpMinRPMUnits = Source.PFAPumpMinRPMUnits
-            PFAPumpSuctionPress = Source.PFAPumpSuctionPress
-            PFAPumpSuctionPressUnits = Source.PFAPumpSuctionPressUnits
-            PFAPumpDischargePress = Source.PFAPumpDischargePress
-            PFAPumpDischargePressUnits = Source.PFAPumpDischargePressUnits
-            PFAStepsToEliminateWHTransients = Source.PFAStepsToEliminateWHTransients
-            RevolutionsOrStepsPerSettlingBlock = Source.RevolutionsOrStepsPerSettlingBlock
-            MaximumSettlingBlocks = Source.MaximumSettlingBlocks
-            SuccessiveSettlingBlocksRequired = Source.SuccessiveSettlingBlocksRequired
-            AllowedMismatchAvgPressure_Absolute = Source.AllowedMismatchAvgPressure_Absolute
-            AllowedMismatchAvgPressure_Absolute_Units = Source.AllowedMismatchAvgPressure_Absolute_Units
-            AllowedMismatchAvgPressure_Relative = Source.AllowedMismatchAvgPressure_Relative
-            AllowedMismatchAvgPressure_ToleranceType = Source.AllowedMismatchAvgPressure_ToleranceType
-            PFAPulseLocationJctIndex = Source.PFAPulseLocationJctIndex
-            ReciprocatingCompressorTag = Source.ReciprocatingCompressorTag
-            PFAFilterType = Source.PFAFilterType
-            PulsationSummarySuccessful_xStream = Source.PulsationSummarySuccessful_xStream
-        End Sub
     End Structure
 
     Friend Structure SectioningProperties
@@ -419,38 +367,6 @@ Module ComponentData
         Friend VoidFractionReferencePressure As Single
         Friend VoidFractionReferencePressureUnits As String
         Friend TransientFrictionModel As GlobalDeclarations.transientFrictionModelEnum
-
-        Friend Sub CopyMeFrom(ByVal Source As TransientControlStyle)
-            StartTimeSeconds = Source.StartTimeSeconds
-            StopTimeSeconds = Source.StopTimeSeconds
-            StopTime = Source.StopTime
-            TimeUnits = Source.TimeUnits
-            TimeStep = Source.TimeStep
-            TimeStepSeconds = Source.TimeStepSeconds
-            TimeStepUnits = Source.TimeStepUnits
-            Frequency = Source.Frequency
-            TotalTimeSteps = Source.TotalTimeSteps
-            CavitationModel = Source.CavitationModel
-            DifferenceMethod = Source.DifferenceMethod
-            UseDirectOverallReactionMethod = Source.UseDirectOverallReactionMethod
-            CheckpointCreateAtTimeOpt = Source.CheckpointCreateAtTimeOpt
-            CheckpointCreateAtStepOpt = Source.CheckpointCreateAtStepOpt
-            CheckpointCreateAtPeriodicStepOpt = Source.CheckpointCreateAtPeriodicStepOpt
-            CheckpointCreateForFinalStepsOpt = Source.CheckpointCreateForFinalStepsOpt
-            CheckpointSpecifiedTime = Source.CheckpointSpecifiedTime
-            CheckpointSpecifiedTimeUnits = Source.CheckpointSpecifiedTimeUnits
-            CheckpointSpecifiedStep = Source.CheckpointSpecifiedStep
-            CheckpointSpecifiedStepInterval = Source.CheckpointSpecifiedStepInterval
-            CheckpointSpecifiedFinalStepCount = Source.CheckpointSpecifiedFinalStepCount
-            CheckpointOnErrorFileLimit = Source.CheckpointOnErrorFileLimit
-            CheckpointWriteAtEndOfRun = Source.CheckpointWriteAtEndOfRun
-            StartTime = Source.StartTime
-            PSI = Source.PSI
-            VoidFraction = Source.VoidFraction
-            VoidFractionReferencePressure = Source.VoidFractionReferencePressure
-            VoidFractionReferencePressureUnits = Source.VoidFractionReferencePressureUnits
-            TransientFrictionModel = Source.TransientFrictionModel
-        End Sub
     End Structure
 
     ''' <summary>The user's program preferences.</summary>
@@ -1288,6 +1204,17 @@ Module ComponentData
             Defaults.MaxMinPressureLimitUnits = Control.MaxMinPressureLimitUnits : Defaults.MaxMinTemperatureLimitUnits = Control.MaxMinTemperatureLimitUnits
         End If
         Control.CopyMeFrom(Defaults)
+    End Sub
+
+    ''' <summary>Makes Target a copy of Source (every field; a structure cannot be given a new value from its own methods).</summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Friend Sub CopyMeFrom(ByRef Target As PFAParamsStruct, ByVal Source As PFAParamsStruct)
+        Target = Source
+    End Sub
+
+    <System.Runtime.CompilerServices.Extension()>
+    Friend Sub CopyMeFrom(ByRef Target As TransientControlStyle, ByVal Source As TransientControlStyle)
+        Target = Source
     End Sub
 
 End Module
