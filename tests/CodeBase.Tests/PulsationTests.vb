@@ -114,9 +114,25 @@ Public Class PulsationTests
         ClearModel()
     End Sub
 
+    ''' <summary>Analysis > Run Transient; returns the lines of the PFA error lists it showed, each closed at once.</summary>
+    Private Shared Function RunListingErrors() As List(Of String)
+        Dim Listed As New List(Of String)
+        Using Closer As New Timer With {.Interval = 100}
+            AddHandler Closer.Tick, Sub()
+                                        For Each Info As General_Info_Form In Application.OpenForms.OfType(Of General_Info_Form).ToList()
+                                            Listed.AddRange(Info.LST_Data.Items.Cast(Of Object).Select(Function(Item) CStr(Item)))
+                                            Info.Close()
+                                        Next
+                                    End Sub
+            Closer.Start()
+            RunTransient_Mod.RunTransientFromMenu()
+        End Using
+        Return Listed
+    End Function
+
     ''' <summary>Analysis > Run Transient, which must complete.</summary>
     Private Shared Sub RunFromMenu()
-        RunTransient_Mod.RunTransientFromMenu()
+        Assert.Empty(RunListingErrors())
         Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
     End Sub
 
@@ -180,6 +196,16 @@ Public Class PulsationTests
         Dim FF As DataTable = CType(FORMMDI.PulsationMgrControl1.GRD_Response.DataSource, DataTable)
         ' The pulse is two samples 1 lbm/s above the steady flow: at low frequency its spectrum reads 2 x 2 x 1 / N.
         Assert.Equal(4.0 / FF.Rows.Count, CDbl(FF.Rows(1)("Value")), 5)
+    End Sub
+
+    <Fact>
+    Public Sub APulseJunctionWithoutItsPulseStopsTheRunWithTheErrorsListed()
+        OpenPulseModel(pfaAccessEnum.pfaAccessUse)
+        JctObj(1).JFlowKnown.ClearAllTransientData(0)
+        Dim Listed As List(Of String) = RunListingErrors()
+        Assert.Equal("Pulsation Data Errors", CodeBase.My.MyProject.Forms.FORMSolutionProgress.Text)
+        Assert.Equal(SolutionStageEnum.NotStarted, SolutionStage)
+        Assert.Contains(Listed, Function(Line) Line.Contains("where the pulse was applied is no longer valid"))
     End Sub
 
     <Fact>
