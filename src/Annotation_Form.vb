@@ -15,7 +15,7 @@ Friend Class Annotation_Form
     Private Annotation As AFTView_Annotation
     Private ReadOnly TXT_Text As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill}
     Private WithEvents BTN_OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Right}
-    Private ReadOnly BTN_Cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Dock = DockStyle.Right}
+    Private WithEvents BTN_Cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Dock = DockStyle.Right}
 
     Friend Sub New()
         Text = "Annotation"
@@ -43,11 +43,21 @@ Friend Class Annotation_Form
             Annotation.Text = TXT_Text.Text
             ComponentData.AnnotationMgr.StoreLocation(ComponentData.AnnotationMgr.GetAnnotationIndex(Annotation))
         End If
+        PutBack()
+    End Sub
+
+    Private Sub BTN_Cancel_Click(sender As Object, e As EventArgs) Handles BTN_Cancel.Click
+        PutBack()
     End Sub
 
     Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
-        If Annotation IsNot Nothing Then Diagram.Document.Add(Annotation)
+        PutBack()
         MyBase.OnFormClosed(e)
+    End Sub
+
+    ''' <summary>Puts the annotation (if there is one) back on the diagram, in front.</summary>
+    Private Sub PutBack()
+        If Annotation IsNot Nothing Then Diagram.Document.Add(Annotation)
     End Sub
 
 End Class

@@ -60,6 +60,13 @@ Friend Class RENVEVIAView_Magnifier_Form
         End Set
     End Property
 
+    ''' <summary>The magnifier shows without taking the keyboard from the diagram's window (Esc there hides it).</summary>
+    Protected Overrides ReadOnly Property ShowWithoutActivation As Boolean
+        Get
+            Return True
+        End Get
+    End Property
+
     Private Sub ApplySize()
         Dim Side As Integer = {120, 200, 300}(mSize)
         ClientSize = New Size(Side, Side)

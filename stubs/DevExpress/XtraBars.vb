@@ -189,8 +189,11 @@ Namespace DevExpress.XtraBars
             End Set
         End Property
 
+        ''' <summary>The list is filled from Strings each time it opens.</summary>
         Protected Overrides Function CreateToolStripItem() As ToolStripItem
-            Return New ToolStripDropDownButton
+            Dim Button As New ToolStripDropDownButton
+            AddHandler Button.DropDownOpening, Sub() UpdateLink(Button)
+            Return Button
         End Function
 
         Protected Overrides Sub UpdateLink(link As ToolStripItem)

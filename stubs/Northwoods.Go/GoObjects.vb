@@ -492,7 +492,9 @@ Namespace Northwoods.Go
             RaiseEvent ObjectGotSelection(Me, New GoSelectionEventArgs(obj))
         End Sub
 
+        ''' <summary>A press takes the keyboard to the view, then goes to the tool.</summary>
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            Focus()
             MyBase.OnMouseDown(e)
             mTool.DoMouseDown(e)
         End Sub
