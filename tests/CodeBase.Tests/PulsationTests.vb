@@ -8,7 +8,8 @@ Imports System.Windows.Forms
 Public Class PulsationTests
     Implements IDisposable
 
-    Private Shared ReadOnly OutDir As String = IO.Path.Combine(IO.Path.GetTempPath, "PulsationTests")
+    ''' <summary>A folder of this run's own: other runs of the tests may go on at the same time.</summary>
+    Private Shared ReadOnly OutDir As String = IO.Path.Combine(IO.Path.GetTempPath, "PulsationTests_" & Guid.NewGuid().ToString("N"))
 
     ''' <summary>tests/data/pulse-pipe.xstm: 2 lbm/s of air at 530 R assigned at J1 into 100 ft of 6 in pipe ending at a 100 psia reservoir (J2); a natural-frequency pulse of 1 lbm/s on J1 (its transient data holds the pulse), cutoff 40 Hz, 2 s.</summary>
     Private Shared Sub OpenPulseModel(ByVal Access As pfaAccessEnum)
@@ -112,6 +113,7 @@ Public Class PulsationTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ClearModel()
+        If IO.Directory.Exists(OutDir) Then IO.Directory.Delete(OutDir, True)
     End Sub
 
     ''' <summary>Analysis > Run Transient; returns the lines of the PFA error lists it showed, each closed at once.</summary>
