@@ -157,7 +157,7 @@ Public Class AS_Sectioning_xStreamUC
 
     '======================================================================================================================================
 
-    Private Sub Update_Sectioning_Summary() Handles TXT_Sectioning_Custom_MaxTemp.TextChanged, TXT_Sectioning_Custom_MinSections.TextChanged
+    Friend Sub Update_Sectioning_Summary() Handles TXT_Sectioning_Custom_MaxTemp.TextChanged, TXT_Sectioning_Custom_MinSections.TextChanged
 
         '-----Setup--------------------------------------------------------------------------------------------------------------------------
 

@@ -107,6 +107,9 @@ Friend Class AnalysisSetup_Form
             .SimulationMode = SimulationDurationPanel.SimulationDurationData.SimulationMode
         End With
         Edited(1).CopyMeFrom(SectioningPanel.SectioningData_)
+        ' The sectioning estimate counts its steps over the duration now entered.
+        SectioningPanel.TransientData.CopyMeFrom(EditedTransient)
+        SectioningPanel.Update_Sectioning_Summary()
         Edited(2).CopyMeFrom(AdvancedPanel.AdvancedTransientData)
     End Sub
 

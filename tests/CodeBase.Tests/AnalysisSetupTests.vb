@@ -109,6 +109,12 @@ Public Class AnalysisSetupTests
                 Assert.Equal("20", .GRD_SectioningDetails.TextMatrix(1, 2))
                 Assert.Equal("10", .GRD_SectioningDetails.TextMatrix(2, 2))
             End With
+            ' A new stop time in the duration panel is counted in the estimate's steps (3 s, then 6 s).
+            Dim Steps As Long = Long.Parse(Dialog.SectioningPanel.LBL_SecSum_TotalSteps.Text.Split(":"c)(1).Replace(",", "").Trim)
+            Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = "6"
+            Dialog.RefreshStatus()
+            Assert.InRange(Long.Parse(Dialog.SectioningPanel.LBL_SecSum_TotalSteps.Text.Split(":"c)(1).Replace(",", "").Trim), 2 * Steps - 1, 2 * Steps + 1)
+            Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = "3"
         End Using
 
         Using Closer As New Timer With {.Interval = 100}
