@@ -10,7 +10,7 @@ Public Class OutputFileTests
 
     Private Const Steps As Integer = 3
     Private Const Dt As Single = 0.01F
-    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath, "OutputFileTests")
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath, "OutputFileTests_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly SavedControl As ComponentData.TransientControlStyle = ComponentData.TransientControl
     Private ReadOnly SavedSystem As ComponentData.SystemProperties = ComponentData.SystemData
     Private ReadOnly SavedDir As String = FileIO_Mod.LastCalcDir

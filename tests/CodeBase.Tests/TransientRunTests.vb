@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Public Class TransientRunTests
     Implements IDisposable
 
-    Private Shared ReadOnly OutDir As String = IO.Path.Combine(IO.Path.GetTempPath, "TransientRunTests")
+    Private Shared ReadOnly OutDir As String = IO.Path.Combine(IO.Path.GetTempPath, "TransientRunTests_" & Guid.NewGuid().ToString("N"))
 
 #Region "Models"
 
