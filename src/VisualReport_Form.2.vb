@@ -555,10 +555,7 @@ Partial Friend Class VisualReport_Form
                 PipeObj(j).VRObject.ColorBlend = .ColorBlends(j)
             Next
             PipeAnimationCurrentStep = .TimeStep
-            ' The slider and the step and time boxes follow the frame shown.
-            TB_Step.EditValue = .TimeStep
-            TXT_Step.EditValue = CStr(.TimeStep)
-            TXT_Time.EditValue = CStr(TransientControl.StartTimeSeconds + .TimeStep * TransientControl.TimeStepSeconds)
+            ShowStepOnBar(.TimeStep)
         End With
 
 
@@ -593,5 +590,13 @@ Partial Friend Class VisualReport_Form
             PipeAnimationMode = AnimationModeEnum.AnimationModeStop
             CalculatePipeValuesAnimate(0)
         End If
+        If PipeAnimationMode = AnimationModeEnum.AnimationModeStop Then ShowStepOnBar(0)
+    End Sub
+
+    ''' <summary>The step slider and the step and time boxes show the step the diagram is coloured for.</summary>
+    Private Sub ShowStepOnBar(ByVal StepShown As Long)
+        TB_Step.EditValue = StepShown
+        TXT_Step.EditValue = CStr(StepShown)
+        TXT_Time.EditValue = CStr(TransientControl.StartTimeSeconds + StepShown * TransientControl.TimeStepSeconds)
     End Sub
 End Class
