@@ -937,6 +937,8 @@ Module ComponentData
         Friend CurveFitConstant(2, 4) As Single
         Friend TemperatureUnits As String = "deg. F"
         Friend RawDataSet As New RawDataSet
+        ''' <summary>Read from the model file's [MATERIALS] section, and written there again.</summary>
+        Friend FromModelFile As Boolean
 
         ''' <summary>Coefficient Index of property Slot (value(Slot, 0) is a constant property's value).</summary>
         Friend ReadOnly Property value(ByVal Slot As Integer, ByVal Index As Integer) As Single
@@ -996,6 +998,11 @@ Module ComponentData
         Friend Function FrictionDataSetIndex(ByVal Name As String, ByVal Layer As Integer) As Integer
             Return FindName(FrictionNames, Name, True)
         End Function
+
+        ''' <summary>An insulation data set: an insulation of the library; with no thickness units the pipe keeps its own thickness.</summary>
+        Friend Sub AddInsulationDataSet(ByVal Name As String, Optional ByVal Thickness As Single = 0, Optional ByVal ThicknessUnits As String = "")
+            InsulationNames.Add(Name) : InsulationThickness.Add(Thickness) : InsulationThicknessUnits.Add(ThicknessUnits)
+        End Sub
 
         Friend Sub AddFrictionDataSet(ByVal Name As String, ByVal Model As Integer, ByVal Value As Single, ByVal Units As String)
             FrictionNames.Add(Name) : FrictionModel.Add(Model) : FrictionValue.Add(Value) : FrictionValueUnits.Add(Units)
@@ -1069,9 +1076,10 @@ Module ComponentData
 
     ''' <summary>
     ''' The built-in pipe materials. Steel and stainless steel carry the ASME B36.10 sizes of
-    ''' schedules STD, 40 and 80 (inside diameters in inches) with a commercial-steel roughness.
+    ''' schedules STD, 40 and 80 (inside diameters in inches) with a commercial-steel roughness and
+    ''' every insulation of the library as an insulation data set.
     ''' </summary>
-    Private Function BuildPipeMaterialLibrary() As List(Of PipeMaterial)
+    Friend Function BuildPipeMaterialLibrary() As List(Of PipeMaterial)
         Dim List As New List(Of PipeMaterial) From {Nothing}
         ' Size, outside diameter, wall thickness of STD, 40, 80 (inches)
         Dim Sizes(,) As Object = {{"1/2 inch", 0.84, 0.109, 0.109, 0.147}, {"3/4 inch", 1.05, 0.113, 0.113, 0.154},
@@ -1092,6 +1100,9 @@ Module ComponentData
                         Dim Wall As Single = CSng(Sizes(s, t + 2))
                         Dim Schedule As New PipeTypeSchedule With {.Name = Schedules(t), .ID = CSng(Sizes(s, 1)) - 2 * Wall, .IDUnits = "inches", .WallThicknessFeet = Wall / 12}
                         Schedule.AddFrictionDataSet("Standard", 0, 0.0018, "inches")
+                        For Each Insulation As MaterialPropertyData In BuildInsulationLibrary().Skip(1)
+                            Schedule.AddInsulationDataSet(Insulation.Name)
+                        Next
                         Size.PipeType.Add(Schedule)
                     Next
                     Mat.PipeSize.Add(Size)
@@ -1103,7 +1114,7 @@ Module ComponentData
     End Function
 
     ''' <summary>The built-in insulations with constant properties.</summary>
-    Private Function BuildInsulationLibrary() As List(Of MaterialPropertyData)
+    Friend Function BuildInsulationLibrary() As List(Of MaterialPropertyData)
         Dim List As New List(Of MaterialPropertyData) From {Nothing}
         ' Name, density (lbm/ft3), conductivity (Btu/hr-ft-R), specific heat (Btu/lbm-R)
         Dim Insulations(,) As Object = {{"Calcium Silicate", 14.5, 0.033, 0.2}, {"Mineral Wool", 8, 0.025, 0.2},

@@ -160,21 +160,25 @@ Module GlobalDeclarations
         ChokedOutlet
     End Enum
 
-    ''' <summary>Pipe heat-transfer model. Model files of other applications store 1, 3, 4 and 7 for convection models, which a pipe here reads as Adiabatic.</summary>
+    ''' <summary>
+    ''' Pipe heat-transfer model (the model-file number). Pipe_Cls.ParseData reads 1, 3, 4 and 7 as
+    ''' Adiabatic, so those numbers hold the models the transient run does not use. Convection to
+    ''' BuriedPipe have the wall thermal grid of the run. HeatFluxWithConvection is Convection_HeatFlux.
+    ''' </summary>
     Friend Enum HT
         Adiabatic = 0
-        Convection = 1
+        HeatFluxWithConvection_Variable = 1
         Isothermal = 2
-        Convection_HeatFlux = 3
-        Convection_HeatTrace = 4
+        CalcHeatFluxWithConv = 3
+        CalcHeatFluxWithConvSimple = 4
         HeatFlux = 5
         FixedHeatRate = 6
-        BuriedPipe = 7
-        HeatFluxWithConvection = 8
-        HeatFluxWithConvection_Variable = 9
-        CalcHeatFluxWithConv = 10
-        CalcHeatFluxWithConvSimple = 11
-        U_Specified = 12
+        U_Specified = 7
+        Convection = 8
+        Convection_HeatFlux = 9
+        HeatFluxWithConvection = 9
+        Convection_HeatTrace = 10
+        BuriedPipe = 11
     End Enum
 
     Friend Enum transFilePipeEnum

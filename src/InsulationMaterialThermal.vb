@@ -137,14 +137,14 @@ Friend Class InsulationMaterialThermal
                                                 Pipe_Mod.GetPipeMST(.Material, .Size, .MaterialType, PipeMaterialIndex, PipeSizeIndex, PipeTypeIndex)
                                             End With
 
-                                            ' Only when material, size and type all resolve is the
-                                            ' entered name swapped for the data set name held by
-                                            ' that pipe schedule. Otherwise the entered name is
-                                            ' looked up as is.
+                                            ' Only when material, size and type all resolve and the
+                                            ' pipe schedule holds a data set of that name is the
+                                            ' entered name swapped for the data set's insulation.
+                                            ' Otherwise the entered name is looked up as is.
                                             If (PipeMaterialIndex > 0) And (PipeSizeIndex > 0) And (PipeTypeIndex > 0) Then
                                                 PipeSchedule = ComponentData.PipeMaterialList(PipeMaterialIndex).PipeSize(PipeSizeIndex).PipeType(PipeTypeIndex)
                                                 InsulationIndex = PipeSchedule.InsulationDataSetIndex(PropertyList, -1, True)
-                                                PropertyList = PipeSchedule(InsulationIndex)
+                                                If InsulationIndex > 0 Then PropertyList = PipeSchedule(InsulationIndex)
                                                 PipeSchedule = Nothing
                                             End If
 

@@ -20,7 +20,9 @@ End Class
 ''' DesignAlertGroup.BuildData, and ID, name, applied, from pipe and length, to pipe and length,
 ''' length units); "[PIPERESULTS]" and "[PIPECOSTS]" each pipe's steady-result and cost archives
 ''' (Pipe_Cls.ArchiveOutput, ArchiveCostOutput), read back into the pipe the record's first field
-''' numbers. Numbers are written with a period for the decimal point.
+''' numbers; "[MATERIALS]" one record per pipe material or insulation of the model (see
+''' ReadMaterial), which replaces the properties of the library entry of that name or is added to
+''' the library. Numbers are written with a period for the decimal point.
 ''' </summary>
 Module ModelFile_Mod
 
@@ -30,7 +32,7 @@ Module ModelFile_Mod
     ''' <summary>Full path of the open model's file; "" while the model has never been saved.</summary>
     Friend ModelFilePath As String = ""
 
-    Private ReadOnly SectionNames() As String = {"[SYSTEM]", "[TRANSIENT]", "[SECTIONING]", "[SOLVER]", "[PFA]", "[PIPES]", "[JUNCTIONS]", "[DESIGNALERTS]", "[FORCESETS]", "[PIPERESULTS]", "[PIPECOSTS]"}
+    Private ReadOnly SectionNames() As String = {"[SYSTEM]", "[TRANSIENT]", "[SECTIONING]", "[SOLVER]", "[PFA]", "[PIPES]", "[JUNCTIONS]", "[DESIGNALERTS]", "[FORCESETS]", "[PIPERESULTS]", "[PIPECOSTS]", "[MATERIALS]"}
 
     Private Const AllFields As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
@@ -45,6 +47,8 @@ Module ModelFile_Mod
         Friend Settings As New SolverGasTranSettings
         Friend AlertMgr As New DesignAlertMgr_Cls
         Friend ForceSets As New ForceSetManager_Cls
+        Friend PipeMaterials As List(Of ComponentData.PipeMaterial) = ComponentData.BuildPipeMaterialLibrary()
+        Friend Insulations As List(Of ComponentData.MaterialPropertyData) = ComponentData.BuildInsulationLibrary()
     End Class
 
 #Region "Save"
@@ -91,6 +95,10 @@ Module ModelFile_Mod
         Text.AppendLine("[PIPECOSTS]")
         For i As Integer = 1 To MaxPipeIndex
             Text.AppendLine(PipeObj(i).ArchiveCostOutput())
+        Next
+        Text.AppendLine("[MATERIALS]")
+        For Each Material As ComponentData.MaterialPropertyData In ComponentData.PipeMaterialList.Skip(1).Cast(Of ComponentData.MaterialPropertyData).Concat(ComponentData.CustomInsulationObj.Skip(1))
+            If Material.FromModelFile Then Text.AppendLine(BuildMaterial(Material))
         Next
         File.WriteAllText(FilePath, Text.ToString)
         SetModelFile(FilePath)
@@ -202,6 +210,8 @@ Module ModelFile_Mod
                 ArchivedPipe(Model, Line).UnarchiveOutput(Line)
             Case "[PIPECOSTS]"
                 ArchivedPipe(Model, Line).UnarchiveCostOutput(Line)
+            Case "[MATERIALS]"
+                ReadMaterial(Model, Line)
             Case Else
                 Throw New ModelFileException("the line is in no section")
         End Select
@@ -213,6 +223,69 @@ Module ModelFile_Mod
         Dim Pipe As Pipe_Cls = Model.Pipes.Find(Function(P) P IsNot Nothing AndAlso P.Number = Number)
         If Pipe Is Nothing Then Throw New ModelFileException("there is no pipe " & Number)
         Return Pipe
+    End Function
+
+    ''' <summary>
+    ''' A material record: "Pipe" (a pipe material) or "Insulation", the name, the temperature
+    ''' units of the data, then for density, thermal conductivity and specific heat in turn the
+    ''' curve-fit type (1 a polynomial in temperature, 2 the table), the number of coefficients,
+    ''' the property units and five coefficients in ascending powers; last the table (see
+    ''' AddRawDataSet): its temperatures in the material's temperature units (no X units) and one
+    ''' Y group, the property of fit type 2.
+    ''' </summary>
+    Private Sub ReadMaterial(ByVal Model As ModelData, ByVal Line As String)
+        Dim Index As Integer = 1
+        Dim Kind As String = ReadText(Line, Index)
+        Dim Name As String = ReadText(Line, Index)
+        Dim Material As ComponentData.MaterialPropertyData
+        Select Case Kind.Trim.ToUpperInvariant
+            Case "PIPE"
+                Material = Model.PipeMaterials.Skip(1).FirstOrDefault(Function(M) String.Equals(M.Name, Name, StringComparison.OrdinalIgnoreCase))
+                If Material Is Nothing Then
+                    Material = New ComponentData.PipeMaterial With {.Name = Name}
+                    Model.PipeMaterials.Add(CType(Material, ComponentData.PipeMaterial))
+                End If
+            Case "INSULATION"
+                Material = Model.Insulations.Skip(1).FirstOrDefault(Function(M) String.Equals(M.Name, Name, StringComparison.OrdinalIgnoreCase))
+                If Material Is Nothing Then
+                    Material = New ComponentData.MaterialPropertyData With {.Name = Name}
+                    Model.Insulations.Add(Material)
+                    ' Pipes of the library's sizes take their insulations from the schedules' data sets.
+                    For Each Schedule As ComponentData.PipeTypeSchedule In Model.PipeMaterials.Skip(1).SelectMany(Function(M) M.PipeSize.Skip(1)).SelectMany(Function(S) S.PipeType.Skip(1))
+                        Schedule.AddInsulationDataSet(Name)
+                    Next
+                End If
+            Case Else
+                Throw New ModelFileException("a material is ""Pipe"" or ""Insulation"", not """ & Kind & """")
+        End Select
+        With Material
+            .FromModelFile = True
+            .TemperatureUnits = ReadText(Line, Index)
+            For Slot As Integer = 0 To 2
+                .CurveFitType(Slot) = ReadInteger(Line, Index)
+                .NumCurveFitConsts(Slot) = ReadInteger(Line, Index)
+                .PropertyUnits(Slot) = ReadText(Line, Index)
+                For Power As Integer = 0 To 4
+                    .CurveFitConstant(Slot, Power) = ReadSingle(Line, Index)
+                Next
+            Next
+            .RawDataSet = ReadRawDataSet(Line, Index)
+        End With
+    End Sub
+
+    Private Function BuildMaterial(ByVal Material As ComponentData.MaterialPropertyData) As String
+        Dim Record As New Text.StringBuilder
+        With Material
+            AddFields(Record, If(TypeOf Material Is ComponentData.PipeMaterial, "Pipe", "Insulation"), .Name, .TemperatureUnits)
+            For Slot As Integer = 0 To 2
+                AddFields(Record, .CurveFitType(Slot), .NumCurveFitConsts(Slot), .PropertyUnits(Slot))
+                For Power As Integer = 0 To 4
+                    AddFields(Record, .CurveFitConstant(Slot, Power))
+                Next
+            Next
+            AddRawDataSet(Record, .RawDataSet)
+        End With
+        Return Record.ToString
     End Function
 
     ''' <summary>
@@ -337,6 +410,8 @@ Module ModelFile_Mod
         ComponentData.PipeTagRegister = New ComponentData.TagRegister
         ComponentData.ScenarioMgr = New ComponentData.ScenarioManager
         ForceSetManager = Model.ForceSets
+        ComponentData.PipeMaterialList = Model.PipeMaterials
+        ComponentData.CustomInsulationObj = Model.Insulations
 
         For i As Integer = 1 To MaxPipeIndex
             With PipeObj(i)

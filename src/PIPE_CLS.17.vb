@@ -149,7 +149,7 @@ Partial Friend Class Pipe_Cls
         Dim CY As Double
 
 
-        If Me.HeatTransferModel = HT.Adiabatic Then
+        If Me.HeatTransferModel <= HTModels.HTModel_Constant_Surface Then
             Exit Sub
         End If
 

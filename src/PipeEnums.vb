@@ -222,17 +222,9 @@ Friend Enum GeoType
     HalfSpace = 1
 End Enum
 
-''' <summary>Heat-transfer models above this one have a radial wall grid (every model but Adiabatic).</summary>
+''' <summary>Heat-transfer models (HT) above this one have the radial wall grid of the transient run: Convection to BuriedPipe.</summary>
 Friend Enum HTModels
-    HTModel_Constant_Surface = 0
-End Enum
-
-Friend Enum enumHeatTransferModel
-    NoHeatTransfer = 0
-End Enum
-
-Friend Enum PipeHeatTransferModelEnum
-    pschNoHeatTransfer = 0
+    HTModel_Constant_Surface = 7
 End Enum
 
 ''' <summary>Heat-transfer layer slots of Pipe_Cls.HTResistance.</summary>

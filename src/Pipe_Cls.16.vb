@@ -462,7 +462,7 @@ Partial Friend Class Pipe_Cls
 
 
       ' Radial thermal nodes run from 0 to NumberRadialThermalNodes - 1 for each section.
-      If HeatTransferModel Then
+      If HeatTransferModel > HTModels.HTModel_Constant_Surface Then
         ThermalNodeLast = mvarThermal_NumberRadialThermalNodes - 1
         For ThermalNode = 0 To ThermalNodeLast
           mvarThermal_TemperatureOld(ThermalNode, sect) = mvarThermal_TemperatureNew(ThermalNode, sect)
@@ -478,7 +478,7 @@ Partial Friend Class Pipe_Cls
 
     For sect = 0 To NSections
 
-      If HeatTransferModel Then
+      If HeatTransferModel > HTModels.HTModel_Constant_Surface Then
         ' The volume check keeps the heat flux from dividing by zero.
         If mvarThermal_ComputationVolume(0, sect) <> 0.0 Then
           HEATFLUX = (mvarThermal_NetHeatToNode(0, sect) / mvarThermal_ComputationVolume(0, sect)) / 0.00128506746

@@ -897,7 +897,7 @@ Partial Friend Class Pipe_Cls
             ' With no heat transfer model, the wall temperature array is never indexed. The value
             ' comes from GetSpecialOutputFlags instead, so callers cannot tell it apart from a
             ' real temperature by type alone.
-            If Not (HeatTransferModel = enumHeatTransferModel.NoHeatTransfer) Then
+            If HeatTransferModel > HTModels.HTModel_Constant_Surface Then
                 ' InnerOuterFlag overrides the caller's iRadNode: 0 picks node 1, and 1 picks the
                 ' last node. With 5 radial nodes, 1 reads index 4. Any other value, including the
                 ' default -1, keeps the iRadNode that was passed in. iRadNode is ByVal, so the
@@ -936,7 +936,7 @@ Partial Friend Class Pipe_Cls
             ' As with Thermal_TemperatureNew, the flag value from GetSpecialOutputFlags is
             ' returned when no heat transfer model is set, so both wall temperature readers give
             ' the same result in that case.
-            If Not (HeatTransferModel = enumHeatTransferModel.NoHeatTransfer) Then
+            If HeatTransferModel > HTModels.HTModel_Constant_Surface Then
                 ' The iRadNodeNOTUSED argument is ignored here. Only InnerOuterFlag chooses the
                 ' surface, and any value other than 0 or 1 falls through to the outer surface.
                 If InnerOuterFlag = 0 Then
@@ -976,7 +976,7 @@ Partial Friend Class Pipe_Cls
             ' This mirrors TemperatureRadialSurfSecMaxMin branch for branch. Keep the two in step
             ' so that a value and the time of that value always come from the same surface and the
             ' same extreme.
-            If Not (HeatTransferModel = enumHeatTransferModel.NoHeatTransfer) Then
+            If HeatTransferModel > HTModels.HTModel_Constant_Surface Then
                 ' InnerOuterFlag 0 reads the inner surface and 1 the outer surface. Every other
                 ' value reads the outer surface, the same as the value reader.
                 If InnerOuterFlag = 0 Then

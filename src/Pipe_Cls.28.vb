@@ -367,7 +367,7 @@ Partial Friend Class Pipe_Cls
 
 			' Node 1 is the inner wall surface and node NumberRadialThermalNodes - 1 is the outer
 			' surface.
-			If HeatTransferModel <> PipeHeatTransferModelEnum.pschNoHeatTransfer Then
+			If HeatTransferModel > HTModels.HTModel_Constant_Surface Then
 				'Inner and outer surface temperature extremes
 				If mvarThermal_TemperatureNew(1, I) < mvarTemperatureInnerSurfSecMin(I) Then
 					mvarTemperatureInnerSurfSecMin(I) = mvarThermal_TemperatureNew(1, I)

@@ -607,11 +607,11 @@ Partial Friend Class Pipe_Cls
         If ClearRow = 0 Then
             For Index As Integer = 1 To 6
                 mvarHTResistance(Index) = Nothing
-                mvarHTResistance(Index) = New HeatTransferResistance
+                mvarHTResistance(Index) = New HeatTransferResistance With {.ResistanceType = Index}
             Next Index
         Else
             mvarHTResistance(ClearRow) = Nothing
-            mvarHTResistance(ClearRow) = New HeatTransferResistance
+            mvarHTResistance(ClearRow) = New HeatTransferResistance With {.ResistanceType = ClearRow}
         End If
     End Sub
     ''' <summary>

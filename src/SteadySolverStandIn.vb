@@ -3,8 +3,8 @@
 ''' the steady network. It only fills the steady results the gas transient starts from, from the
 ''' model's input: pressures and temperatures of the pressure-known junctions (and finite tank
 ''' pressures), spread over the other junctions by averaging their neighbours; straight-line
-''' pressure and temperature along each pipe between its end junctions; and each pipe's initial
-''' flow. The transient's artificial transient resolution then settles the real steady state.
+''' pressure and temperature along each pipe between its end junctions; each pipe's initial
+''' flow; and the steady wall temperatures of pipes with a wall grid. The transient's artificial transient resolution then settles the real steady state.
 ''' </summary>
 Module SteadySolverStandIn
 
@@ -76,6 +76,11 @@ Module SteadySolverStandIn
                     InternalPipeResults(Pipe, i) = Pt
                 Next
                 .OutputFlowPipe = MassFlow
+                If .HeatTransferModel > HTModels.HTModel_Constant_Surface Then
+                    ' The gas cools or warms along the pipe; the downstream junction takes the outlet temperature.
+                    Dim TOut As Double = SetSteadyWallTemperatures(Pipe, MassFlow, A)
+                    If Not TKnown(DnJ) Then T(DnJ) = TOut
+                End If
                 .rho = CSng((InternalPipeResults(Pipe, 0).rho + InternalPipeResults(Pipe, SegmentsPerPipe).rho) / 2)
                 SetPipeEndOutputs(Pipe, 1, InternalPipeResults(Pipe, 0))
                 SetPipeEndOutputs(Pipe, 2, InternalPipeResults(Pipe, SegmentsPerPipe))
@@ -83,6 +88,72 @@ Module SteadySolverStandIn
         Next
         BuildLegs()
     End Sub
+
+    ''' <summary>
+    ''' The pipe's steady wall temperatures (PipeWallHT) at each result point: the heat per length
+    ''' that flows from the gas to the ambient through the internal convection, each applied wall
+    ''' and insulation layer (cylindrical conduction, conductivity at the layer's mean temperature)
+    ''' and the external convection or soil, and the temperature at each layer boundary. The
+    ''' surface-temperature-dependent coefficients and conductivities are found by repeating the
+    ''' calculation. With a forward flow the gas temperature of each next point follows from that
+    ''' heat (the gas approaches the ambient exponentially over the segment), and its density,
+    ''' velocity and Mach number with it. Returns the outlet gas temperature.
+    ''' </summary>
+    Private Function SetSteadyWallTemperatures(ByVal Pipe As Integer, ByVal MassFlow As Double, ByVal Area As Double) As Double
+        With PipeObj(Pipe)
+            .PipeWallHT = New PipeHeatTransfer With {.NumSections = SegmentsPerPipe}
+            .NumCompSections = SegmentsPerPipe
+            Dim Layers As New List(Of Integer)
+            For Order As Integer = 2 To 5
+                Dim Slot As Integer = .HTResistanceOrder(Order)
+                If .HTResistance(Slot).Applied <> 0 AndAlso Slot >= 2 AndAlso Slot <= 5 Then Layers.Add(Slot)
+            Next
+            Dim Radius(Layers.Count) As Double
+            Radius(0) = .IDFeet(diaChangeEnum.diaSolverReduced) / 2
+            For k As Integer = 1 To Layers.Count
+                Radius(k) = Radius(k - 1) + .HTResistance(Layers(k - 1))(diaChangeEnum.diaSolver)
+            Next
+            Dim Tamb As Double = .AmbientTemperatureDegR
+            Dim Resistance As Double
+            For i As Integer = 0 To SegmentsPerPipe
+                Dim Pt As PipeResultsType = InternalPipeResults(Pipe, i)
+                Dim T(Layers.Count + 1) As Double
+                For k As Integer = 0 To Layers.Count + 1
+                    T(k) = Pt.T
+                Next
+                For Pass As Integer = 1 To 20
+                    ' Resistances per foot of pipe (hr-ft-R/Btu), inside out.
+                    Dim R(Layers.Count + 1) As Double
+                    R(0) = 1 / (hc_internal(Pipe, MassFlow, Pt.T, Pt.p) * .HTResistance(1).HTAreaRatio * 2 * Math.PI * Radius(0))
+                    For k As Integer = 1 To Layers.Count
+                        Dim Conductivity As Double = .WallConductivity(Layers(k - 1), (T(k) + T(k + 1)) / 2)
+                        R(k) = Math.Log(Radius(k) / Radius(k - 1)) / (2 * Math.PI * Conductivity)
+                    Next
+                    R(Layers.Count + 1) = 1 / (hc_external(Pipe, T(Layers.Count + 1), False) * .HTResistance(6).HTAreaRatio * 2 * Math.PI * Radius(Layers.Count))
+                    Dim HeatPerLength As Double = (Pt.T - Tamb) / R.Sum
+                    For k As Integer = 1 To Layers.Count + 1
+                        T(k) = T(k - 1) - HeatPerLength * R(k - 1)
+                    Next
+                    Resistance = R.Sum
+                Next
+                For k As Integer = 0 To Layers.Count + 1
+                    .PipeWallHT(k, i) = T(k)
+                Next
+                InternalPipeResults(Pipe, i).TWALL = T(1)
+                InternalPipeResults(Pipe, i).T_OUT_SURF = T(Layers.Count + 1)
+                If i = SegmentsPerPipe OrElse MassFlow <= 0 Then Continue For
+                ' Heat capacity rate of the flow, Btu/hr-R.
+                Dim FlowCp As Double = MassFlow * 3600 * SolverGasTransFluidProperties.XStream_Cp_SpecificHeat(Pt.p, Pt.rho)
+                With InternalPipeResults(Pipe, i + 1)
+                    .T = Tamb + (Pt.T - Tamb) * Math.Exp(-(.X - Pt.X) / (Resistance * FlowCp))
+                    .rho = SolverGasTransFluidProperties.XStream_Density_Static(.p, .T, -1)
+                    .V = MassFlow / (.rho * Area)
+                    .M = .V / SolverGasTransFluidProperties.XStream_SonicVelocity(.p, .rho)
+                End With
+            Next
+            Return InternalPipeResults(Pipe, SegmentsPerPipe).T
+        End With
+    End Function
 
     ''' <summary>Gives each junction without a known value the mean of its neighbours' values (Default when none is known).</summary>
     Private Sub Spread(ByVal Values() As Double, ByVal Known() As Boolean, ByVal DefaultValue As Double)

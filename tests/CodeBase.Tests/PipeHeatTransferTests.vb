@@ -1,0 +1,122 @@
+Imports System.IO
+Imports System.Windows.Forms
+
+''' <summary>
+''' Pipe heat transfer in the transient run (Analysis > Run Transient) on the example model
+''' e-pipe-heat-transfer.xstm: hot air in two insulated steel pipes held in 40 deg. F air, the
+''' insulation's conductivity a table of the model file.
+''' </summary>
+Public Class PipeHeatTransferTests
+    Implements IDisposable
+
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "PipeHeatTransferTests_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Model As String = Path.Combine(Folder, "e-pipe-heat-transfer.xstm")
+
+    ' The open model before the test, put back afterwards.
+    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
+    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
+    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
+    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
+    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
+    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
+    Private ReadOnly SavedMaterials = ComponentData.PipeMaterialList, SavedInsulations = ComponentData.CustomInsulationObj
+    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+
+    Public Sub New()
+        Directory.CreateDirectory(Folder)
+        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", "e-pipe-heat-transfer.xstm"))
+            Dir = Dir.Parent
+        Loop
+        File.Copy(Path.Combine(Dir.FullName, "examples", "e-pipe-heat-transfer.xstm"), Model)
+        SetVersionInfo()
+        FORMMDI = New MDI_Form
+        ModelFile_Mod.OpenModelFile(Model)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
+        TransOutFile.CloseFile(True)
+        FORMMDI.Dispose()
+        FORMMDI = Nothing
+        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
+        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
+        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
+        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
+        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
+        ComponentData.PipeMaterialList = SavedMaterials : ComponentData.CustomInsulationObj = SavedInsulations
+        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+        MessageManager.ClearMessages()
+        SolutionStage = SolutionStageEnum.NotStarted
+        Directory.Delete(Folder, True)
+    End Sub
+
+    ''' <summary>Analysis > Run Transient; a message box shown during the run is closed and fails the test.</summary>
+    Private Shared Sub RunFromMenu()
+        Dim Shown As New List(Of String)
+        Using Closer As New Timer With {.Interval = 100}
+            AddHandler Closer.Tick,
+                Sub(sender As Object, e As EventArgs)
+                    For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(W) W.GetType().Name = "MessageBoxForm").ToList()
+                        Shown.Add(F.Text)
+                        F.Close()
+                    Next
+                End Sub
+            Closer.Start()
+            RunTransient_Mod.RunTransientFromMenu()
+        End Using
+        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
+        Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
+    End Sub
+
+    <Fact>
+    Public Sub HotGasLeavesTheColdPipeCoolerAndTheWallLiesBetweenGasAndAmbient()
+        RunFromMenu()
+        Dim Ambient As Double = PipeObj(1).AmbientTemperatureDegR
+        ' 30 s is longer than the gas takes through pipe 1, so its outlet gas has been cooled by the run.
+        Dim P1 As Pipe_Cls = PipeObj(1)
+        Assert.True(P1.TStaticSecNew(P1.NSections) < P1.TStaticSecNew(0) - 10, P1.TStaticSecNew(0) & " -> " & P1.TStaticSecNew(P1.NSections))
+        For Each P As Pipe_Cls In PipeObj.Skip(1)
+            For Section As Integer = 0 To P.NSections
+                Dim Gas As Double = P.TStaticSecNew(Section)
+                Dim Inner As Double = P.Thermal_TemperatureNew(0, Section, 0), Outer As Double = P.Thermal_TemperatureNew(0, Section, 1)
+                Assert.InRange(Inner, Ambient, Gas)
+                Assert.InRange(Outer, Ambient, Inner)
+            Next
+        Next
+        ' Pipe 2 goes on cooling what pipe 1 delivered.
+        Assert.True(PipeObj(2).TStaticSecNew(PipeObj(2).NSections) < P1.TStaticSecNew(P1.NSections) - 5)
+    End Sub
+
+    <Fact>
+    Public Sub WithTheAdiabaticModelTheGasLeavesWithTheReservoirsStagnationTemperature()
+        For Each P As Pipe_Cls In PipeObj.Skip(1)
+            P.HeatTransferModel = GlobalDeclarations.HT.Adiabatic
+        Next
+        ' Up to 15 s, before the valve moves, the flow stays as it settled.
+        Dim Control As ComponentData.TransientControlStyle = ComponentData.TransientControl
+        Control.StopTime = 15 : Control.StopTimeSeconds = 15
+        ComponentData.TransientControl = Control
+        RunFromMenu()
+        Dim P2 As Pipe_Cls = PipeObj(2)
+        ' No heat leaves the gas: once the gas of the settled flow has passed through, each outlet
+        ' has the stagnation temperature of the supply reservoir (759.67 R).
+        Assert.InRange(PipeObj(1).TStagSecNew(PipeObj(1).NSections), 759.17, 760.17)
+        Assert.InRange(P2.TStagSecNew(P2.NSections), 758.67, 760.67)
+    End Sub
+
+    <Fact>
+    Public Sub TheInsulationConductivityIsInterpolatedInTheModelFilesTable()
+        ' The file's table: 0.025 Btu/hr-ft-R at 200 deg. F and 0.032 at 400 deg. F; saved and opened again.
+        ModelFile_Mod.SaveModelFile(Path.Combine(Folder, "saved.xstm"))
+        ModelFile_Mod.OpenModelFile(Path.Combine(Folder, "saved.xstm"))
+        SolveMod.ConductivityObj.SetupObj()
+        Dim T250F As Single = 709.67F, T200F As Single = 659.67F
+        Assert.Equal(0.02675, PipeObj(1).WallConductivity(3, T250F), 5)
+        Assert.Equal(0.025, PipeObj(1).WallConductivity(3, T200F), 5)
+        Assert.Equal(0.2, PipeObj(1).WallSpecificHeat(3, T250F), 5)
+        ' The steel of the file: 30.1 - 0.0075 T(deg. F) Btu/hr-ft-R.
+        Assert.Equal(30.1 - 0.0075 * 250, PipeObj(1).WallConductivity(2, T250F), 3)
+    End Sub
+
+End Class
