@@ -641,10 +641,9 @@ Partial Friend Class VisualReport_Form
             If ManualEdit Then
                 If IsNumeric(TXT_Step.EditValue) Then
                     Dim NewVal As Long
-                    ' The division gives a Double, and assigning it to a Long rounds to the
-                    ' nearest even number. For example, text 200 with Frequency 10 gives slider
-                    ' step 20, and 205 gives 20.
-                    NewVal = CLng(TXT_Step.EditValue) / TransientControl.Frequency
+                    ' The slider counts the run's time steps, as the box does (the animation
+                    ' moves both by Frequency steps at a time).
+                    NewVal = CLng(TXT_Step.EditValue)
                     Call SetStep(NewVal)
                 Else
                     ' Text that is not numeric is replaced by the slider's current step.
@@ -666,14 +665,13 @@ Partial Friend Class VisualReport_Form
                     Dim NewVal As Long
                     Dim NewTime As Single
                     NewTime = TXT_Time.EditValue
-                    ' This converts time to a slider step: elapsed time divided by the time step
-                    ' gives file steps, and dividing by Frequency gives slider steps. For example,
-                    ' start 0, time step 0.01, Frequency 10 and time 2.0 give 200 file steps,
-                    ' which is slider step 20.
-                    NewVal = ((NewTime - TransientControl.StartTimeSeconds) / TransientControl.TimeStepSeconds) / TransientControl.Frequency
+                    ' This converts time to a slider step: elapsed time divided by the time step.
+                    ' For example, start 0, time step 0.01 and time 2.0 give step 200.
+                    NewVal = (NewTime - TransientControl.StartTimeSeconds) / TransientControl.TimeStepSeconds
                     Call SetStep(NewVal)
                 Else
-                    TXT_Time.EditValue = TB_Step.EditValue
+                    ' Text that is not numeric is replaced by the time of the slider's step.
+                    TXT_Time.EditValue = CStr(TransientControl.StartTimeSeconds + TB_Step.EditValue * TransientControl.TimeStepSeconds)
                 End If
                 ManualEdit = False
             End If
