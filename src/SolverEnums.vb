@@ -55,9 +55,10 @@ Partial Module GlobalDeclarations
         ControlValveTypeDPCV = 3
     End Enum
 
+    ''' <summary>Control valve ControlType of a flow control valve, as JctCalc_ControlValve reads it: 1 mass flow, 0 volumetric flow (velocity set point times the pipe area).</summary>
     Friend Enum FlowControlTypeEnum
-        FlowControlTypeMass = 0
-        FlowControlTypeVel = 1
+        FlowControlTypeVel = 0
+        FlowControlTypeMass = 1
     End Enum
 
     ''' <summary>Whether a set pressure is compared as static (0) or stagnation (1).</summary>

@@ -546,9 +546,14 @@ Partial Module SolverGasTransCalc
 				' At zero velocity, P = CC1 + CC2 * V reduces to CC1.
 				PUp = CC1RefConstant
 				VUp = 0.0#
-				RhoUp = CC3RefConstant + CC4RefConstant * PUp
-				' When the linear density relation has a zero CC3, density is taken from pressure
-				' and old stagnation enthalpy instead.
+				' When the linear density relation has a zero CC3 (no path characteristic reaches
+				' the pipe end), density is taken from pressure and old stagnation enthalpy
+				' instead, on either side.
+				If CC3RefConstant <> 0.0# Then
+					RhoUp = CC3RefConstant + CC4RefConstant * PUp
+				Else
+					RhoUp = XSTREAM_Density_Static(PUp, -1.0#, PipeObj(PipeRefID).EnthalpyStagSecOld(PipeRefSectionNum))
+				End If
 				If CC3OtherConstant <> 0.0# Then
 					PDown = CC1OtherConstant
 					VDown = 0.0#
@@ -566,7 +571,11 @@ Partial Module SolverGasTransCalc
 				RhoUp = XSTREAM_Density_Static(PUp, -1.0#, PipeObj(PipeRefID).EnthalpyStagSecOld(PipeRefSectionNum))
 				PDown = CC1OtherConstant
 				VDown = 0.0#
-				RhoDown = CC3OtherConstant + CC4OtherConstant * PDown
+				If CC3OtherConstant <> 0.0# Then
+					RhoDown = CC3OtherConstant + CC4OtherConstant * PDown
+				Else
+					RhoDown = XSTREAM_Density_Static(PDown, -1.0#, PipeObj(PipeOtherID).EnthalpyStagSecOld(PipeOtherSectionNum))
+				End If
 		End Select
 
 
