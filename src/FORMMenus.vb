@@ -12,6 +12,7 @@ Module FORMMenus
     Friend WithEvents tb_File_Exit As New ToolStripMenuItem("E&xit")
     Friend WithEvents tb_Analysis_RunTransient As New ToolStripMenuItem("&Run Transient")
     Friend WithEvents tb_Analysis_AnalysisSetup As New ToolStripMenuItem("Analysis &Setup...")
+    Friend WithEvents tb_Analysis_ContinueFromCheckpoint As New ToolStripMenuItem("&Continue From Checkpoint...")
     Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...") With {.ShortcutKeys = Keys.Control Or Keys.O}
     Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save") With {.ShortcutKeys = Keys.Control Or Keys.S}
     Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
@@ -77,7 +78,7 @@ Module FORMMenus
         tb_File.DropDownItems.AddRange({tb_File_Open, tb_File_Save, tb_File_SaveAs, New ToolStripSeparator, tb_File_Exit})
         tb_Edit.DropDownItems.AddRange({tb_Edit_BackUp, tb_Edit_Restore, New ToolStripSeparator, tb_Edit_GlobalPipeEdit})
         tb_Output.DropDownItems.Add(tb_Output_ModelData)
-        tb_Analysis.DropDownItems.AddRange({tb_Analysis_AnalysisSetup, tb_Analysis_RunTransient})
+        tb_Analysis.DropDownItems.AddRange({tb_Analysis_AnalysisSetup, tb_Analysis_RunTransient, tb_Analysis_ContinueFromCheckpoint})
         tb_Help.DropDownItems.AddRange({tb_Help_About, tb_Help_Keyboard, tb_Help_Support, tb_Help_DBReview})
         tb_View.DropDownItems.Add(tb_View_ShowObjectStatus)
         tb_Developer.DropDownItems.AddRange({TB_DEVELOPER_PRINTINDEXES, TB_DEVELOPER_PRINTLEGS, TB_DEVELOPER_PRINTLEGTYPES})
@@ -257,6 +258,14 @@ Module FORMMenus
         Using Picture As New Bitmap(FORMVisual.DiagramVR.Width, FORMVisual.DiagramVR.Height)
             FORMVisual.DiagramVR.DrawToBitmap(Picture, New Rectangle(Point.Empty, Picture.Size))
             Clipboard.SetImage(Picture)
+        End Using
+    End Sub
+
+    ''' <summary>Picks one of the open model's checkpoint files (beside its output file) and runs on from it.</summary>
+    Private Sub tb_Analysis_ContinueFromCheckpoint_Click(sender As Object, e As EventArgs) Handles tb_Analysis_ContinueFromCheckpoint.Click
+        Dim BaseName As String = IO.Path.GetFileNameWithoutExtension(FileIO_Mod.GetAvailableTransientOutputFilename())
+        Using Dialog As New OpenFileDialog With {.InitialDirectory = FileIO_Mod.LastCalcDir, .Filter = "Checkpoint files|" & BaseName & "_Step*.chk"}
+            If Dialog.ShowDialog(FORMMDI) = DialogResult.OK Then ContinueFromCheckpointFromMenu(Dialog.FileName)
         End Using
     End Sub
 

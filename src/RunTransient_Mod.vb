@@ -69,4 +69,27 @@ Module RunTransient_Mod
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Analysis > Continue From Checkpoint: reads the checkpoint file into
+    ''' GlobalDeclarations.Checkpoint and runs the open model on from it to the model's stop time,
+    ''' as Run Transient does, appending to the output file of the run that wrote it.
+    ''' </summary>
+    Friend Sub ContinueFromCheckpointFromMenu(ByVal FileName As String)
+        Try
+            GlobalDeclarations.Checkpoint = Checkpoint.ReadCheckpointFile(FileName)
+        Catch ex As Exception
+            Common_Mod.ShowMessage(ex, FORMMDI, "The checkpoint file " & FileName & " could not be read.")
+            Exit Sub
+        End Try
+        CheckpointIsActive = True
+        CheckpointAppendMode = True
+        CheckpointStopTimeSeconds = ComponentData.TransientControl.StopTimeSeconds
+        Try
+            RunTransientFromMenu()
+        Finally
+            CheckpointIsActive = False
+            CheckpointAppendMode = False
+        End Try
+    End Sub
+
 End Module

@@ -114,4 +114,49 @@ Public Class ExampleRunTests
         Assert.InRange(First(8) + First(9), 0.995 * (Last(7) + Last(10)), 1.005 * (Last(7) + Last(10)))
     End Sub
 
+    ''' <summary>Sets "Key=Value" lines of a model file's text.</summary>
+    Private Shared Function WithSettings(ByVal Text As String, ByVal ParamArray Settings() As String) As String
+        For Each Setting As String In Settings
+            Dim Key As String = Setting.Substring(0, Setting.IndexOf("="c) + 1)
+            Text = Text.Replace(Text.Split({vbLf}, StringSplitOptions.None).First(Function(L) L.StartsWith(Key)), Setting)
+        Next
+        Return Text
+    End Function
+
+    Private Shared Function EndState() As Double()
+        Return PipeObj.Skip(1).SelectMany(Function(P) Enumerable.Range(0, P.NSections + 1).SelectMany(Function(s) {P.PStaticSecNew(s), P.VelSecNew(s), P.TStaticSecNew(s)})).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ARunContinuedFromItsCheckpointEndsAsTheRunDoneInOneGo()
+        ' Example (a) at 20 sections (0.044 s steps, 68 of them): checkpoints at step 30, every
+        ' 20 steps, at 1 s, for the last 2 steps and at the end.
+        Dim Model As String = OpenCopy("a-reservoir-valve.xstm", Function(Text) WithSettings(Text, "Minimum Sections In Shortest Pipe=20",
+            "CheckpointCreateAtStepOpt=1", "CheckpointSpecifiedStep=30", "CheckpointCreateAtPeriodicStepOpt=1", "CheckpointSpecifiedStepInterval=20",
+            "CheckpointCreateAtTimeOpt=1", "CheckpointSpecifiedTime=1", "CheckpointCreateForFinalStepsOpt=1", "CheckpointSpecifiedFinalStepCount=2",
+            "CheckpointWriteAtEndOfRun=1"))
+        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        Dim OneGo As Double() = EndState()
+        Dim LastStep As Integer = CInt(ComponentData.TransientControl.TotalTimeSteps)
+        Dim TimeStep As Double = ComponentData.TransientControl.TimeStepSeconds
+        Dim Written As String() = Directory.GetFiles(Folder, "*.chk").Select(Function(F) Path.GetFileName(F)).ToArray()
+        Dim AtTime As Checkpoint = Checkpoint.ReadCheckpointFile(Directory.GetFiles(Folder, "*_Step" & CInt(Math.Floor(1 / TimeStep)) - 1 & ".chk").Concat(
+                                        Directory.GetFiles(Folder, "*_Step" & CInt(Math.Floor(1 / TimeStep)) & ".chk")).First())
+        Assert.InRange(AtTime.Analysis.CurrentTime, 1 - 1.5 * TimeStep, 1.0001)
+        For Each StepNumber As Integer In {20, 30, 40, 60, LastStep - 1, LastStep}
+            Assert.Contains("a-reservoir-valve_1_Step" & StepNumber & ".chk", Written)
+        Next
+
+        ' Reopened, as a user would, and continued from step 30 with Analysis > Continue From Checkpoint.
+        ModelFile_Mod.OpenModelFile(Model)
+        RunMenu(Sub() RunTransient_Mod.ContinueFromCheckpointFromMenu(Path.Combine(Folder, "a-reservoir-valve_1_Step30.chk")))
+        Assert.False(CheckpointIsActive)
+        Assert.Equal(OneGo, EndState())
+        TransOutFile.OpenFile(False, -1, True, False)
+        TransOutFile.ReadRunCompleteStatus()
+        Assert.Equal(0, TransOutFile.RunCompleteStatus)
+        Assert.Equal(LastStep, TransOutFile.GetActualNumTimeSteps())
+        Assert.Equal(LastStep + 2, History(transFilePipeEnum.transFilePipePressureStatic, 1, 0).Length)
+    End Sub
+
 End Class
