@@ -10,6 +10,15 @@ Public Class ExampleRunTests
 
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ExampleRunTests_" & Guid.NewGuid().ToString("N"))
 
+    ' The open model before the test, put back afterwards.
+    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
+    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
+    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
+    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
+    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
+    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
+    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+
     Public Sub New()
         Directory.CreateDirectory(Folder)
         SetVersionInfo()
@@ -24,6 +33,12 @@ Public Class ExampleRunTests
         MessageManager.ClearMessages()
         SolutionStage = SolutionStageEnum.NotStarted
         SolveMod.SolverError = SolverErrorEnum.NO_ERRORS
+        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
+        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
+        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
+        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
+        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
+        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
         Directory.Delete(Folder, True)
     End Sub
 

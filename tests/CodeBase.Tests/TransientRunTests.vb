@@ -203,10 +203,13 @@ Public Class TransientRunTests
                     .DischargeValve_OpeningAngle = 270
                     .DischargeValve_ClosingAngle = 359
                 End With
-            Case "ControlValve"
+            Case "ControlValve", "ControlValveSustaining", "ControlValveFlow", "ControlValveDifferential"
                 With AddJct(2, JunctionTypes.jnctypCONTROLVALVE).JControlValve
-                    .ValveType = ControlValveTypeEnum.ControlValveTypeFullOpening
-                    .PressureControlSolver = 97
+                    ' Downstream 97 psia, upstream 99 psia, 2 lbm/s, or 2 psid across it.
+                    .ValveType = {"ControlValve", "ControlValveSustaining", "ControlValveFlow", "ControlValveDifferential"}.ToList().IndexOf(Kind)
+                    .PressureControlSolver = If(Kind = "ControlValve", 97, If(Kind = "ControlValveSustaining", 99, 2))
+                    .ControlType = FlowControlTypeEnum.FlowControlTypeMass
+                    .FlowControlSolver = 2
                     .LossType = LossTypeEnum.Cv
                     .FullyOpenCV = 600
                     .XtSolver = 0.7
@@ -214,9 +217,12 @@ Public Class TransientRunTests
             Case "DeadEnd"
                 AddJct(2, JunctionTypes.jnctypDEADEND)
                 IsExit = True
-            Case "FiniteTank"
+            Case "FiniteTank", "FiniteTankIsothermal", "FiniteTankKnownHeatAndVolume"
                 With AddJct(2, JunctionTypes.jnctypFINITETANK).JTank
                     .TankType = JctTankEnum.ullage
+                    .FiniteTankThermodynamics = If(Kind = "FiniteTank", Tank.FiniteTankThermodynamicType.Adiabatic,
+                        If(Kind = "FiniteTankIsothermal", Tank.FiniteTankThermodynamicType.Isothermal, Tank.FiniteTankThermodynamicType.KnownHeatAndVolume))
+                    .VolumeSteady = 50
                     .SurfacePressure = 98
                     .SurfacePressureUnits = "psia"
                     .SurfacePressureSteady = 98
@@ -255,17 +261,33 @@ Public Class TransientRunTests
                     .LossType = LossTypeEnum.KFactor
                     .LossValue(diaChangeEnum.diaInput) = 1
                 End With
-            Case "Valve"
+            Case "Valve", "ValveCv", "ValveKv", "ValveVentedExit"
                 With AddJct(2, JunctionTypes.jnctypVALVE).JValve
-                    .LossType = LossTypeEnum.KFactor
+                    .LossType = If(Kind = "ValveCv", LossTypeEnum.Cv, If(Kind = "ValveKv", LossTypeEnum.Kv, LossTypeEnum.KFactor))
                     .LossValue(diaChangeEnum.diaInput) = 3
+                    .SteadyCv = 500
+                    .SteadyKv = 430
+                    .XT(diaChangeEnum.diaInput) = 0.7
+                    If Kind = "ValveVentedExit" Then
+                        .ExitType = ExitTypeEnum.Vented
+                        .BackPressureSolver = 95
+                        .BackTemperature = 530
+                        .BackTemperatureUnits = "deg. R"
+                        IsExit = True
+                    End If
                 End With
             Case "Venturi"
                 With AddJct(2, JunctionTypes.jnctypVENTURI).JVenturi
                     .LossType = LossTypeEnum.KFactor
                     .LossValue(diaChangeEnum.diaInput) = 0.5
                 End With
-            Case "FlowKnown", "PressureKnownStatic"
+            Case "FlowKnown", "PressureKnownStatic", "PressureKnownPeriodic"
+                If Kind = "PressureKnownPeriodic" Then
+                    ' The reservoir swings 2 psi at 10 Hz.
+                    JctObj(1).JPresKnown.Periodic = True
+                    JctObj(1).JPresKnown.AmplitudeSolver = 2
+                    JctObj(1).JPresKnown.Frequency = 10
+                End If
                 Dim J As JunctionCommon = AddPressureKnown(2, Outlet)
                 If Kind = "PressureKnownStatic" Then J.JPresKnown.Stagnation = StagOption.GSSStag_OptionNotUsed
                 IsExit = True
@@ -520,14 +542,28 @@ Public Class TransientRunTests
     <InlineData("Screen")>
     <InlineData("Valve")>
     <InlineData("Venturi")>
-    Public Sub EachJunctionKindRunsToTheEnd(ByVal Kind As String)
+    <InlineData("ValveCv")>
+    <InlineData("ValveKv")>
+    <InlineData("ValveVentedExit")>
+    <InlineData("ControlValveSustaining")>
+    <InlineData("ControlValveFlow")>
+    <InlineData("ControlValveDifferential")>
+    <InlineData("FiniteTankIsothermal")>
+    <InlineData("FiniteTankKnownHeatAndVolume")>
+    <InlineData("PressureKnownPeriodic")>
+    Public Sub EachJunctionKindRunsToTheEndFromItsModelFile(ByVal Kind As String)
         BuildJunctionModel(Kind)
+        ' Saved and opened again (File > Save, File > Open), so the run reads every junction from the file.
+        Dim ModelFile As String = IO.Path.Combine(OutDir, Kind & ".xstm")
+        ModelFile_Mod.SaveModelFile(ModelFile)
+        ModelFile_Mod.OpenModelFile(ModelFile)
         RunFromMenu()
         Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
-        ' Mass is conserved through the junction: what leaves pipe 1 enters the others.
+        ' Mass is conserved through the junction: what leaves pipe 1 enters the others (to the 0.01 % pressure
+        ' tolerance of the boundary solvers, a few tenths of a percent of the flow).
         If MaxPipeIndex = 2 AndAlso Not Kind.StartsWith("Compressor") Then
             Dim Out As Double = PipeObj(1).FlowUpSecNew(PipeObj(1).NSections)
-            Assert.InRange(PipeObj(2).FlowUpSecNew(0), 0.999 * Out, 1.001 * Out)
+            Assert.InRange(PipeObj(2).FlowUpSecNew(0), 0.995 * Out, 1.005 * Out)
         End If
     End Sub
 
