@@ -84,6 +84,11 @@ Public Class PipeHeatTransferTests
                 Assert.InRange(Outer, Ambient, Inner)
             Next
         Next
+        ' The output file holds the cooled gas.
+        TransOutFile.OpenFile(False, -1, True, False)
+        Dim NumPoints As Long, Values As Single() = Nothing
+        TransOutFile.GetRangePipeXStreamValues(transFilePipeEnum.transFilePipeTemperature, 1, P1.NSections, NumPoints, Values, 0, -1, 0, Integer.MaxValue, "None", True, True)
+        Assert.Equal(P1.TStaticSecNew(P1.NSections), Values(CInt(NumPoints)), 1)
         ' Pipe 2 goes on cooling what pipe 1 delivered.
         Assert.True(PipeObj(2).TStaticSecNew(PipeObj(2).NSections) < P1.TStaticSecNew(P1.NSections) - 5)
     End Sub
