@@ -270,6 +270,25 @@ Module CommonNumbers
 
 #End Region
 
+    ''' <summary>True for an even whole number.</summary>
+    Friend Function IsEvenNumber(ByVal Value As Integer) As Boolean
+        Return Value Mod 2 = 0
+    End Function
+
+    ''' <summary>
+    ''' Value rounded to Digits significant digits: Direction -1 rounds down, 1 rounds up, 0 to the
+    ''' nearest (an axis end rounded outward keeps every point inside it).
+    ''' </summary>
+    Friend Function RoundNumber(ByVal Value As Double, ByVal Direction As Integer, ByVal Digits As Integer) As Double
+        If Value = 0 OrElse Double.IsNaN(Value) OrElse Double.IsInfinity(Value) Then Return Value
+        Dim Scale As Double = 10 ^ (Digits - 1 - Math.Floor(Math.Log10(Math.Abs(Value))))
+        Select Case Math.Sign(Direction)
+            Case -1 : Return Math.Floor(Value * Scale) / Scale
+            Case 1 : Return Math.Ceiling(Value * Scale) / Scale
+        End Select
+        Return Math.Round(Value * Scale, MidpointRounding.AwayFromZero) / Scale
+    End Function
+
     ''' <summary>The largest (MaxMin = MaxFlag) or smallest value of the 1-based Values.</summary>
     Friend Function MaxMinSet(ByVal Values() As Single, ByVal MaxMin As Integer) As Single
         Dim Result As Single = Values(1)

@@ -13,6 +13,7 @@ Module FORMMenus
     Friend WithEvents tb_Analysis_RunTransient As New ToolStripMenuItem("&Run Transient")
     Friend WithEvents tb_Analysis_AnalysisSetup As New ToolStripMenuItem("Analysis &Setup...")
     Friend WithEvents tb_Analysis_ContinueFromCheckpoint As New ToolStripMenuItem("&Continue From Checkpoint...")
+    Friend WithEvents tb_Output_Graph As New ToolStripMenuItem("&Graph")
     Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...") With {.ShortcutKeys = Keys.Control Or Keys.O}
     Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save") With {.ShortcutKeys = Keys.Control Or Keys.S}
     Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
@@ -79,6 +80,7 @@ Module FORMMenus
         tb_Edit.DropDownItems.AddRange({tb_Edit_BackUp, tb_Edit_Restore, New ToolStripSeparator, tb_Edit_GlobalPipeEdit})
         tb_Output.DropDownItems.Add(tb_Output_ModelData)
         tb_Analysis.DropDownItems.AddRange({tb_Analysis_AnalysisSetup, tb_Analysis_RunTransient, tb_Analysis_ContinueFromCheckpoint})
+        tb_Output.DropDownItems.Add(tb_Output_Graph)
         tb_Help.DropDownItems.AddRange({tb_Help_About, tb_Help_Keyboard, tb_Help_Support, tb_Help_DBReview})
         tb_View.DropDownItems.Add(tb_View_ShowObjectStatus)
         tb_Developer.DropDownItems.AddRange({TB_DEVELOPER_PRINTINDEXES, TB_DEVELOPER_PRINTLEGS, TB_DEVELOPER_PRINTLEGTYPES})
@@ -267,6 +269,22 @@ Module FORMMenus
         Using Dialog As New OpenFileDialog With {.InitialDirectory = FileIO_Mod.LastCalcDir, .Filter = "Checkpoint files|" & BaseName & "_Step*.chk"}
             If Dialog.ShowDialog(FORMMDI) = DialogResult.OK Then ContinueFromCheckpointFromMenu(Dialog.FileName)
         End Using
+    End Sub
+
+    ''' <summary>Output > Graph: the graph window (FORMGraph) of the open model's transient output; one at a time.</summary>
+    Private Sub tb_Output_Graph_Click(sender As Object, e As EventArgs) Handles tb_Output_Graph.Click
+        If FORMGraph IsNot Nothing Then
+            FORMGraph.FindForm.Activate()
+            Return
+        End If
+        FORMGraph = New Graph_UC With {.Dock = DockStyle.Fill}
+        Dim Window As New Form With {.Text = "Graph - " & ProjectName, .ClientSize = New Size(1150, 720), .StartPosition = FormStartPosition.CenterScreen}
+        Window.Controls.Add(FORMGraph)
+        AddHandler Window.FormClosed, Sub()
+                                          FORMGraph = Nothing
+                                          TransOutFile.CloseFile()
+                                      End Sub
+        Window.Show(FORMMDI)
     End Sub
 
 End Module

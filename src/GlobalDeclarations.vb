@@ -56,6 +56,9 @@ Module GlobalDeclarations
 
     Friend TransOutFile As New TransientOutputFile
 
+    ''' <summary>The graph of Output > Graph while its window is open.</summary>
+    Friend FORMGraph As Graph_UC
+
     Friend AutoSaveMgr As New AutoSave
 
     ''' <summary>The checkpoint a run continues from (when CheckpointIsActive).</summary>
@@ -237,35 +240,70 @@ Module GlobalDeclarations
         transFilePipeVolFlowUpIntegrated
     End Enum
 
+    ''' <summary>
+    ''' Steady and axial-point graph parameters. Each shares its number with a transFilePipeEnum
+    ''' member: the graph keeps one parameter field for both kinds and converts between them by
+    ''' number (GraphTransient.SetupGraphSteady, Pipe_Cls.GetAllPipeDesignAlertsMatchingGraphParam).
+    ''' Those that no code pairs take numbers past transFilePipeEnum.
+    ''' </summary>
     Friend Enum GraphProfileEnum
-        GraphProfileCompressibilityFactor
-        GraphProfileConductivity
-        GraphProfileConvectionCoefficientExternal
-        GraphProfileConvectionCoefficientInternal
-        GraphProfileConvectionCoefficientOverall
-        GraphProfileDensityStagnation
-        GraphProfileDensityStatic
-        GraphProfileELEVATION
-        GraphProfileEnthalpyStagnation
-        GraphProfileEnthalpyStatic
-        GraphProfileFrictionFactor
-        GraphProfileMachNumber
-        GraphProfileMassFlowrate
-        GraphProfilePressureStag
-        GraphProfilePressureStagnation
-        GraphProfilePressureStatic
-        GraphProfileReynoldsNumber
-        GraphProfileSpecificHeat
-        GraphProfileTemperatureOuterSurf
-        GraphProfileTemperatureSaturation
-        GraphProfileTemperatureStagnation
-        GraphProfileTemperatureStatic
-        GraphProfileTemperatureSuperheat
-        GraphProfileTemperatureWall
-        GraphProfileVelocity
-        GraphProfileVelocitySonic
-        GraphProfileViscosity
-        GraphProfileVolumetricFlowrate
+        GraphProfilePressureStagnation = transFilePipeEnum.transFilePipeVelocity
+        GraphProfilePressureStag = GraphProfilePressureStagnation
+        GraphProfilePressureStatic = transFilePipeEnum.transFilePipeVelocityUp
+        GraphProfileTemperatureStagnation = transFilePipeEnum.transFilePipeElevation
+        GraphProfileTemperatureStatic = transFilePipeEnum.transFilePipeCumLength
+        GraphProfileTemperatureWall = transFilePipeEnum.transFilePipeMassFlowIntegrated
+        GraphProfileTemperatureOuterSurf = transFilePipeEnum.transFilePipeVolFlowDownIntegrated
+        GraphProfileTemperatureSaturation = transFilePipeEnum.transFilePipeLiquidElevation
+        GraphProfileTemperatureSuperheat = transFilePipeEnum.transFilePctLiquidFull
+        GraphProfileConductivity = transFilePipeEnum.transFilePipePressureStag
+        GraphProfileConvectionCoefficientExternal = transFilePipeEnum.transFilePipePressureStatic
+        GraphProfileConvectionCoefficientInternal = transFilePipeEnum.transFilePipeEGL
+        GraphProfileConvectionCoefficientOverall = transFilePipeEnum.transFilePipeLiquidHeight
+        GraphProfileDensityStatic = transFilePipeEnum.transFilePipeHGL
+        GraphProfileDensityStagnation = transFilePipeEnum.transFilePipeMassFlow
+        GraphProfileEnthalpyStatic = transFilePipeEnum.transFilePipeMassFlowUp
+        GraphProfileEnthalpyStagnation = transFilePipeEnum.transFilePipeMassFlowDown
+        GraphProfileMassFlowrate = transFilePipeEnum.transFilePipeVolFlowDown
+        GraphProfileSpecificHeat = transFilePipeEnum.transFilePipeVaporVolume
+        GraphProfileVolumetricFlowrate = transFilePipeEnum.transFilePipeVolFlowUpIntegrated
+        GraphProfileVelocity = transFilePipeEnum.transFilePipeMassFlowUpIntegrated
+        GraphProfileVelocitySonic = transFilePipeEnum.transFilePipeMassFlowDownIntegrated
+        GraphProfileViscosity = transFilePipeEnum.transFilePipeVolFlowIntegrated
+        GraphProfileCompressibilityFactor = 100
+        GraphProfileELEVATION = 101
+        GraphProfileFrictionFactor = 102
+        GraphProfileMachNumber = 103
+        GraphProfileReynoldsNumber = 104
+    End Enum
+
+    ''' <summary>The lines of a profile graph (GraphTransient.ProfilePlots).</summary>
+    Friend Enum paramValEnum
+        paramValMax
+        paramValMin
+        paramValMaxMin
+        paramValSteadyState
+        paramValAnimateOutfile
+        paramValAnimateSolver
+        paramValDesignAlertMax
+        paramValDesignAlertMin
+    End Enum
+
+    ''' <summary>The lines of a gradeline graph (GraphTransient.GradelinePlots).</summary>
+    Friend Enum paramValGradelineEnum
+        paramValGradelineNone
+    End Enum
+
+    ''' <summary>Plot kinds of GraphTransient.SetupMaxMinScale and SetupMaxMinVals (0 profile, 1 gradeline).</summary>
+    Friend Enum ProfilePlotTypeEnum
+        pDS_PlotProfile = 0
+        pDS_PlotGradeline = 1
+    End Enum
+
+    ''' <summary>A graph axis.</summary>
+    Friend Enum GraphAxisXYEnum
+        GraphAxisX
+        GraphAxisY
     End Enum
 
     Friend Enum solverValueTypeEnum

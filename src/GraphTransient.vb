@@ -989,11 +989,9 @@ Friend Class GraphTransient
                                     Case paramValEnum.paramValSteadyState
 
                                         If OutputParameterYX = transFilePipeEnum.transFilePipeElevation Then
-                                            ' Elevation is read through
-                                            ' TransOutInfoPipes(ScenarioIndex)(PipeTag), and
-                                            ' that Dictionary lookup throws if the tag is not
-                                            ' registered for this scenario.
-                                            YVal = OffSetY + tempFactorY * TransOutFile.GetPipeZSecElev(TransOutInfoPipes(ScenarioIndex)(PipeTag), PipeSegFromTransputFile)
+                                            ' Elevation is read from the file's section
+                                            ' elevations of the pipe, with this axis's offset.
+                                            YVal = tempOffsetY + tempFactorY * TransOutFile.GetPipeZSecElev(PipeTransientIndex, PipeSegFromTransputFile)
                                         Else
                                             ' Pipes with full steady or transient data give a
                                             ' value for every section. The others only have end
@@ -1210,8 +1208,8 @@ Friend Class GraphTransient
                                             End If
                                         End If
                                         If AlertExists Then
-                                            Select Case CType(OutputParameterYX, GraphProfileEnum)
-                                                Case GraphProfileEnum.GraphProfilePressureStag, GraphProfileEnum.GraphProfilePressureStatic
+                                            Select Case OutputParameterYX
+                                                Case transFilePipeEnum.transFilePipePressureStag, transFilePipeEnum.transFilePipePressureStatic
                                                     ' Absolute pressure units are converted here. Gauge
                                                     ' units fall through to the ambient-based conversion
                                                     ' below.
@@ -1277,6 +1275,7 @@ Friend Class GraphTransient
                                                         End If
 
                                                     Else
+                                                        y2Single = GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, TransOutFile.GetPipeZSecElev(PipeTransientIndex, PipeSegFromTransputFile), 0)
                                                     End If
                                                     'DIR--Convert it from internal absolute pressure to graph pressure
                                                     YVal = ConvertPressure(YVal, "psia", tempUnits, y2Single)
@@ -1433,9 +1432,8 @@ Friend Class GraphTransient
 
         If ProfilePlots.Contains(paramValEnum.paramValAnimateOutfile) Then
             TimeStep = localTimeStep
-            ' Here the step is found through GetNearestTimeStep, not through the output file's
-            ' lookup used in PlotProfile.
-            If TimeStep < 0 Then TimeStep = GetNearestTimeStep(Time, False)
+            ' A negative localTimeStep means the stored step nearest Time, as in PlotProfile.
+            If TimeStep < 0 Then TimeStep = CInt(TransOutFile.GetNearestTimeStepInFile(Time))
         End If
         'Keep track of number of max/min design limits relevant to profile
         DesignLimitCount = NumProfilePlots
@@ -1615,6 +1613,7 @@ Friend Class GraphTransient
 
 
                                             Else
+                                                y2total = PipeObj(PipeIndex).ZSec(PipeSegFromTransputFile)
                                                 y2Single = GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, y2total, 0)
                                             End If
                                             'DIR--Convert it from internal absolute pressure to graph pressure
@@ -1685,12 +1684,32 @@ Friend Class GraphTransient
     '''
     Public Function GetSinglePipeValue(ByRef Param As transFilePipeEnum, ByRef Pipetag As Integer, ByRef nSec As Long, Optional ByRef Time As Single = 0.0!, Optional ByRef localTimeStep As Long = -1, Optional ByRef Units As String = "None", Optional ByRef ReturnInBaseUnits As Boolean = False) As Single
 
-        Return TransOutFile.GetSinglePipeXStreamValue(Param, Pipetag, nSec, Time, localTimeStep, Units, ReturnInBaseUnits)
+        Dim StoredParam As transFilePipeEnum = StoredFlowParam(Param)
+        If StoredParam = -1 Then Return Single.NaN
+        Return TransOutFile.GetSinglePipeXStreamValue(StoredParam, Pipetag, nSec, Time, localTimeStep, Units, ReturnInBaseUnits)
 
     End Function
     Public Function GetMaxMinSummaryValue(ByRef Param As transFilePipeEnum, ByRef PipeTag As Integer, ByRef nSec As Long,
                                 ByRef MaxMin As MaxMinEnum, Optional ByRef Units As String = "None", Optional ByRef ReturnInBaseUnits As Boolean = False) As Single
-        Return TransOutFile.GetMaxMinXStreamSummaryValue(Param, PipeTag, nSec, MaxMin, Units, ReturnInBaseUnits)
+        Dim StoredParam As transFilePipeEnum = StoredFlowParam(Param)
+        If StoredParam = -1 Then Return Single.NaN
+        Return TransOutFile.GetMaxMinXStreamSummaryValue(StoredParam, PipeTag, nSec, MaxMin, Units, ReturnInBaseUnits)
+    End Function
+
+    ''' <summary>
+    ''' The output file keeps one flow, velocity and Reynolds number per section: an upstream
+    ''' variant reads that value, a downstream variant has none (-1, so no second point is drawn).
+    ''' </summary>
+    Private Function StoredFlowParam(ByVal Param As transFilePipeEnum) As transFilePipeEnum
+        Select Case Param
+            Case transFilePipeEnum.transFilePipeMassFlowUp : Return transFilePipeEnum.transFilePipeMassFlow
+            Case transFilePipeEnum.transFilePipeVolFlowUp : Return transFilePipeEnum.transFilePipeVolFlow
+            Case transFilePipeEnum.transFilePipeVelocityUp : Return transFilePipeEnum.transFilePipeVelocity
+            Case transFilePipeEnum.transFilePipeReynoldsNumUp : Return transFilePipeEnum.transFilePipeReynoldsNum
+            Case transFilePipeEnum.transFilePipeMassFlowDown, transFilePipeEnum.transFilePipeVolFlowDown, transFilePipeEnum.transFilePipeVelocityDown, transFilePipeEnum.transFilePipeReynoldsNumDown
+                Return CType(-1, transFilePipeEnum)
+        End Select
+        Return Param
     End Function
     ''' <summary>
     ''' DIR--This function receives the data & initializes the graph.  It sets up the plotting scales.  Then
@@ -1784,16 +1803,15 @@ Friend Class GraphTransient
                             CS = FRMGraph.GRA_Data.Series(LineNumber - 1)
                         Else
                             'existing series visiblity is unchanged
-                            Dim J As Integer = ProfilePlots.Count - 1
-                            If OutputParameterY2 > 0 Then
+                            Dim J As Integer = (ProfilePlots.Count - 1) * ProfileGroups.Count
+                            If OutputParameterY2 <> -1 Then
                                 J = J + J
                             End If
                             ' Later scenarios' series follow scenario 0's, so the series index
-                            ' is offset by the number of rows per scenario. The offset counts
-                            ' ProfilePlots.Count - 1 rows per axis, doubled when there is a Y2
-                            ' axis, and does not include ProfileGroups.Count. Example: 4
-                            ' entries in ProfilePlots with a Y2 axis give 6 rows per scenario,
-                            ' so row 5 of scenario 2 maps to series 12 + 4 = 16.
+                            ' is offset by the number of rows per scenario: ProfilePlots.Count - 1
+                            ' rows per group and axis, doubled when there is a Y2 axis. Example:
+                            ' 4 entries in ProfilePlots, one group and a Y2 axis give 6 rows per
+                            ' scenario, so row 5 of scenario 2 maps to series 12 + 4 = 16.
                             J = J * ScenarioIndex
                             J = J + LineNumber - 1
                             CS = FRMGraph.GRA_Data.Series(J)
@@ -2145,7 +2163,7 @@ Friend Class GraphTransient
         ByRef OutputParameter As GraphProfileEnum, ByRef TimeStep As Integer, IsMultiScenario As Boolean) As Single
 
         Dim PipeIndex As Integer = PipeIndexFromTag(PipeTag)
-        Dim PipeTransientIndex As Integer = GetTransFileIndexFromTag(0, TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
+        Dim PipeTransientIndex As Integer = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
         Dim tempArray() As Double
         Dim BCType As Integer
         Dim Blank As String = ""
@@ -2223,7 +2241,7 @@ Friend Class GraphTransient
                             'DIR--Loop through each pipe in the flow path setting values on the graph...
                             For PipeSegment = 1 To .NumPipes
                                 PipeTag = ProfileFlowPaths(plotTemp)(PipeSegment)
-                                PipeTransientIndex = GetTransFileIndexFromTag(0, TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
+                                PipeTransientIndex = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
                                 PlotValue = OffSetY + FactorY * TransOutFile.GetMaxMinWHValueOverall(OutputParameter, PipeTag, MaxMinPointer, MaxMinEnum.MaxFlag, "None", True)
                                 If PlotValue > MaxMarginNegative Then MaxMarginNegative = PlotValue
 
@@ -2245,7 +2263,7 @@ Friend Class GraphTransient
                         'DIR--Loop through each pipe in the flow path setting values on the graph...
                         For PipeSegment = 1 To .NumPipes
                             PipeTag = GradelineFlowPaths(plotTemp)(PipeSegment)
-                            PipeTransientIndex = GetTransFileIndexFromTag(0, TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
+                            PipeTransientIndex = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
                             Select Case GradelineParam
                                 Case transFilePipeEnum.transFilePipeHGL, transFilePipeEnum.transFilePipeEGL
                                     'DIR--Get HGL/EGL value...
@@ -3001,7 +3019,7 @@ Friend Class GraphTransient
                                 'DIR--Loop through each pipe in the flow path setting values on the graph...
                                 For PipeSegment = 1 To .NumPipes
                                     PipeTag = ProfileFlowPaths(plotTemp)(PipeSegment)
-                                    PipeTransientIndex = GetTransFileIndexFromTag(0, TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
+                                    PipeTransientIndex = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
                                     ' Gauge values are requested already in graph units,
                                     ' because converting them needs the ambient pressure and
                                     ' cannot be done with FactorY0.
@@ -3061,7 +3079,7 @@ Friend Class GraphTransient
                             'DIR--Loop through each pipe in the flow path setting values on the graph...
                             For PipeSegment = 1 To .NumPipes
                                 PipeTag = GradelineFlowPaths(plotTemp)(PipeSegment)
-                                PipeTransientIndex = GetTransFileIndexFromTag(0, TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
+                                PipeTransientIndex = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeTag, 0)
                                 Select Case OutputParameterEnum0
                                     Case transFilePipeEnum.transFilePipeHGL, transFilePipeEnum.transFilePipeEGL
                                         'DIR--Get HGL/EGL value...
@@ -3097,7 +3115,7 @@ Friend Class GraphTransient
     Private Function GetMaxMinValue(ByRef PipeIndex As Integer, ByRef PipeSeg As Integer, ByRef OutputParameter As GraphProfileEnum, Optional ByRef MaxMin As MaxMinEnum = MaxMinEnum.MinFlag) As Single
         ' The pipe is looked up by its Number and the value is read in base units; callers
         ' apply the axis factor and offset.
-        Dim PipeTransientIndex As Integer = GetTransFileIndexFromTag(0, TransObjTypeEnum.TransObjTypePipe, PipeObj(PipeIndex).Number, 0)
+        Dim PipeTransientIndex As Integer = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeObj(PipeIndex).Number, 0)
 
         Return GlobalDeclarations.TransOutFile.GetMaxMinAxialPointValue(PipeTransientIndex, OutputParameter, PipeSeg, MaxMin, True, 0, -1, -1, -1, "None", True)
 

@@ -17,6 +17,37 @@ Module Graphics
         Return Twips / TwipsPerPixel
     End Function
 
+    ''' <summary>The pipe output parameters (SolveMod.PipeOutParamEnum) giving a profile parameter at a pipe's inlet and outlet.</summary>
+    Friend Structure PipeProfileParameter
+        Friend InletPipeOutputType As Integer
+        Friend OutletPipeOutputType As Integer
+    End Structure
+
+    ''' <summary>The pipe-end output parameters of a profile parameter; one without pipe-end results gives 0 (not applicable).</summary>
+    Friend ReadOnly Property PipeProfileParameters(ByVal Param As GraphProfileEnum) As PipeProfileParameter
+        Get
+            Dim InOut() As SolveMod.PipeOutParamEnum = {0, 0}
+            Select Case Param
+                Case GraphProfileEnum.GraphProfilePressureStatic : InOut = {PipeOutParamEnum.PStaticIn, PipeOutParamEnum.PStaticOut}
+                Case GraphProfileEnum.GraphProfilePressureStagnation : InOut = {PipeOutParamEnum.PStagIn, PipeOutParamEnum.PStagOut}
+                Case GraphProfileEnum.GraphProfileTemperatureStatic : InOut = {PipeOutParamEnum.TStaticIn, PipeOutParamEnum.TStaticOut}
+                Case GraphProfileEnum.GraphProfileTemperatureStagnation : InOut = {PipeOutParamEnum.TStagIn, PipeOutParamEnum.TStagOut}
+                Case GraphProfileEnum.GraphProfileDensityStatic : InOut = {PipeOutParamEnum.RhoIn, PipeOutParamEnum.RhoOut}
+                Case GraphProfileEnum.GraphProfileEnthalpyStagnation : InOut = {PipeOutParamEnum.HStagIn, PipeOutParamEnum.HStagOut}
+                Case GraphProfileEnum.GraphProfileMachNumber : InOut = {PipeOutParamEnum.MachIn, PipeOutParamEnum.MachOut}
+                Case GraphProfileEnum.GraphProfileVelocitySonic : InOut = {PipeOutParamEnum.SonicIn, PipeOutParamEnum.SonicOut}
+                Case GraphProfileEnum.GraphProfileVelocity : InOut = {PipeOutParamEnum.VelocityIn, PipeOutParamEnum.VelocityOut}
+                Case GraphProfileEnum.GraphProfileVolumetricFlowrate : InOut = {PipeOutParamEnum.VolFlowIn, PipeOutParamEnum.VolFlowOut}
+                Case GraphProfileEnum.GraphProfileMassFlowrate : InOut = {PipeOutParamEnum.MassFlow, PipeOutParamEnum.MassFlow}
+                Case GraphProfileEnum.GraphProfileCompressibilityFactor : InOut = {PipeOutParamEnum.ZIn, PipeOutParamEnum.ZOut}
+                Case GraphProfileEnum.GraphProfileFrictionFactor : InOut = {PipeOutParamEnum.FrictionFactor, PipeOutParamEnum.FrictionFactor}
+                Case GraphProfileEnum.GraphProfileViscosity : InOut = {PipeOutParamEnum.Viscosity, PipeOutParamEnum.Viscosity}
+                Case GraphProfileEnum.GraphProfileReynoldsNumber : InOut = {PipeOutParamEnum.Reynolds, PipeOutParamEnum.Reynolds}
+            End Select
+            Return New PipeProfileParameter With {.InletPipeOutputType = InOut(0), .OutletPipeOutputType = InOut(1)}
+        End Get
+    End Property
+
     ''' <summary>
     ''' A colour-map layer's evaluated parameter: the value for each pipe (by pipe index) in Units,
     ''' and whether the value is written on the workspace next to the pipe.

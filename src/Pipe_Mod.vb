@@ -47,6 +47,17 @@ Module Pipe_Mod
     Friend gePipeConstraintsComboText As String = GetGEPipeGridComboListText(geDialComboEnum.DialRadioReplaceCombo)
 
     ''' <summary>True when any pipe is flagged for automated sizing or costing (OptimizeFlag not 0).</summary>
+    ''' <summary>
+    ''' Which end of pipe PipeIndex touches junction JctIndex: 1 its inlet (a path through the
+    ''' junction reads the pipe in stored order), 2 its outlet (read in reverse), 0 neither.
+    ''' </summary>
+    Friend Function FindPipeEndpoint(ByVal PipeIndex As Integer, ByVal JctIndex As Integer) As Integer
+        If JctIndex < 1 Or JctIndex > MaxJctIndex Then Return 0
+        If PipeObj(PipeIndex).UpstreamJctLabel = JctObj(JctIndex).Number Then Return 1
+        If PipeObj(PipeIndex).DownstreamJctLabel = JctObj(JctIndex).Number Then Return 2
+        Return 0
+    End Function
+
     Friend Function IsAutomatedSizingUsedAny() As Boolean
         For iPipe As Integer = 1 To MaxPipeIndex
             If PipeObj(iPipe).OptimizeFlag <> 0 Then Return True

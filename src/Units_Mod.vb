@@ -126,6 +126,8 @@ Module Units_Mod
         Add(T, 43, "Btu/s-ft", UnitKind.Plain, {"Btu/s-ft|Btu/sec-ft", 1.0, "Btu/hr-ft", 1 / 3600.0, "W/m", BtuPerSecPerWatt / FeetPerMeter,
                                                 "kW/m", 1000 * BtuPerSecPerWatt / FeetPerMeter, "W/ft", BtuPerSecPerWatt})
         ' Specific heat and gas constant; no family number of the program's is known for it.
+        ' Enthalpy; no family number of the program's is known for it either.
+        Add(T, 102, "Btu/lbm", UnitKind.Plain, {"Btu/lbm", 1.0, "kJ/kg", 1 / 2.326, "J/kg", 0.001 / 2.326, "ft-lbf/lbm", 1 / FtLbfPerBtu})
         Add(T, 101, "Btu/lbm-R", UnitKind.Plain, {"Btu/lbm-R|Btu/lbm-F", 1.0, "ft-lbf/lbm-R", 1 / FtLbfPerBtu,
                                                   "kJ/kg-K|kJ/kg-C", 1 / (LbmPerKg * 1.055055853 * 1.8), "J/kg-K", 0.001 / (LbmPerKg * 1.055055853 * 1.8),
                                                   "cal/g-C", 1.0})
@@ -364,6 +366,18 @@ Module Units_Mod
 
     Friend Function Convert_To_lbm_ft3(ByVal UnitsText As String) As Double
         Return ToBase(8, UnitsText)
+    End Function
+
+    Friend Function Convert_From_lbm_ft3(ByVal UnitsText As String) As Double
+        Return 1 / ToBase(8, UnitsText)
+    End Function
+
+    Friend Function Convert_To_Btu_p_lbm(ByVal UnitsText As String) As Double
+        Return ToBase(102, UnitsText)
+    End Function
+
+    Friend Function Convert_From_Btu_p_lbm(ByVal UnitsText As String) As Double
+        Return 1 / ToBase(102, UnitsText)
     End Function
 
     Friend Function Convert_To_seconds(ByVal UnitsText As String) As Double
