@@ -40,7 +40,9 @@ Public Class ExampleARun
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' The output file reader keeps some of this file's layout after closing it: later runs get a new one.
         TransOutFile.CloseFile(True)
+        TransOutFile = New TransientOutputFile
         CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
         FORMMDI.Dispose()
         FORMMDI = Nothing
