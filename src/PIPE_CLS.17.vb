@@ -445,7 +445,7 @@ Partial Friend Class Pipe_Cls
                 If mvarThermal_RadialNodeType(Node) = ThermalRadialNodeType.SolidInterface AndAlso mvarThermal_InnerLayer(Node) = SolveMod.wallNodeEnum.wallNodePipe Then
                     PipeRadius = IDFeet(diaChangeEnum.diaSolverReduced) / 2
                     TraceRadius = PipeRadius
-                    If HTResistance(HTResistanceOrder(Node)).Applied <> 0 Then
+                    If HTResistance(HTResistanceOrder(2)).Applied <> 0 Then
                         TraceRadius += HTResistance(HTResistanceOrder(2))(diaChangeEnum.diaSolver)
                     End If
 

@@ -394,12 +394,12 @@ PipeElevError:
         End Get
         Set(value As Single)
             mvarHeatFluxWithConvection = value
-            ' This stays 0 unless the units are known and the model is one of the two
-            ' heat-flux-with-convection models. Set the model before this value or its units.
+            ' This stays 0 unless the units are known and the model is a heat-flux-with-convection
+            ' model or the heat trace (its flux). Set the model before this value or its units.
             mvarPipeHeatFluxWithConvection = 0
             If UnitsExist(mvarHeatFluxWithConvectionUnits) = True Then
                 Select Case HeatTransferModel
-                    Case HT.HeatFluxWithConvection, HT.HeatFluxWithConvection_Variable
+                    Case HT.HeatFluxWithConvection, HT.HeatFluxWithConvection_Variable, HT.Convection_HeatTrace
                         ' Convert_To_Btu_p_s_ft2 gives a per-second factor, and 3600 turns it into
                         ' per hour. For example, 1 Btu/s·ft2 becomes 3600 Btu/hr·ft2.
                         mvarPipeHeatFluxWithConvection = mvarHeatFluxWithConvection * Convert_To_Btu_p_s_ft2(mvarHeatFluxWithConvectionUnits) * 3600.0#
@@ -417,7 +417,7 @@ PipeElevError:
             mvarPipeHeatFluxWithConvection = 0
             If UnitsExist(mvarHeatFluxWithConvectionUnits) = True Then
                 Select Case HeatTransferModel
-                    Case HT.HeatFluxWithConvection, HT.HeatFluxWithConvection_Variable
+                    Case HT.HeatFluxWithConvection, HT.HeatFluxWithConvection_Variable, HT.Convection_HeatTrace
                         mvarPipeHeatFluxWithConvection = mvarHeatFluxWithConvection * Convert_To_Btu_p_s_ft2(mvarHeatFluxWithConvectionUnits) * 3600.0#
                 End Select
             End If

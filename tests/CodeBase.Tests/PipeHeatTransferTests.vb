@@ -69,8 +69,29 @@ Public Class PipeHeatTransferTests
         Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
     End Sub
 
-    <Fact>
-    Public Sub HotGasLeavesTheColdPipeCoolerAndTheWallLiesBetweenGasAndAmbient()
+    ''' <summary>
+    ''' The example's convection (8), and the same pipes with 100 Btu/hr-ft2 put on the outer
+    ''' surface (9), or by a heat trace between steel and insulation (10), or buried 3 ft deep in
+    ''' soil of 1 Btu/hr-ft-R (11).
+    ''' </summary>
+    <Theory>
+    <InlineData(GlobalDeclarations.HT.Convection)>
+    <InlineData(GlobalDeclarations.HT.Convection_HeatFlux)>
+    <InlineData(GlobalDeclarations.HT.Convection_HeatTrace)>
+    <InlineData(GlobalDeclarations.HT.BuriedPipe)>
+    Public Sub HotGasLeavesTheColdPipeCoolerAndTheWallLiesBetweenGasAndAmbient(ByVal Model As Integer)
+        For Each P As Pipe_Cls In PipeObj.Skip(1)
+            P.HeatTransferModel = Model
+            P.HeatFluxWithConvectionUnits = "Btu/hr-ft2"
+            P.HeatFluxWithConvection = 100
+            P.TraceType = TraceTypeEnum.Flux
+            If P.HeatTransferModel = GlobalDeclarations.HT.BuriedPipe Then
+                With P.HTResistance(6)
+                    .ConductivitySourceType = 0 : .Conductivity = 1 : .Thickness = 3
+                End With
+                P.PipeSoilDepthUnits = "feet"
+            End If
+        Next
         RunFromMenu()
         Dim Ambient As Double = PipeObj(1).AmbientTemperatureDegR
         ' 30 s is longer than the gas takes through pipe 1, so its outlet gas has been cooled by the run.
