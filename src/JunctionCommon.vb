@@ -582,7 +582,7 @@ Friend Class JunctionCommon
     End Sub
 
     ''' <summary>Index of the pipe (Kind -1) or junction (Kind 1) numbered Tag; 0 otherwise.</summary>
-    Private Shared Function EventObjectIndex(ByVal Kind As Integer, ByVal Tag As Integer) As Integer
+    Friend Shared Function EventObjectIndex(ByVal Kind As Integer, ByVal Tag As Integer) As Integer
         If Tag <= 0 Then Return 0
         If Kind < 0 Then Return FindPipeIndex(Tag)
         If Kind > 0 Then

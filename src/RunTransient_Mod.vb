@@ -6,7 +6,7 @@ Module RunTransient_Mod
     ''' <summary>
     ''' Shows a new progress window, fills the steady results the run starts from (the steady
     ''' solver stand-in), runs SolverGasTransLoop.RunSolverTransient on the open model, then posts
-    ''' the run's warnings and the junction event messages (in time order) to the window's message
+    ''' the run's warnings, the design-alert hits and the junction event messages (in time order) to the window's message
     ''' list. The window's title tells how the run ended. An error that escapes the run is shown
     ''' as the program's error message.
     ''' </summary>
@@ -36,7 +36,10 @@ Module RunTransient_Mod
             Dim Complete As Boolean = GlobalDeclarations.SolutionStage = SolutionStageEnum.TransientComplete
             Dim OutputKept As Boolean = Not Complete AndAlso CommonFiles.FileExists(ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileNameFullPath)
             If OutputKept Then SolverGasTransCalc.Set_GasTran_Warning_Flags()
-            If Complete OrElse OutputKept Then SolverGasTransLoop.Display_GasTran_Warnings()
+            If Complete OrElse OutputKept Then
+                SolverGasTransLoop.Display_GasTran_Warnings()
+                ComponentData.DesignAlertMgr.AddDAHitsToMessageManager()
+            End If
 
             Solver3.ClearTransientMessagesByTime()
             For Jct As Integer = 1 To MaxJctIndex

@@ -57,8 +57,12 @@ Module Solver3
                     If .EventParameter(EventIndex) = 31 Then
                         If .EventConditions(EventIndex) IsNot Nothing Then Conditions.AddRange(.EventConditions(EventIndex))
                     Else
+                        ' The run calls this before JunctionCommon.SetupTransientData turns the watched
+                        ' pipe and junction numbers into indexes, so the numbers are looked up here.
+                        Dim Kind As Integer = Junction_Mod.EventParameterType(.EventParameter(EventIndex))
                         Conditions.Add(New Events_Mod.EventCondition With {.Parameter = JctObj(Jct).EventParameter(EventIndex),
-                                       .FirstObjectIndex = JctObj(Jct).EventFirstObjectIndex(EventIndex), .SecondObjectIndex = JctObj(Jct).EventSecondObjectIndex(EventIndex)})
+                                       .FirstObjectIndex = JunctionCommon.EventObjectIndex(Kind, JctObj(Jct).SpecificJunctionType.EventFirstObject(EventIndex)),
+                                       .SecondObjectIndex = JunctionCommon.EventObjectIndex(Kind, JctObj(Jct).SpecificJunctionType.EventSecondObject(EventIndex))})
                     End If
                     For Each Condition As Events_Mod.EventCondition In Conditions
                         Dim OK As Boolean = True

@@ -553,10 +553,7 @@ Public Class TransientRunTests
     <InlineData("PressureKnownPeriodic")>
     Public Sub EachJunctionKindRunsToTheEndFromItsModelFile(ByVal Kind As String)
         BuildJunctionModel(Kind)
-        ' Saved and opened again (File > Save, File > Open), so the run reads every junction from the file.
-        Dim ModelFile As String = IO.Path.Combine(OutDir, Kind & ".xstm")
-        ModelFile_Mod.SaveModelFile(ModelFile)
-        ModelFile_Mod.OpenModelFile(ModelFile)
+        SaveAndReopen(Kind)
         RunFromMenu()
         Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
         ' Mass is conserved through the junction: what leaves pipe 1 enters the others (to the 0.01 % pressure
@@ -565,6 +562,80 @@ Public Class TransientRunTests
             Dim Out As Double = PipeObj(1).FlowUpSecNew(PipeObj(1).NSections)
             Assert.InRange(PipeObj(2).FlowUpSecNew(0), 0.995 * Out, 1.005 * Out)
         End If
+    End Sub
+
+    ''' <summary>File > Save and File > Open of the built model, so the run reads it from its file.</summary>
+    Private Shared Sub SaveAndReopen(ByVal Name As String)
+        Dim ModelFile As String = IO.Path.Combine(OutDir, Name & ".xstm")
+        ModelFile_Mod.SaveModelFile(ModelFile)
+        ModelFile_Mod.OpenModelFile(ModelFile)
+    End Sub
+
+    ''' <summary>Runs 0.3 s while the reservoir (J1) rises from 100 to 106 psia over the first 0.2 s.</summary>
+    Private Shared Sub RaiseTheReservoir()
+        ComponentData.TransientControl.StopTimeSeconds = 0.3
+        ComponentData.TransientControl.StopTime = 0.3
+        With JctObj(1).JPresKnown
+            .PctDependentValues = PercentDependentFlag.ValuesPercent
+            .TransientData(0).ResetNumYGroups(2)
+            .TransientData(0).XUnits = "seconds"
+            .TransientData(0).AddXYData(0, 100, 1, 1) : .TransientData(0).AddXYData(0, 100, 2, 1)
+            .TransientData(0).AddXYData(0.2, 106, 1, 2) : .TransientData(0).AddXYData(0.2, 100, 2, 2)
+        End With
+    End Sub
+
+    ''' <summary>The stored step at time T, and the static pressure at pipe 1's outlet there and one step before.</summary>
+    Private Shared Function OutletPressureAround(ByVal T As Single) As Double()
+        TransOutFile.OpenFile(False, -1, True, False)
+        Dim Times As Single() = Nothing
+        Dim P As Single() = History(transFilePipeEnum.transFilePipePressureStatic, 1, PipeObj(1).NSections, Times)
+        Dim i As Integer = Array.FindIndex(Times, 1, Function(X) Math.Abs(X - T) < 0.00001)
+        Return {P(i - 1), P(i)}
+    End Function
+
+    <Fact>
+    Public Sub TheReliefValveOpensWhenItsPipeEndPassesTheCrackPressure()
+        BuildJunctionModel("ReliefValve")
+        ' No flow at the start, so the closed valve sees no start-up surge.
+        PipeObj(1).InitialFlow = 0
+        JctObj(2).JReliefValve.CrackPressureSolver = 102
+        RaiseTheReservoir()
+        SaveAndReopen("Relief")
+        RunFromMenu()
+        Dim Opened = Assert.Single(JctObj(2).TransientMessages, Function(M) M.Value.Contains(" opened at Time"))
+        Dim P As Double() = OutletPressureAround(Opened.Key)
+        Assert.InRange(P(0), 100, 102)
+        Assert.InRange(P(1), 102, 103)
+    End Sub
+
+    <Fact>
+    Public Sub AnEventStartsWhenItsPressureCrossesTheThresholdAndItsMessageIsPosted()
+        BuildJunctionModel("ValveCv")
+        RaiseTheReservoir()
+        ' The valve closes over 0.05 s once the pressure at pipe 1's outlet is above 100 psia.
+        With JctObj(2).JValve
+            .JctHasEvents = True
+            .AbsoluteTime = TransientTypeEnum.TransientTypeSingleEvent
+            .EventParameter(0) = 1
+            .EventOperator(0) = JntEvtOprIncludesThresholdEnum.greater
+            .EventValueSolver(0) = 100
+            .EventFirstObject(0) = 1
+            .EventFirstLocation(0) = 2
+            .PctDependentValues = PercentDependentFlag.ValuesPercent
+            .TransientData(0).ResetNumYGroups(2)
+            .TransientData(0).XUnits = "seconds"
+            .TransientData(0).AddXYData(0, 100, 1, 1) : .TransientData(0).AddXYData(0, 100, 2, 1)
+            .TransientData(0).AddXYData(0.05, 0, 1, 2) : .TransientData(0).AddXYData(0.05, 100, 2, 2)
+        End With
+        SaveAndReopen("Event")
+        RunFromMenu()
+        Dim Started = Assert.Single(JctObj(2).TransientMessages, Function(M) M.Value.Contains("first event started"))
+        Assert.Contains(Started.Value, Window.LST_Message.Items.Cast(Of Object).Select(Function(Item) Item.ToString()))
+        Dim P As Double() = OutletPressureAround(Started.Key)
+        Assert.InRange(P(0), 97, 100)
+        Assert.InRange(P(1), 100, 101)
+        ' The event's data then closes the valve.
+        Assert.InRange(PipeObj(2).FlowUpSecNew(0), -0.05, 0.05)
     End Sub
 
 #End Region
