@@ -38,6 +38,10 @@ Module RunTransient_Mod
             If OutputKept Then SolverGasTransCalc.Set_GasTran_Warning_Flags()
             If Complete OrElse OutputKept Then
                 SolverGasTransLoop.Display_GasTran_Warnings()
+                ' The hits come back from the status records of the output file (opening it
+                ' brings the alert groups' object lists up to date, which clears their hits).
+                TransOutFile.ReadWHDesignAlertStatus()
+                TransOutFile.CloseFile(False)
                 ComponentData.DesignAlertMgr.AddDAHitsToMessageManager()
             End If
 

@@ -95,9 +95,14 @@ Public Class ExampleRunTests
     End Function
 
     <Fact>
-    Public Sub CompressorTripClosesTheCheckValveOnReverseFlowWhileTheControlValveHoldsItsSetPoint()
+    Public Sub TheCompressorGivesItsCurvesRiseAndItsTripClosesTheCheckValveWhileTheControlValveHoldsItsSetPoint()
         OpenCopy("c-compressor-check-control.xstm")
         RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+
+        ' At the start the compressor gives the rise of its curve, 60 - 0.15 Q^2 psid (Q in lbm/s).
+        Dim Q As Single = History(transFilePipeEnum.transFilePipeMassFlow, 1, PipeObj(1).NSections)(1)
+        Dim Rise As Double = History(transFilePipeEnum.transFilePipePressureStag, 2, 0)(1) - History(transFilePipeEnum.transFilePipePressureStag, 1, PipeObj(1).NSections)(1)
+        Assert.Equal(60 - 0.15 * Q ^ 2, Rise, 1)
 
         ' The compressor runs down from 0.5 s; the check valve closes once the flow into it turns back.
         Dim Times As Single() = Nothing
@@ -172,6 +177,71 @@ Public Class ExampleRunTests
         Assert.Equal(0, TransOutFile.RunCompleteStatus)
         Assert.Equal(LastStep, TransOutFile.GetActualNumTimeSteps())
         Assert.Equal(LastStep + 2, History(transFilePipeEnum.transFilePipePressureStatic, 1, 0).Length)
+    End Sub
+
+    <Fact>
+    Public Sub TheBlowdownTanksPressureFallsAndItsMassBalancesWhatLeft()
+        ' Example (b), the first second.
+        OpenCopy("b-tank-blowdown.xstm", Function(Text) WithSettings(Text, "StopTimeSeconds=1", "StopTime=1"))
+        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TransOutFile.OpenFile(False, -1, True, False)
+        Dim NumPoints As Long, Mass As Single() = Nothing, Pressure As Single() = Nothing, Times As Single() = Nothing
+        TransOutFile.GetRangeJunctionXStreamValues(transJctOutEnum.transJctOutFiniteTankMass, 1, NumPoints, Mass, 0, -1, 0, Integer.MaxValue, "None", True, True, Times)
+        TransOutFile.GetRangeJunctionXStreamValues(transJctOutEnum.transJctOutFiniteTankPressureStag, 1, NumPoints, Pressure, 0, -1, 0, Integer.MaxValue, "None", True)
+        Dim Last As Integer = CInt(NumPoints)
+        Assert.True(Pressure(Last) < Pressure(1) - 5, "tank pressure " & Pressure(1) & " to " & Pressure(Last))
+        ' What left through both pipes' tank ends, summed over the steps, is the mass the tank lost.
+        Dim Orifice As Single() = History(transFilePipeEnum.transFilePipeMassFlow, 1, 0)
+        Dim Relief As Single() = History(transFilePipeEnum.transFilePipeMassFlow, 2, 0)
+        Dim Left As Double = 0
+        For i As Integer = 2 To Last
+            Left += (Orifice(i - 1) + Orifice(i) + Relief(i - 1) + Relief(i)) / 2 * (Times(i) - Times(i - 1))
+        Next
+        Assert.InRange(Mass(1) - Mass(Last), 0.98 * Left, 1.02 * Left)
+    End Sub
+
+    <Fact>
+    Public Sub ACrossedDesignAlertLimitIsPostedWithItsTimeAndReadBackFromTheOutputFile()
+        ' Example (a) with the pipes' high pressure alert at 103 psia: the closing valve passes it.
+        OpenCopy("a-reservoir-valve.xstm", Function(Text) Text.Replace("1,Pipe pressure limits,100,0,2,10,1,150,psia", "1,Pipe pressure limits,100,0,2,10,1,103,psia"))
+        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        Dim Hit As MessageMgr = Assert.Single(MessageManager.Messages, Function(M) M.MessageType = MessageMgr.messageTypeEnum.DesignAlertExceeded)
+
+        ' The time posted is the first stored step at which a station of pipe 1 is above 103 psia.
+        Dim Times As Single() = Nothing
+        Dim Stations As New List(Of Single())
+        For s As Integer = 0 To PipeObj(1).NSections
+            Stations.Add(History(transFilePipeEnum.transFilePipePressureStatic, 1, s, Times))
+        Next
+        Dim First As Integer = Enumerable.Range(1, Times.Length - 1).First(Function(i) Stations.Any(Function(P) P(i) > 103))
+        Assert.Equal("Design alert: P1 exceeded " & ComponentData.DesignAlertMgr.DesignAlertSet(1).DesignAlertParam(1).GetDisplayString() & " at " & CommonStrings.ToSTR(Times(First)) & " seconds", Hit.Text.Substring(0, Hit.Text.LastIndexOf(" (")))
+
+        ' The status records of the output file give the same hit again.
+        ComponentData.DesignAlertMgr.ReMapAllObjectsAndSets()
+        MessageManager.ClearMessages()
+        TransOutFile.ReadWHDesignAlertStatus()
+        ComponentData.DesignAlertMgr.AddDAHitsToMessageManager()
+        Assert.Equal(Hit.Text, Assert.Single(MessageManager.Messages).Text)
+    End Sub
+
+    <Fact>
+    Public Sub AForceSetsMaximumAndMinimumAreWrittenAndReadBack()
+        OpenCopy("a-reservoir-valve.xstm")
+        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        Dim FS As ForceSet = ForceSetManager(1)
+        Dim Run As Single()() = {FS.MaxForceIncludes.ToArray(), FS.MaxForceTimeIncludes.ToArray(), FS.MinForceIncludes.ToArray(), FS.MinForceTimeIncludes.ToArray()}
+        Array.Clear(FS.MaxForceIncludes, 0, 4) : Array.Clear(FS.MinForceIncludes, 0, 4)
+
+        TransOutFile.OpenFile(False, -1, True, False)
+        Assert.Equal(Run, {FS.MaxForceIncludes, FS.MaxForceTimeIncludes, FS.MinForceIncludes, FS.MinForceTimeIncludes})
+        ' They are the extremes of the force history the file holds (no friction or momentum part).
+        Dim NumPoints As Long, Force As Single() = Nothing, Times As Single() = Nothing
+        TransOutFile.GetRangeForceValues(NumPoints, False, False, 1, Force, 0, ComponentData.TransientControl.StopTimeSeconds, True, Times)
+        Dim Values As Single() = Force.Skip(1).Take(CInt(NumPoints)).ToArray()
+        Assert.NotEqual(Values.Max(), Values.Min())
+        Assert.Equal(Values.Max(), FS.MaxForceIncludes(0))
+        Assert.Equal(Values.Min(), FS.MinForceIncludes(0))
+        Assert.Equal(Times(Array.IndexOf(Values, Values.Max()) + 1), FS.MaxForceTimeIncludes(0), 4)
     End Sub
 
 End Class
