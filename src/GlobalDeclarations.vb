@@ -312,7 +312,12 @@ Module GlobalDeclarations
         solverValueTypeXTS
     End Enum
 
+    ''' <summary>
+    ''' Steady values along a pipe, stored as the output file's axial points in this order. They
+    ''' count from 1 (the reader takes parameter n from block n - 1) and the distance X is 1.
+    ''' </summary>
     Friend Enum PipeInternalParameters
+        PIPE_INTERNAL_X = 1
         PIPE_INTERNAL_A
         PIPE_INTERNAL_CP
         PIPE_INTERNAL_FF
@@ -338,7 +343,6 @@ Module GlobalDeclarations
         PIPE_INTERNAL_T_OUT_SURF
         PIPE_INTERNAL_U_TOT
         PIPE_INTERNAL_V
-        PIPE_INTERNAL_X
         PIPE_INTERNAL_Z
     End Enum
 

@@ -35,6 +35,14 @@ Friend Class Graph_UC
         Tuple.Create("Reynolds Number", transFilePipeEnum.transFilePipeReynoldsNum, {""}),
         Tuple.Create("Elevation", transFilePipeEnum.transFilePipeElevation, {"feet", "meters"})}
 
+    ''' <summary>The parameters of the steady results kept in the output file (axial points), drawn by PlotProfileSteady: name, parameter, units.</summary>
+    Private Shared ReadOnly SteadyParameters() As Tuple(Of String, GraphProfileEnum, String()) = {
+        Tuple.Create("Steady Static Pressure", GraphProfileEnum.GraphProfilePressureStatic, {"psia", "psig", "bar", "kPa"}),
+        Tuple.Create("Steady Static Temperature", GraphProfileEnum.GraphProfileTemperatureStatic, {"deg. F", "deg. R", "deg. C", "K"}),
+        Tuple.Create("Steady Velocity", GraphProfileEnum.GraphProfileVelocity, {"feet/sec", "meters/sec"}),
+        Tuple.Create("Steady Mach Number", GraphProfileEnum.GraphProfileMachNumber, {""}),
+        Tuple.Create("Steady Static Density", GraphProfileEnum.GraphProfileDensityStatic, {"lbm/ft3", "kg/m3"})}
+
     ''' <summary>The junction time-history parameters: name, parameter, units.</summary>
     Private Shared ReadOnly JctParameters() As Tuple(Of String, transJctOutEnum, String) = {
         Tuple.Create("Static Pressure In", transJctOutEnum.transJctOutAllPStaticIn, "psia"),
@@ -79,6 +87,9 @@ Friend Class Graph_UC
         For Each P In Parameters
             cboParam.Items.Add(P.Item1)
         Next
+        For Each P In SteadyParameters
+            cboParam.Items.Add(P.Item1)
+        Next
         For Each P In JctParameters
             cboJctParam.Items.Add(P.Item1)
         Next
@@ -101,7 +112,7 @@ Friend Class Graph_UC
     ''' <summary>The profile parameter's units in the units list.</summary>
     Private Sub FillUnits()
         cboUnits.Items.Clear()
-        cboUnits.Items.AddRange(Parameters(Math.Max(cboParam.SelectedIndex, 0)).Item3)
+        cboUnits.Items.AddRange(If(cboParam.SelectedIndex >= Parameters.Length, SteadyParameters(cboParam.SelectedIndex - Parameters.Length).Item3, Parameters(Math.Max(cboParam.SelectedIndex, 0)).Item3))
         cboUnits.SelectedIndex = 0
     End Sub
 
@@ -184,7 +195,9 @@ Friend Class Graph_UC
     ''' <summary>
     ''' Plots the profile along the checked pipes: GraphTransient.SetupGraph, PlotProfile (which
     ''' fills the points and calls LoadChart) and SetupMaxMinScale. WithStep adds the line of the
-    ''' stored step nearest Time. False when nothing could be plotted (the reason is shown).
+    ''' stored step nearest Time. A steady-results parameter is drawn by SetupGraphSteady and
+    ''' PlotProfileSteady instead: its steady line and design-alert limits, on an axis fitted to them.
+    ''' False when nothing could be plotted (the reason is shown).
     ''' </summary>
     Friend Function PlotProfile(ByVal WithStep As Boolean, ByVal Time As Single) As Boolean
         If Not OpenOutputFile() Then
@@ -195,13 +208,14 @@ Friend Class Graph_UC
         For Each i As Integer In lstPipes.CheckedIndices
             Tags.Add(PipeObj(i + 1).Number)
         Next
-        Dim Param As Tuple(Of String, transFilePipeEnum, String()) = Parameters(cboParam.SelectedIndex)
+        Dim SteadyResults As Boolean = cboParam.SelectedIndex >= Parameters.Length
+        Dim ParamName As String = cboParam.Text
         Dim Lines As New List(Of paramValEnum) From {paramValEnum.paramValMax}
         Dim Names As New List(Of String) From {""}
-        If chkMax.Checked Then Lines.Add(paramValEnum.paramValMax) : Names.Add("Maximum")
-        If chkMin.Checked Then Lines.Add(paramValEnum.paramValMin) : Names.Add("Minimum")
-        If chkSteady.Checked Then Lines.Add(paramValEnum.paramValSteadyState) : Names.Add("Steady")
-        If WithStep Then Lines.Add(paramValEnum.paramValAnimateOutfile) : Names.Add("Time step")
+        If chkMax.Checked And Not SteadyResults Then Lines.Add(paramValEnum.paramValMax) : Names.Add("Maximum")
+        If chkMin.Checked And Not SteadyResults Then Lines.Add(paramValEnum.paramValMin) : Names.Add("Minimum")
+        If chkSteady.Checked Or SteadyResults Then Lines.Add(paramValEnum.paramValSteadyState) : Names.Add("Steady")
+        If WithStep And Not SteadyResults Then Lines.Add(paramValEnum.paramValAnimateOutfile) : Names.Add("Time step")
         If chkAlerts.Checked Then
             Lines.Add(paramValEnum.paramValDesignAlertMax) : Names.Add("Design alert max")
             Lines.Add(paramValEnum.paramValDesignAlertMin) : Names.Add("Design alert min")
@@ -219,7 +233,11 @@ Friend Class Graph_UC
                 ShowStatus("Check at least one line to plot.")
                 Return False
             End If
-            .SetupGraph(Param.Item2, "feet", cboUnits.Text, False)
+            If SteadyResults Then
+                .SetupGraphSteady(SteadyParameters(cboParam.SelectedIndex - Parameters.Length).Item2, "feet", cboUnits.Text, False)
+            Else
+                .SetupGraph(Parameters(cboParam.SelectedIndex).Item2, "feet", cboUnits.Text, False)
+            End If
             .SetupGraph(CType(-1, transFilePipeEnum), "", "", True)
             .ProfilePlots = Lines
             .ProfileGroups = New List(Of Integer) From {1}
@@ -234,20 +252,20 @@ Friend Class Graph_UC
             .SetupProfileOffsets()
             Dim Alerts(3) As String
             GraphAxisY.WholeRange.Auto = True
-            .PlotProfile(Time, -1, True, Alerts, 0, False)
+            If SteadyResults Then .PlotProfileSteady(Time, -1, True, Alerts, 0, False) Else .PlotProfile(Time, -1, True, Alerts, 0, False)
             For i As Integer = 1 To Math.Min(Names.Count - 1, GRA_Data.Series.Count)
                 GRA_Data.Series(i - 1).Name = Names(i)
                 If Lines(i) = paramValEnum.paramValDesignAlertMax Or Lines(i) = paramValEnum.paramValDesignAlertMin Then GRA_Data.Series(i - 1).View.Color = Color.Gray
             Next
-            .SetupMaxMinScale(GRA_Data, ProfilePlotTypeEnum.pDS_PlotProfile)
+            If SteadyResults Then GraphSetMinMaxReset(GRA_Data) Else .SetupMaxMinScale(GRA_Data, ProfilePlotTypeEnum.pDS_PlotProfile)
         End With
         GRA_Data.Diagram.AxisX.Title.Text = "Length along path (feet)"
-        GRA_Data.Diagram.AxisY.Title.Text = Param.Item1 & If(cboUnits.Text = "", "", " (" & cboUnits.Text & ")")
+        GRA_Data.Diagram.AxisY.Title.Text = ParamName & If(cboUnits.Text = "", "", " (" & cboUnits.Text & ")")
         GRA_Data.Diagram.AxisX.ConstantLines.Clear()
         For Each Label As JunctionLabelData In JunctionLabels
             GRA_Data.Diagram.AxisX.ConstantLines.Add(New ConstantLine("J" & JctObj(CInt(Label.JctIndex)).Number, Label.XValue))
         Next
-        Dim Status As String = Param.Item1 & " along " & String.Join(", ", Tags.Select(Function(T) "P" & T))
+        Dim Status As String = ParamName & " along " & String.Join(", ", Tags.Select(Function(T) "P" & T))
         If WithStep Then Status &= " at " & (TransOutFile.GetStartTimeSecondsForData + TransOutFile.GetNearestTimeStepInFile(Time) * TransOutFile.GetTimeStepSecondsForData).ToString("0.####") & " s"
         For Each S As Series In GRA_Data.Series
             If S.View.Color = Color.Gray AndAlso S.Points.Any(Function(P) Not Double.IsNaN(P.Values(0))) Then Status &= "; " & S.Name & " (gray)"
@@ -311,6 +329,10 @@ Friend Class Graph_UC
     Friend Sub PlotPipeHistory()
         If Not OpenOutputFile() OrElse cboHistPipe.SelectedIndex < 0 Then
             ShowStatus("There is no transient output file for this model. Run the transient (Analysis > Run Transient) first.")
+            Return
+        End If
+        If cboParam.SelectedIndex >= Parameters.Length Then
+            ShowStatus("A steady result has no time history: pick a transient parameter.")
             Return
         End If
         Dim Pipe As Pipe_Cls = PipeObj(cboHistPipe.SelectedIndex + 1)

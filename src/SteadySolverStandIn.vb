@@ -67,6 +67,7 @@ Module SteadySolverStandIn
                 Dim A As Double = .Area(diaChangeEnum.diaSolverReduced)
                 Dim MassFlow As Double = InitialMassFlow(Pipe, (P(UpJ) + P(DnJ)) / 2, (T(UpJ) + T(DnJ)) / 2)
                 ActualPipeResultsSegments(Pipe) = SegmentsPerPipe
+                .NumCompSections = SegmentsPerPipe
                 For i As Integer = 0 To SegmentsPerPipe
                     Dim f As Double = i / SegmentsPerPipe
                     Dim Pt As New PipeResultsType With {.X = f * PipeObj(Pipe).LengthTotalFeet, .p = P(UpJ) + f * (P(DnJ) - P(UpJ)), .T = T(UpJ) + f * (T(DnJ) - T(UpJ))}

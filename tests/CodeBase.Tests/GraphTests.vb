@@ -99,14 +99,20 @@ Public Class GraphTests
         Assert.Equal({0.0F, 1000.0F, 1500.0F}, Graph.JunctionLabels.Select(Function(L) L.XValue).OrderBy(Function(X) X).ToArray)
     End Sub
 
-    <Fact>
-    Public Sub SteadyProfileFallsInTheFlowDirection()
-        Dim Steady As Series = Profile(0, False, False, True, False)("Steady")
+    ''' <summary>The steady line of the transient's static pressure (PlotProfile) and of the steady results' (PlotProfileSteady, from the file's axial points).</summary>
+    <Theory>
+    <InlineData(0)>
+    <InlineData(12)>
+    Public Sub SteadyProfileFallsInTheFlowDirection(ByVal Parameter As Integer)
+        Dim Steady As Series = Profile(Parameter, False, False, True, False)("Steady")
         Dim Values As Double() = Steady.Points.Select(Function(P) P.Values(0)).ToArray
         For i As Integer = 1 To Values.Length - 1
             Assert.True(Values(i) <= Values(i - 1) + 0.001, "point " & i & " rises")
         Next
         Assert.True(Values.First - Values.Last > 5, "from the 100 psia supply towards the 90 psia receiver")
+        Assert.InRange(Values.First, 95, 100.01)
+        Assert.InRange(Values.Last, 89.5, 95)
+        Assert.Equal(1500.0, Steady.Points.Last.NumericalArgument, 2)
     End Sub
 
     <Fact>
