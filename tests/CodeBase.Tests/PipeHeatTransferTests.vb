@@ -136,6 +136,9 @@ Public Class PipeHeatTransferTests
         ' The file's table: 0.025 Btu/hr-ft-R at 200 deg. F and 0.032 at 400 deg. F; saved and opened again.
         ModelFile_Mod.SaveModelFile(Path.Combine(Folder, "saved.xstm"))
         ModelFile_Mod.OpenModelFile(Path.Combine(Folder, "saved.xstm"))
+        ModelFile_Mod.SaveModelFile(Path.Combine(Folder, "again.xstm"))
+        Assert.Equal(File.ReadAllText(Path.Combine(Folder, "saved.xstm")), File.ReadAllText(Path.Combine(Folder, "again.xstm")))
+        Assert.Contains("Insulation,Mineral Wool,deg. F,", File.ReadAllText(Path.Combine(Folder, "again.xstm")))
         SolveMod.ConductivityObj.SetupObj()
         Dim T250F As Single = 709.67F, T200F As Single = 659.67F
         Assert.Equal(0.02675, PipeObj(1).WallConductivity(3, T250F), 5)
