@@ -103,7 +103,6 @@ Module SteadySolverStandIn
     Private Function SetSteadyWallTemperatures(ByVal Pipe As Integer, ByVal MassFlow As Double, ByVal Area As Double) As Double
         With PipeObj(Pipe)
             .PipeWallHT = New PipeHeatTransfer With {.NumSections = SegmentsPerPipe}
-            .NumCompSections = SegmentsPerPipe
             Dim Layers As New List(Of Integer)
             For Order As Integer = 2 To 5
                 Dim Slot As Integer = .HTResistanceOrder(Order)
