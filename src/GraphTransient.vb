@@ -943,7 +943,9 @@ Friend Class GraphTransient
                                     ' transient. For mass flow, volume flow, velocity and
                                     ' Reynolds number outside the discrete gas-vapor model,
                                     ' the upstream value becomes the line's point and the
-                                    ' downstream value goes into ExtraPoints at the same X.
+                                    ' downstream value goes into ExtraPoints at the same X; the
+                                    ' output file keeps one value per section, so there is no
+                                    ' downstream point (StoredFlowParam).
                                     Case paramValEnum.paramValMax, paramValEnum.paramValMin
                                         Select Case ProfilePlots(FlowPathIndex)
                                             Case paramValEnum.paramValMax : tempMaxMin = MaxMinEnum.MaxFlag

@@ -106,7 +106,8 @@ Friend Class Graph_UC
         If cboHistPipe.Items.Count > 0 Then cboHistPipe.SelectedIndex = 0
         If cboHistJct.Items.Count > 0 Then cboHistJct.SelectedIndex = 0
         GraphGrTransObj.FRMGraph = Me
-        If Not OpenOutputFile() Then ShowStatus("There is no transient output file for this model. Run the transient (Analysis > Run Transient) first.")
+        ' With an output file the window opens on the profile along all the pipes (when they form a path).
+        PlotProfile(False, 0)
     End Sub
 
     ''' <summary>The profile parameter's units in the units list.</summary>

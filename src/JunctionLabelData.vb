@@ -7,14 +7,11 @@ Friend Class JunctionLabelData
     ''' <summary>The junction's index in JctObj, as text.</summary>
     Friend JctIndex As String
     Friend XValue As Single
-    ''' <summary>The column before the labelled point.</summary>
-    Friend PreviousColumn As Integer
     Friend XSeriesIndex As Integer
 
     Friend Sub New(ByVal JctIndex As String, ByVal Column As Integer, ByVal PreviousColumn As Integer, ByVal SeriesIndex As Integer)
         Me.JctIndex = JctIndex
         XValue = Column
-        Me.PreviousColumn = PreviousColumn
         XSeriesIndex = SeriesIndex
     End Sub
 
