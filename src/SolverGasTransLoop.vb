@@ -1396,9 +1396,10 @@ Module SolverGasTransLoop
             startingTimeStep = CInt(GlobalDeclarations.Checkpoint.AnalysisData.CurrentStep + 1)
             ' If the checkpoint file is to be appended to the OUT file of a previous run
             If GlobalDeclarations.CheckpointAppendMode Then
-                ' In append mode the last step counts from StartTimeSeconds. With start 0, a
-                ' 0.5 s step and a 10 s stop, the last step is floor(10 / 0.5) = 20.
-                endingTimeStep = CInt(Math.Floor((CheckpointStopTimeSeconds - ComponentData.TransientControl.StartTimeSeconds) / ComponentData.TransientControl.TimeStepSeconds))
+                ' In append mode the last step counts from StartTimeSeconds, rounded to the
+                ' nearest whole step as TotalTimeSteps is, so the run ends where the run done in
+                ' one go ends. With start 0, a 0.5 s step and a 10 s stop, the last step is 20.
+                endingTimeStep = CInt(CommonNumbers.NearLong((CheckpointStopTimeSeconds - ComponentData.TransientControl.StartTimeSeconds) / ComponentData.TransientControl.TimeStepSeconds))
                 GlobalDeclarations.TransOutFile.SetupForCheckpointContinuation()
             Else ' checkpoint file standalone
                 ' A standalone file counts from the checkpoint time. With the checkpoint at

@@ -500,10 +500,10 @@ Partial Friend Class TransientOutputFile
                     If CheckpointIsActive Then
                         StopTime = CheckpointStopTimeSeconds
                         If CheckpointAppendMode Then
-                            ' In append mode steps are counted from the original start time, and
-                            ' Floor drops a partial last step. For example, start 0, stop 2.005
-                            ' and step 0.01 give 200 steps.
-                            NumTimeSteps = Math.Floor((CheckpointStopTimeSeconds - ComponentData.TransientControl.StartTimeSeconds) / ComponentData.TransientControl.TimeStepSeconds)
+                            ' In append mode steps are counted from the original start time and
+                            ' rounded to the nearest whole step, as the run's TotalTimeSteps is.
+                            ' For example, start 0, stop 2.004 and step 0.01 give 200 steps.
+                            NumTimeSteps = CommonNumbers.NearLong((CheckpointStopTimeSeconds - ComponentData.TransientControl.StartTimeSeconds) / ComponentData.TransientControl.TimeStepSeconds)
                             NumDataSets = (NumTimeSteps / ComponentData.TransientControl.Frequency) + 1
                         Else
 

@@ -149,15 +149,25 @@ Public Class ExampleRunTests
 
     <Fact>
     Public Sub ARunContinuedFromItsCheckpointEndsAsTheRunDoneInOneGo()
-        ' Example (a) at 20 sections (0.044 s steps, 68 of them): checkpoints at step 30, every
-        ' 20 steps, at 1 s, for the last 2 steps and at the end.
+        ' Example (a) at 20 sections: checkpoints at step 30, every 20 steps, at 1 s, for the last
+        ' 2 steps and at the end.
         Dim Model As String = OpenCopy("a-reservoir-valve.xstm", Function(Text) WithSettings(Text, "Minimum Sections In Shortest Pipe=20",
             "CheckpointCreateAtStepOpt=1", "CheckpointSpecifiedStep=30", "CheckpointCreateAtPeriodicStepOpt=1", "CheckpointSpecifiedStepInterval=20",
             "CheckpointCreateAtTimeOpt=1", "CheckpointSpecifiedTime=1", "CheckpointCreateForFinalStepsOpt=1", "CheckpointSpecifiedFinalStepCount=2",
             "CheckpointWriteAtEndOfRun=1"))
+        ' A first run gives the time step; the stop time is then put 0.7 of a step past step 150
+        ' (about 1.5 s), so the run's 151 steps end past the stop time.
+        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        Dim StopTime As String = (150.7 * ComponentData.TransientControl.TimeStepSeconds).ToString(Globalization.CultureInfo.InvariantCulture)
+        File.WriteAllText(Model, WithSettings(File.ReadAllText(Model), "StopTimeSeconds=" & StopTime, "StopTime=" & StopTime))
+        For Each OldFile As String In Directory.GetFiles(Folder, "*.chk")
+            File.Delete(OldFile)
+        Next
+        ModelFile_Mod.OpenModelFile(Model)
         RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim OneGo As Double() = EndState()
         Dim LastStep As Integer = CInt(ComponentData.TransientControl.TotalTimeSteps)
+        Assert.Equal(151, LastStep)
         Dim TimeStep As Double = ComponentData.TransientControl.TimeStepSeconds
         Dim Written As String() = Directory.GetFiles(Folder, "*.chk").Select(Function(F) Path.GetFileName(F)).ToArray()
         Dim AtTime As Checkpoint = Checkpoint.ReadCheckpointFile(Directory.GetFiles(Folder, "*_Step" & CInt(Math.Floor(1 / TimeStep)) - 1 & ".chk").Concat(
