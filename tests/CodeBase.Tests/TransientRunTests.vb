@@ -505,6 +505,17 @@ Public Class TransientRunTests
     End Sub
 
     <Fact>
+    Public Sub OnErrorCheckpointsReachDiskOnlyWhenTheRunStopsEarly()
+        BuildModelA(1.2F, 50)
+        ComponentData.TransientControl.CheckpointCreateAtStepOpt = ComponentData.CheckpointDiagFreq.OnError
+        ComponentData.TransientControl.CheckpointSpecifiedStep = 10
+        RunFromMenu()
+        Assert.Empty(IO.Directory.GetFiles(OutDir, "*.chk"))
+        RunCancelledAt(40, SolverErrorEnum.CANCEL_SOLVER_KEEP_OUTPUT)
+        Assert.Equal("TransientRunTest_1_Step10.chk", IO.Path.GetFileName(Assert.Single(IO.Directory.GetFiles(OutDir, "*.chk"))))
+    End Sub
+
+    <Fact>
     Public Sub AnErrorEndsInTheProgramsErrorMessage()
         BuildModelA(0.04F, 10)
         ' A state model the program's own gas model does not have.
