@@ -261,14 +261,14 @@ Public Class TransientRunTests
                     .LossType = LossTypeEnum.KFactor
                     .LossValue(diaChangeEnum.diaInput) = 1
                 End With
-            Case "Valve", "ValveCv", "ValveKv", "ValveVentedExit"
+            Case "Valve", "ValveCv", "ValveKv", "ValveVentedExit", "ValveCvVentedExit"
                 With AddJct(2, JunctionTypes.jnctypVALVE).JValve
-                    .LossType = If(Kind = "ValveCv", LossTypeEnum.Cv, If(Kind = "ValveKv", LossTypeEnum.Kv, LossTypeEnum.KFactor))
+                    .LossType = If(Kind.StartsWith("ValveCv"), LossTypeEnum.Cv, If(Kind = "ValveKv", LossTypeEnum.Kv, LossTypeEnum.KFactor))
                     .LossValue(diaChangeEnum.diaInput) = 3
                     .SteadyCv = 500
                     .SteadyKv = 430
                     .XT(diaChangeEnum.diaInput) = 0.7
-                    If Kind = "ValveVentedExit" Then
+                    If Kind.EndsWith("VentedExit") Then
                         .ExitType = ExitTypeEnum.Vented
                         .BackPressureSolver = 95
                         .BackTemperature = 530
@@ -556,6 +556,7 @@ Public Class TransientRunTests
     <InlineData("ValveCv")>
     <InlineData("ValveKv")>
     <InlineData("ValveVentedExit")>
+    <InlineData("ValveCvVentedExit")>
     <InlineData("ControlValveSustaining")>
     <InlineData("ControlValveFlow")>
     <InlineData("ControlValveDifferential")>
