@@ -42,6 +42,25 @@ Friend Class AFTListBox
     End Sub
 End Class
 
+''' <summary>
+''' The list box of the program's dialogs (the bill of materials): an AFTListBox filled by
+''' RENVEVIAListAdd, which remembers the index selected last.
+''' </summary>
+Friend Class RENVEVIAListBox
+    Inherits AFTListBox
+
+    Friend Property SelectedIndexLast As Integer
+
+    Friend Sub RENVEVIAListAdd(ByVal Text As String, ByVal Value As Integer)
+        AFTListAdd(Text, Value)
+    End Sub
+
+    Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
+        If SelectedIndex >= 0 Then SelectedIndexLast = SelectedIndex
+        MyBase.OnSelectedIndexChanged(e)
+    End Sub
+End Class
+
 ''' <summary>Checked list box filled like AFTListBox.</summary>
 Friend Class AFTCheckedListBox
     Inherits CheckedListBox

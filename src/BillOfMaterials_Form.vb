@@ -69,9 +69,6 @@ Friend Class BillOfMaterials_Form
             Err.Clear()
             Exit Sub
         End If
-        ' With no arguments, every file opened through FileOpen is closed, so the number from
-        ' FreeFile is not tied to a stale handle.
-        FileClose()
         Cursor.Current = Cursors.WaitCursor
         FileNum = FreeFile()
         FileOpen(FileNum, FORMMDI.CMDialogSave.FileName(), OpenMode.Output)
@@ -583,7 +580,57 @@ Friend Class BillOfMaterials_Form
         Next I
     End Sub
 
+    ''' <summary>
+    ''' A junction bend carries a K factor and no elbow type, so junction bends (type 6) are
+    ''' listed on the "None" pass (ElbowType 3). Category 1 additional losses are matched by type
+    ''' name.
+    ''' </summary>
     Private Sub CreateBendData(ByRef InfoString() As String, ByRef InfoIndex As Integer, ByVal ElbowType As Integer, ByVal LossTypeString As String)
+        Dim I, IT, EndIndex As Integer
+        Dim BDValues(10000) As Single
+        Dim BDStrings(10000) As String
+        If EXE_Mode Then On Error Resume Next
+        EndIndex = 0
+        If ElbowType = 3 Then
+            For I = 1 To MaxJctIndex
+                If JctObj(I).JctType = 6 Then
+                    EndIndex = EndIndex + 1
+                    IT = PipeIndexFromTag(System.Math.Abs(JctObj(I).PipeNumber(1)))
+                    BDValues(EndIndex) = PipeObj(IT).IDFeet(diaChangeEnum.diaInput)
+                    If JctObj(I).CustomName = "None" Then
+                        BDStrings(EndIndex) = ToSTR(PipeObj(IT).ID) & " " & PipeObj(IT).IDUnits
+                    Else
+                        BDStrings(EndIndex) = ToSTR(PipeObj(IT).ID) & " " & PipeObj(IT).IDUnits & " " & JctObj(I).CustomName
+                    End If
+                End If
+            Next I
+        End If
+        Dim J, I1 As Integer
+        Dim PipeFtgLoss As PipeFittingLoss
+        If Not EmptyString(LossTypeString) Then
+            For I = 1 To MaxPipeIndex
+                If PipeObj(I).AddLossObj.NumAddLosses > 0 Then
+                    PipeFtgLoss = PipeObj(I).AddLossObj
+                    For J = 1 To PipeFtgLoss.NumAddLosses
+                        If PipeFtgLoss(J) = 1 Then
+                            If AddLossMgr.AddLossItem(PipeFtgLoss.LossIndex(J)).AddLossType = LossTypeString Then
+                                For I1 = 1 To PipeFtgLoss.Quantity(J)
+                                    EndIndex = EndIndex + 1
+                                    BDValues(EndIndex) = PipeObj(I).IDFeet(diaChangeEnum.diaInput)
+                                    BDStrings(EndIndex) = ToSTR(PipeObj(I).ID) & " " & PipeObj(I).IDUnits
+                                Next I1
+                            End If
+                        End If
+                    Next J
+                    PipeFtgLoss = Nothing
+                End If
+            Next I
+        End If
+        SortSingleArrayWithStringDescending(BDValues, BDStrings, EndIndex)
+        InfoIndex = EndIndex
+        For I = 1 To InfoIndex
+            InfoString(I) = BDStrings(I)
+        Next I
     End Sub
 
     ''' <summary>

@@ -109,4 +109,10 @@ Module CommonControls
         Window.Font = New Font(SystemFonts.MessageBoxFont.FontFamily, Window.Font.SizeInPoints, Window.Font.Style)
     End Sub
 
+    ''' <summary>Gives a dialog the main window's icon; Style 0, a plain dialog, also the standard control colour.</summary>
+    Friend Sub SetFormStyles(ByVal Window As Form, ByVal Style As Integer)
+        If FORMMDI IsNot Nothing Then Window.Icon = FORMMDI.Icon
+        If Style = 0 Then Window.BackColor = SystemColors.Control
+    End Sub
+
 End Module

@@ -119,4 +119,9 @@ Module Common_Mod
         Return 0
     End Function
 
+    ''' <summary>The text of a file-dialog or file error number, for the message that reports it.</summary>
+    Friend Function CMDialogErrorCheck(ByVal ErrNumber As Integer) As String
+        Return ErrorToString(ErrNumber)
+    End Function
+
 End Module

@@ -891,6 +891,28 @@ Module ComponentData
                     .AddLossType = CStr(Items(i, 2)), .KModel = CType(Items(i, 3), AddLossItemInfo.KModelEnum), .K = CSng(Items(i, 4)),
                     .K1 = CSng(Items(i, 5)), .KInf = CSng(Items(i, 6)), .KD = CSng(Items(i, 7))})
             Next
+            SetupAddLossInfo()
+        End Sub
+
+        ''' <summary>The fitting names of each loss category (0 to 7), listed by SetupAddLossInfo.</summary>
+        Private ReadOnly mCategoryTypes(7) As AddLossTypeList
+
+        ''' <summary>The fitting names (loss types) of loss category Category.</summary>
+        Default Friend ReadOnly Property Item(ByVal Category As Integer) As AddLossTypeList
+            Get
+                Return mCategoryTypes(Category)
+            End Get
+        End Property
+
+        ''' <summary>Lists the distinct fitting names of each category's library items, in library order.</summary>
+        Friend Sub SetupAddLossInfo()
+            For Cat As Integer = 0 To 7
+                mCategoryTypes(Cat) = New AddLossTypeList
+            Next
+            For i As Integer = 1 To NumAddLossItems
+                Dim Names As List(Of String) = mCategoryTypes(mItems(i).Category).Names
+                If Not Names.Contains(mItems(i).AddLossType) Then Names.Add(mItems(i).AddLossType)
+            Next
         End Sub
 
         Friend ReadOnly Property NumAddLossItems As Integer
@@ -921,6 +943,23 @@ Module ComponentData
             If Index = 0 Then Return FittingLossItem.addlossCatEnum.addlossCatUserDefined
             Return mItems(Index).Category
         End Function
+    End Class
+
+    ''' <summary>The fitting names of one loss category, 1-based.</summary>
+    Friend Class AddLossTypeList
+        Friend ReadOnly Names As New List(Of String) From {Nothing}
+
+        Friend ReadOnly Property NumTypes As Integer
+            Get
+                Return Names.Count - 1
+            End Get
+        End Property
+
+        Friend ReadOnly Property TypeName(ByVal Index As Integer) As String
+            Get
+                Return Names(Index)
+            End Get
+        End Property
     End Class
 
     ''' <summary>

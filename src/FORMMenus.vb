@@ -14,6 +14,7 @@ Module FORMMenus
     Friend WithEvents tb_Analysis_AnalysisSetup As New ToolStripMenuItem("Analysis &Setup...")
     Friend WithEvents tb_Analysis_ContinueFromCheckpoint As New ToolStripMenuItem("&Continue From Checkpoint...")
     Friend WithEvents tb_Output_Graph As New ToolStripMenuItem("&Graph")
+    Friend WithEvents tb_Output_BillOfMaterials As New ToolStripMenuItem("&Bill of Materials")
     Friend WithEvents tb_File_Open As New ToolStripMenuItem("&Open...") With {.ShortcutKeys = Keys.Control Or Keys.O}
     Friend WithEvents tb_File_Save As New ToolStripMenuItem("&Save") With {.ShortcutKeys = Keys.Control Or Keys.S}
     Friend WithEvents tb_File_SaveAs As New ToolStripMenuItem("Save &As...")
@@ -81,6 +82,7 @@ Module FORMMenus
         tb_Output.DropDownItems.Add(tb_Output_ModelData)
         tb_Analysis.DropDownItems.AddRange({tb_Analysis_AnalysisSetup, tb_Analysis_RunTransient, tb_Analysis_ContinueFromCheckpoint})
         tb_Output.DropDownItems.Add(tb_Output_Graph)
+        tb_Output.DropDownItems.Add(tb_Output_BillOfMaterials)
         tb_Help.DropDownItems.AddRange({tb_Help_About, tb_Help_Keyboard, tb_Help_Support, tb_Help_DBReview})
         tb_View.DropDownItems.Add(tb_View_ShowObjectStatus)
         tb_Developer.DropDownItems.AddRange({TB_DEVELOPER_PRINTINDEXES, TB_DEVELOPER_PRINTLEGS, TB_DEVELOPER_PRINTLEGTYPES})
@@ -148,6 +150,8 @@ Module FORMMenus
     End Sub
 
     Private Sub tb_File_SaveAs_Click(sender As Object, e As EventArgs) Handles tb_File_SaveAs.Click
+        ' The dialog is shared with Output > Bill of Materials > Export, which sets its own title and filter.
+        FORMMDI.CMDialogSave.Title = "Save As" : FORMMDI.CMDialogSave.Filter = ModelFile_Mod.ModelFileFilter : FORMMDI.CMDialogSave.DefaultExt = ModelFile_Mod.ModelFileExtension
         FORMMDI.CMDialogSave.FileName = ProjectName & ModelFile_Mod.ModelFileExtension
         If FORMMDI.CMDialogSave.ShowDialog(FORMMDI) = DialogResult.OK Then FORMMDI.SaveModel(FORMMDI.CMDialogSave.FileName)
     End Sub
@@ -285,6 +289,13 @@ Module FORMMenus
                                           TransOutFile.CloseFile()
                                       End Sub
         Window.Show(FORMMDI)
+    End Sub
+
+    ''' <summary>The bill of materials of the open model (pipes, then one section per component kind).</summary>
+    Private Sub tb_Output_BillOfMaterials_Click(sender As Object, e As EventArgs) Handles tb_Output_BillOfMaterials.Click
+        Using BillForm As New BillOfMaterials_Form
+            BillForm.ShowDialog(FORMMDI)
+        End Using
     End Sub
 
 End Module
