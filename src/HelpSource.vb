@@ -32,7 +32,12 @@ Module HelpSource
         Friend Sub OpenHelpFile()
             Dim Page As String = HelpPage(Topic)
             If File.Exists(Page) Then
-                Process.Start(New ProcessStartInfo(Page) With {.UseShellExecute = True})
+                Try
+                    Process.Start(New ProcessStartInfo(Page) With {.UseShellExecute = True})
+                Catch ex As ComponentModel.Win32Exception
+                    ' No browser is set up to open pages (a machine without a desktop).
+                    Common_Mod.ShowMessage("No program is set up to open the help page " & Page & ".", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                End Try
             Else
                 Common_Mod.ShowMessage("The help page " & Page & " is not installed.", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
