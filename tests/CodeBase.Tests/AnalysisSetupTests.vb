@@ -10,45 +10,25 @@ Public Class AnalysisSetupTests
 
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "AnalysisSetupTests_" & Guid.NewGuid().ToString("N"))
 
-    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
-    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
-    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
-    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
-    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
-    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
-    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+    ' The open model before the test, put back afterwards.
+    Private ReadOnly SavedModel As New TestModel
     Private ReadOnly SavedForm As MDI_Form = FORMMDI
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
         FORMMDI = New MDI_Form
-        ModelFile_Mod.OpenModelFile(FindExample("a-reservoir-valve.xstm"))
+        ModelFile_Mod.OpenModelFile(TestModel.FindExample("a-reservoir-valve.xstm"))
         FileIO_Mod.LastCalcDir = Folder
         ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileName = ""
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
-        TransOutFile.CloseFile(True)
-        FORMMDI.Dispose()
+        TestModel.CloseRunAndMainWindow()
         FORMMDI = SavedForm
-        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
-        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
-        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
-        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
-        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
+        SavedModel.Dispose()
         SolutionStage = SolutionStageEnum.NotStarted
-        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
         Directory.Delete(Folder, True)
     End Sub
-
-    Private Shared Function FindExample(ByVal Name As String) As String
-        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", Name))
-            Dir = Dir.Parent
-        Loop
-        Return Path.Combine(Dir.FullName, "examples", Name)
-    End Function
 
     ''' <summary>Shows the dialog as the menu does, makes the edits once it is up, then presses Button.</summary>
     Private Shared Function RunDialog(ByVal Edit As Action(Of AnalysisSetup_Form), ByVal Press As Func(Of AnalysisSetup_Form, Button)) As DialogResult
@@ -117,15 +97,7 @@ Public Class AnalysisSetupTests
             Dialog.SimulationDurationPanel.TXT_Transient_SimDuration.Text = "3"
         End Using
 
-        Using Closer As New Timer With {.Interval = 100}
-            AddHandler Closer.Tick, Sub()
-                                        For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                            If F.GetType().Name = "MessageBoxForm" Then F.Close()
-                                        Next
-                                    End Sub
-            Closer.Start()
-            RunTransient_Mod.RunTransientFromMenu()
-        End Using
+        TestModel.WatchMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
         Assert.Equal(50.0, ComponentData.GasTranSettings.IdealSectionLength, 4)
         Assert.InRange(ComponentData.TransientControl.TimeStepSeconds / Estimate, 0.99999, 1.00001)

@@ -7,33 +7,18 @@ Public Class BillOfMaterialsTests
 
     Private ReadOnly ExportFile As String = Path.Combine(Path.GetTempPath(), "BillOfMaterialsTests_" & Guid.NewGuid().ToString("N") & ".txt")
     ' The open model before the test, put back afterwards.
-    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
-    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
-    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
-    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
-    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
-    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
-    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+    Private ReadOnly SavedModel As New TestModel
     Private ReadOnly SavedMDI As MDI_Form = FORMMDI
 
     Public Sub New()
-        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", "d-fittings-network.xstm"))
-            Dir = Dir.Parent
-        Loop
-        ModelFile_Mod.OpenModelFile(Path.Combine(Dir.FullName, "examples", "d-fittings-network.xstm"))
+        ModelFile_Mod.OpenModelFile(TestModel.FindExample("d-fittings-network.xstm"))
         FORMMDI = New MDI_Form
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         FORMMDI.Dispose()
         FORMMDI = SavedMDI
-        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
-        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
-        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
-        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
-        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
-        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+        SavedModel.Dispose()
         File.Delete(ExportFile)
     End Sub
 

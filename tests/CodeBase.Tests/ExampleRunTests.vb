@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' The examples and the junction, event, checkpoint, force and design-alert behaviour of the run,
@@ -11,13 +10,7 @@ Public Class ExampleRunTests
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ExampleRunTests_" & Guid.NewGuid().ToString("N"))
 
     ' The open model before the test, put back afterwards.
-    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
-    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
-    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
-    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
-    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
-    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
-    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+    Private ReadOnly SavedModel As New TestModel
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
@@ -26,30 +19,19 @@ Public Class ExampleRunTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
-        TransOutFile.CloseFile(True)
-        FORMMDI.Dispose()
+        TestModel.CloseRunAndMainWindow()
         FORMMDI = Nothing
         MessageManager.ClearMessages()
         SolutionStage = SolutionStageEnum.NotStarted
         SolveMod.SolverError = SolverErrorEnum.NO_ERRORS
-        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
-        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
-        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
-        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
-        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
-        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+        SavedModel.Dispose()
         Directory.Delete(Folder, True)
     End Sub
 
     ''' <summary>Opens a copy of an example (or of a test model under tests/models) in the test's folder, as File > Open does.</summary>
     Private Function OpenCopy(ByVal Name As String, Optional ByVal Edit As Func(Of String, String) = Nothing) As String
-        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", "a-reservoir-valve.xstm"))
-            Dir = Dir.Parent
-        Loop
-        Dim Source As String = Path.Combine(Dir.FullName, "examples", Name)
-        If Not File.Exists(Source) Then Source = Path.Combine(Dir.FullName, "tests", "models", Name)
+        Dim Source As String = Path.Combine(Path.GetDirectoryName(TestModel.FindExample("a-reservoir-valve.xstm")), Name)
+        If Not File.Exists(Source) Then Source = TestModel.FindExample(Name, Path.Combine("tests", "models"))
         Dim Text As String = File.ReadAllText(Source)
         If Edit IsNot Nothing Then Text = Edit(Text)
         Dim Copy As String = Path.Combine(Folder, Name)
@@ -57,29 +39,6 @@ Public Class ExampleRunTests
         ModelFile_Mod.OpenModelFile(Copy)
         Return Copy
     End Function
-
-    Private Shared ReadOnly Shown As New List(Of String)
-
-    Private Shared Sub CloseMessageBoxes(sender As Object, e As EventArgs)
-        For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If F.GetType().Name <> "MessageBoxForm" Then Continue For
-            Dim Field = F.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            Shown.Add(If(Field Is Nothing, F.Text, CStr(Field.GetValue(F))))
-            F.Close()
-        Next
-    End Sub
-
-    ''' <summary>Runs a menu command; no message box may appear and the run must complete.</summary>
-    Private Shared Sub RunMenu(ByVal Command As Action)
-        Shown.Clear()
-        Using Closer As New Timer With {.Interval = 100}
-            AddHandler Closer.Tick, AddressOf CloseMessageBoxes
-            Closer.Start()
-            Command()
-        End Using
-        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
-        Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
-    End Sub
 
     ''' <summary>The junction messages of the run, in time order.</summary>
     Private Shared Function JunctionMessages(ByVal Number As Integer) As List(Of KeyValuePair(Of Single, String))
@@ -97,7 +56,7 @@ Public Class ExampleRunTests
     <Fact>
     Public Sub TheCompressorGivesItsCurvesRiseAndItsTripClosesTheCheckValveWhileTheControlValveHoldsItsSetPoint()
         OpenCopy("c-compressor-check-control.xstm")
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
 
         ' At the start the compressor gives the rise of its curve, 60 - 0.15 Q^2 psid (Q in lbm/s).
         Dim Q As Single = History(transFilePipeEnum.transFilePipeMassFlow, 1, PipeObj(1).NSections)(1)
@@ -126,7 +85,7 @@ Public Class ExampleRunTests
     Public Sub FittingsNetworkRunsToTheEndAndFlowsBalanceAtTheBranches()
         ' The first half second of the example's two.
         OpenCopy("d-fittings-network.xstm", Function(Text) Text.Replace("StopTimeSeconds=2" & vbLf & "StopTime=2", "StopTimeSeconds=0.5" & vbLf & "StopTime=0.5"))
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         ' At the tee (J4) pipe 3 feeds pipes 4 and 5; at the manifold (J7) pipes 7 and 10 feed 8 and 9.
         Dim Last As Func(Of Integer, Double) = Function(P) PipeObj(P).FlowUpSecNew(PipeObj(P).NSections)
         Dim First As Func(Of Integer, Double) = Function(P) PipeObj(P).FlowUpSecNew(0)
@@ -157,14 +116,14 @@ Public Class ExampleRunTests
             "CheckpointWriteAtEndOfRun=1"))
         ' A first run gives the time step; the stop time is then put 0.7 of a step past step 150
         ' (about 1.5 s), so the run's 151 steps end past the stop time.
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim StopTime As String = (150.7 * ComponentData.TransientControl.TimeStepSeconds).ToString(Globalization.CultureInfo.InvariantCulture)
         File.WriteAllText(Model, WithSettings(File.ReadAllText(Model), "StopTimeSeconds=" & StopTime, "StopTime=" & StopTime))
         For Each OldFile As String In Directory.GetFiles(Folder, "*.chk")
             File.Delete(OldFile)
         Next
         ModelFile_Mod.OpenModelFile(Model)
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim OneGo As Double() = EndState()
         Dim LastStep As Integer = CInt(ComponentData.TransientControl.TotalTimeSteps)
         Assert.Equal(151, LastStep)
@@ -179,7 +138,7 @@ Public Class ExampleRunTests
 
         ' Reopened, as a user would, and continued from step 30 with Analysis > Continue From Checkpoint.
         ModelFile_Mod.OpenModelFile(Model)
-        RunMenu(Sub() RunTransient_Mod.ContinueFromCheckpointFromMenu(Path.Combine(Folder, "a-reservoir-valve_1_Step30.chk")))
+        TestModel.RunMenu(Sub() RunTransient_Mod.ContinueFromCheckpointFromMenu(Path.Combine(Folder, "a-reservoir-valve_1_Step30.chk")))
         Assert.False(CheckpointIsActive)
         Assert.Equal(OneGo, EndState())
         TransOutFile.OpenFile(False, -1, True, False)
@@ -193,7 +152,7 @@ Public Class ExampleRunTests
     Public Sub TheBlowdownTanksPressureFallsAndItsMassBalancesWhatLeft()
         ' Example (b), the first second.
         OpenCopy("b-tank-blowdown.xstm", Function(Text) WithSettings(Text, "StopTimeSeconds=1", "StopTime=1"))
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         TransOutFile.OpenFile(False, -1, True, False)
         Dim NumPoints As Long, Mass As Single() = Nothing, Pressure As Single() = Nothing, Times As Single() = Nothing
         TransOutFile.GetRangeJunctionXStreamValues(transJctOutEnum.transJctOutFiniteTankMass, 1, NumPoints, Mass, 0, -1, 0, Integer.MaxValue, "None", True, True, Times)
@@ -214,7 +173,7 @@ Public Class ExampleRunTests
     Public Sub ACrossedDesignAlertLimitIsPostedWithItsTimeAndReadBackFromTheOutputFile()
         ' Example (a) with the pipes' high pressure alert at 103 psia: the closing valve passes it.
         OpenCopy("a-reservoir-valve.xstm", Function(Text) Text.Replace("1,Pipe pressure limits,100,0,2,10,1,150,psia", "1,Pipe pressure limits,100,0,2,10,1,103,psia"))
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim Hit As MessageMgr = Assert.Single(MessageManager.Messages, Function(M) M.MessageType = MessageMgr.messageTypeEnum.DesignAlertExceeded)
 
         ' The time posted is the first stored step at which a station of pipe 1 is above 103 psia.
@@ -237,7 +196,7 @@ Public Class ExampleRunTests
     <Fact>
     Public Sub AForceSetsMaximumAndMinimumAreWrittenAndReadBack()
         OpenCopy("a-reservoir-valve.xstm")
-        RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim FS As ForceSet = ForceSetManager(1)
         Dim Run As Single()() = {FS.MaxForceIncludes.ToArray(), FS.MaxForceTimeIncludes.ToArray(), FS.MinForceIncludes.ToArray(), FS.MinForceTimeIncludes.ToArray()}
         Array.Clear(FS.MaxForceIncludes, 0, 4) : Array.Clear(FS.MinForceIncludes, 0, 4)

@@ -5,38 +5,19 @@ Public Class ModelFileTests
     Implements IDisposable
 
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ModelFileTests_" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly Example As String = FindExample("a-reservoir-valve.xstm")
+    Private ReadOnly Example As String = TestModel.FindExample("a-reservoir-valve.xstm")
 
     ' The open model before the test, put back afterwards.
-    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
-    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
-    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
-    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
-    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
-    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
-    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+    Private ReadOnly SavedModel As New TestModel
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
-        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
-        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
-        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
-        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
-        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+        SavedModel.Dispose()
         Directory.Delete(Folder, True)
     End Sub
-
-    Private Shared Function FindExample(ByVal Name As String) As String
-        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", Name))
-            Dir = Dir.Parent
-        Loop
-        Return Path.Combine(Dir.FullName, "examples", Name)
-    End Function
 
     <Fact>
     Public Sub ExampleOpenedSavedAndOpenedAgainIsTheSameModel()

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Pipe heat transfer in the transient run (Analysis > Run Transient) on the example model
@@ -13,60 +12,23 @@ Public Class PipeHeatTransferTests
     Private ReadOnly Model As String = Path.Combine(Folder, "e-pipe-heat-transfer.xstm")
 
     ' The open model before the test, put back afterwards.
-    Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
-    Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
-    Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
-    Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
-    Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
-    Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
-    Private ReadOnly SavedMaterials = ComponentData.PipeMaterialList, SavedInsulations = ComponentData.CustomInsulationObj
-    Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
+    Private ReadOnly SavedModel As New TestModel
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
-        Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(Dir.FullName, "examples", "e-pipe-heat-transfer.xstm"))
-            Dir = Dir.Parent
-        Loop
-        File.Copy(Path.Combine(Dir.FullName, "examples", "e-pipe-heat-transfer.xstm"), Model)
+        File.Copy(TestModel.FindExample("e-pipe-heat-transfer.xstm"), Model)
         SetVersionInfo()
         FORMMDI = New MDI_Form
         ModelFile_Mod.OpenModelFile(Model)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
-        TransOutFile.CloseFile(True)
-        FORMMDI.Dispose()
+        TestModel.CloseRunAndMainWindow()
         FORMMDI = Nothing
-        PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
-        ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
-        ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
-        ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
-        ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
-        ComponentData.PipeMaterialList = SavedMaterials : ComponentData.CustomInsulationObj = SavedInsulations
-        ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
+        SavedModel.Dispose()
         MessageManager.ClearMessages()
         SolutionStage = SolutionStageEnum.NotStarted
         Directory.Delete(Folder, True)
-    End Sub
-
-    ''' <summary>Analysis > Run Transient; a message box shown during the run is closed and fails the test.</summary>
-    Private Shared Sub RunFromMenu()
-        Dim Shown As New List(Of String)
-        Using Closer As New Timer With {.Interval = 100}
-            AddHandler Closer.Tick,
-                Sub(sender As Object, e As EventArgs)
-                    For Each F As Form In Application.OpenForms.Cast(Of Form).Where(Function(W) W.GetType().Name = "MessageBoxForm").ToList()
-                        Shown.Add(F.Text)
-                        F.Close()
-                    Next
-                End Sub
-            Closer.Start()
-            RunTransient_Mod.RunTransientFromMenu()
-        End Using
-        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
-        Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
     End Sub
 
     ''' <summary>
@@ -92,7 +54,7 @@ Public Class PipeHeatTransferTests
                 P.PipeSoilDepthUnits = "feet"
             End If
         Next
-        RunFromMenu()
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim Ambient As Double = PipeObj(1).AmbientTemperatureDegR
         ' 30 s is longer than the gas takes through pipe 1, so its outlet gas has been cooled by the run.
         Dim P1 As Pipe_Cls = PipeObj(1)
@@ -123,7 +85,7 @@ Public Class PipeHeatTransferTests
         Dim Control As ComponentData.TransientControlStyle = ComponentData.TransientControl
         Control.StopTime = 15 : Control.StopTimeSeconds = 15
         ComponentData.TransientControl = Control
-        RunFromMenu()
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Dim P2 As Pipe_Cls = PipeObj(2)
         ' No heat leaves the gas: once the gas of the settled flow has passed through, each outlet
         ' has the stagnation temperature of the supply reservoir (759.67 R).

@@ -198,9 +198,9 @@ Public Class PipeTests
     <Fact>
     Public Sub RenumberToANumberInUseIsRefused()
         Dim P = AddPipe(1), Q = AddPipe(2)
-        TransientRunTests.WatchMessageBoxes(Sub() Q.Number = 1)
+        TestModel.WatchMessageBoxes(Sub() Q.Number = 1)
         Assert.Equal(2, Q.Number)
-        Assert.Equal({"Pipe P2 cannot be changed to P1."}, TransientRunTests.Shown)
+        Assert.Equal({"Pipe P2 cannot be changed to P1."}, TestModel.Shown)
     End Sub
 
     <Fact>

@@ -13,19 +13,15 @@ Public Class PulsationTests
 
     ''' <summary>tests/data/pulse-pipe.xstm: 2 lbm/s of air at 530 R assigned at J1 into 100 ft of 6 in pipe ending at a 100 psia reservoir (J2); a natural-frequency pulse of 1 lbm/s on J1 (its transient data holds the pulse), cutoff 40 Hz, 2 s.</summary>
     Private Shared Sub OpenPulseModel(ByVal Access As pfaAccessEnum)
-        Dim Dir As New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until IO.File.Exists(IO.Path.Combine(Dir.FullName, "tests", "data", "pulse-pipe.xstm"))
-            Dir = Dir.Parent
-        Loop
         NewMainWindow(Access)
         Dim Model As String = IO.Path.Combine(OutDir, "pulse-pipe.xstm")
-        IO.File.Copy(IO.Path.Combine(Dir.FullName, "tests", "data", "pulse-pipe.xstm"), Model, True)
+        IO.File.Copy(TestModel.FindExample("pulse-pipe.xstm", IO.Path.Combine("tests", "data")), Model, True)
         ModelFile_Mod.OpenModelFile(Model)
         FileIO_Mod.LastCalcDir = OutDir
     End Sub
 
     Private Shared Sub NewMainWindow(ByVal Access As pfaAccessEnum)
-        ClearModel()
+        TestModel.ClearModel()
         SetVersionInfo()
         FORMMDI = New MDI_Form
         FORMMDI.pfaAccess = Access
@@ -41,18 +37,8 @@ Public Class PulsationTests
     ''' </summary>
     Private Shared Sub BuildPulsingCompressorModel(ByVal Access As pfaAccessEnum)
         NewMainWindow(Access)
-        With ComponentData.SystemData.ProjectFluid(1)
-            .MolecularWeight = 28.964
-            .CriticalTemperature = 238.5
-            .CriticalPressure = 546.9
-            .AcentricFactor = 0.035
-            .CpCoefficients = {0.24}
-        End With
-        ComponentData.GasTranSettings.MinSectionsInShortestPipe = 20
+        TestModel.UseAir(1, 20)
         ComponentData.GasTranSettings.UseSettlingCriteria = False
-        ComponentData.TransientControl = New ComponentData.TransientControlStyle With {
-            .StartTimeSeconds = 0, .StopTimeSeconds = 1, .StopTime = 1, .TimeUnits = "seconds", .TimeStepUnits = "seconds"}
-        ComponentData.SectioningData = New ComponentData.SectioningProperties With {.MaxTempEst = 600, .MaxtempEst_Units = "deg. R"}
         ProjectName = "PulsationTest"
         Dim J1 As New JunctionCommon With {.Number = 1, .JctType = JunctionTypes.jnctypFLOWKNOWNSTATIC, .ElevationUnits = "feet"}
         With J1.JFlowKnown
@@ -88,31 +74,8 @@ Public Class PulsationTests
             .PFACutoffFequencyType = ComponentData.pfacutofftypeEnum.pfacutofftypeUser, .PFACutoffFrequency = 40}
     End Sub
 
-    Private Shared Sub ClearModel()
-        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
-        TransOutFile.CloseFile(True)
-        If FORMMDI IsNot Nothing Then FORMMDI.Dispose()
-        FORMMDI = Nothing
-        PipeObj.Clear() : PipeObj.Add(Nothing)
-        JctObj.Clear() : JctObj.Add(Nothing)
-        MaxPipeIndex = 0 : MaxJctIndex = 0
-        ComponentData.PipeTagRegister = New ComponentData.TagRegister
-        ComponentData.SystemData = New ComponentData.SystemProperties
-        ComponentData.GasTranSettings = New SolverGasTranSettings
-        ComponentData.TransientControl = New ComponentData.TransientControlStyle
-        ComponentData.PFAParameters = New ComponentData.PFAParamsStruct
-        ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileName = ""
-        MessageManager.ClearMessages()
-        SolverGasTransLoop.StaticPressureOfAllSectionsAcrossAllTime.Clear()
-        SolutionStage = SolutionStageEnum.NotStarted
-        SolveMod.SolverError = SolverErrorEnum.NO_ERRORS
-        FileIO_Mod.LastCalcDir = IO.Path.GetTempPath
-        ModelFile_Mod.ModelFilePath = ""
-        ProjectName = "Untitled"
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
-        ClearModel()
+        TestModel.ClearModel()
         If IO.Directory.Exists(OutDir) Then IO.Directory.Delete(OutDir, True)
     End Sub
 

@@ -12,21 +12,10 @@ Public Class TransientRunTests
 #Region "Models"
 
     Private Shared Sub NewModel(ByVal StopTime As Single, ByVal Sections As Integer)
-        ClearModel()
+        TestModel.ClearModel()
         SetVersionInfo()
         FORMMDI = New MDI_Form
-        With ComponentData.SystemData.ProjectFluid(1)
-            ' Air as an ideal gas: cp 0.24 Btu/lbm-R gives gamma 1.4.
-            .MolecularWeight = 28.964
-            .CriticalTemperature = 238.5
-            .CriticalPressure = 546.9
-            .AcentricFactor = 0.035
-            .CpCoefficients = {0.24}
-        End With
-        ComponentData.GasTranSettings.MinSectionsInShortestPipe = Sections
-        ComponentData.TransientControl = New ComponentData.TransientControlStyle With {
-            .StartTimeSeconds = 0, .StopTimeSeconds = StopTime, .StopTime = StopTime, .TimeUnits = "seconds", .TimeStepUnits = "seconds"}
-        ComponentData.SectioningData = New ComponentData.SectioningProperties With {.MaxTempEst = 600, .MaxtempEst_Units = "deg. R"}
+        TestModel.UseAir(StopTime, Sections)
         ProjectName = "TransientRunTest"
         IO.Directory.CreateDirectory(OutDir)
         For Each OldFile As String In IO.Directory.GetFiles(OutDir)
@@ -35,28 +24,8 @@ Public Class TransientRunTests
         FileIO_Mod.LastCalcDir = OutDir
     End Sub
 
-    Private Shared Sub ClearModel()
-        CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
-        TransOutFile.CloseFile(True)
-        If FORMMDI IsNot Nothing Then FORMMDI.Dispose()
-        FORMMDI = Nothing
-        PipeObj.Clear() : PipeObj.Add(Nothing)
-        JctObj.Clear() : JctObj.Add(Nothing)
-        MaxPipeIndex = 0 : MaxJctIndex = 0
-        ComponentData.PipeTagRegister = New ComponentData.TagRegister
-        ComponentData.SystemData = New ComponentData.SystemProperties
-        ComponentData.GasTranSettings = New SolverGasTranSettings
-        ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileName = ""
-        MessageManager.ClearMessages()
-        SolutionStage = SolutionStageEnum.NotStarted
-        SolveMod.SolverError = SolverErrorEnum.NO_ERRORS
-        SolveMod.CancelRequest = SolverErrorEnum.NO_ERRORS
-        FileIO_Mod.LastCalcDir = IO.Path.GetTempPath
-        ProjectName = "Untitled"
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
-        ClearModel()
+        TestModel.ClearModel()
     End Sub
 
     Private Shared Function AddJct(ByVal Number As Integer, ByVal JctType As Integer) As JunctionCommon
@@ -304,31 +273,9 @@ Public Class TransientRunTests
 
 #Region "Running and reading"
 
-    ''' <summary>The text of the message boxes shown during a run; each is closed at once, so a failing run cannot hang the tests.</summary>
-    Friend Shared ReadOnly Shown As New List(Of String)
-
-    Private Shared Sub CloseMessageBoxes(sender As Object, e As EventArgs)
-        For Each F As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If F.GetType().Name <> "MessageBoxForm" Then Continue For
-            Dim Field = F.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            Shown.Add(If(Field Is Nothing, F.Text, CStr(Field.GetValue(F))))
-            F.Close()
-        Next
-    End Sub
-
-    Friend Shared Sub WatchMessageBoxes(ByVal Run As Action)
-        Shown.Clear()
-        Using Closer As New Timer With {.Interval = 100}
-            AddHandler Closer.Tick, AddressOf CloseMessageBoxes
-            Closer.Start()
-            Run()
-        End Using
-    End Sub
-
     ''' <summary>Analysis > Run Transient; no message box may appear.</summary>
     Private Shared Sub RunFromMenu()
-        WatchMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
-        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
+        TestModel.RunWithoutMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
     End Sub
 
     Private Shared ReadOnly Property Window As FORMSolutionProgress
@@ -352,11 +299,10 @@ Public Class TransientRunTests
                        CInt(Text.Split(" "c)(2).Replace(",", "")) >= AtStep Then SolveMod.CancelRequest = Request
                 End Sub
         Next
-        WatchMessageBoxes(Sub()
-                              SteadySolverStandIn.SolveSteady()
-                              SolverGasTransLoop.RunSolverTransient()
-                          End Sub)
-        Assert.True(Shown.Count = 0, String.Join(vbLf, Shown))
+        TestModel.RunWithoutMessageBoxes(Sub()
+                                             SteadySolverStandIn.SolveSteady()
+                                             SolverGasTransLoop.RunSolverTransient()
+                                         End Sub)
     End Sub
 
     ''' <summary>A pipe station's values at every stored time step (index 1 is time 0), from the open output file.</summary>
@@ -520,9 +466,9 @@ Public Class TransientRunTests
         BuildModelA(0.04F, 10)
         ' A state model the program's own gas model does not have.
         ComponentData.SystemData.StateModel = StateModelEnum.StateModelTable
-        WatchMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        TestModel.WatchMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Assert.Equal(SolutionStageEnum.SolutionError, SolutionStage)
-        Assert.StartsWith("Error occurred while running Transient Solver.", Assert.Single(Shown))
+        Assert.StartsWith("Error occurred while running Transient Solver.", Assert.Single(TestModel.Shown))
     End Sub
 
 #End Region

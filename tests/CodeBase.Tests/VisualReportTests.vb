@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Drawing
 
 ''' <summary>
@@ -8,53 +7,23 @@ Imports System.Drawing
 Public Class VisualReportTests
     Implements IClassFixture(Of VisualReportTests.ExampleRun)
 
-    ''' <summary>Example (a) opened from a folder of its own, run as Analysis > Run Transient runs it, and its Visual Report loaded.</summary>
+    ''' <summary>Example (a) run once (ExampleARun), opened by ModelFile_Mod, and its Visual Report loaded.</summary>
     Public Class ExampleRun
-        Implements IDisposable
+        Inherits ExampleARun
 
-        Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "VisualReportTests_" & Guid.NewGuid().ToString("N"))
         Friend ReadOnly Report As VisualReport_Form
 
-        ' The open model before the run, put back afterwards.
-        Private ReadOnly SavedPipes As List(Of Pipe_Cls) = PipeObj, SavedJcts As List(Of JunctionCommon) = JctObj
-        Private ReadOnly SavedMaxPipe As Integer = MaxPipeIndex, SavedMaxJct As Integer = MaxJctIndex
-        Private ReadOnly SavedSystem = ComponentData.SystemData, SavedTransient = ComponentData.TransientControl
-        Private ReadOnly SavedSectioning = ComponentData.SectioningData, SavedPFA = ComponentData.PFAParameters
-        Private ReadOnly SavedSettings = ComponentData.GasTranSettings, SavedAlerts = ComponentData.DesignAlertMgr
-        Private ReadOnly SavedTags = ComponentData.PipeTagRegister, SavedScenarios = ComponentData.ScenarioMgr, SavedForces = ForceSetManager
-        Private ReadOnly SavedName As String = ProjectName, SavedPath As String = ModelFile_Mod.ModelFilePath, SavedDir As String = FileIO_Mod.LastCalcDir
-
         Public Sub New()
-            Dim Dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-            Do Until File.Exists(Path.Combine(Dir.FullName, "examples", "a-reservoir-valve.xstm"))
-                Dir = Dir.Parent
-            Loop
-            Directory.CreateDirectory(Folder)
-            Dim Model As String = Path.Combine(Folder, "a.xstm")
-            File.Copy(Path.Combine(Dir.FullName, "examples", "a-reservoir-valve.xstm"), Model)
-            SetVersionInfo()
-            FORMMDI = New MDI_Form
-            ModelFile_Mod.OpenModelFile(Model)
-            RunTransient_Mod.RunTransientFromMenu()
+            MyBase.New(Sub(Model) ModelFile_Mod.OpenModelFile(Model))
             Report = New VisualReport_Form
             FORMVisual = Report
             Report.LoadModel()
         End Sub
 
-        Public Sub Dispose() Implements IDisposable.Dispose
-            TransOutFile.CloseFile(True)
-            CodeBase.My.MyProject.Forms.FORMSolutionProgress = Nothing
+        Public Overrides Sub Dispose()
             Report.Dispose()
             FORMVisual = Nothing
-            FORMMDI.Dispose()
-            FORMMDI = Nothing
-            PipeObj = SavedPipes : JctObj = SavedJcts : MaxPipeIndex = SavedMaxPipe : MaxJctIndex = SavedMaxJct
-            ComponentData.SystemData = SavedSystem : ComponentData.TransientControl = SavedTransient
-            ComponentData.SectioningData = SavedSectioning : ComponentData.PFAParameters = SavedPFA
-            ComponentData.GasTranSettings = SavedSettings : ComponentData.DesignAlertMgr = SavedAlerts
-            ComponentData.PipeTagRegister = SavedTags : ComponentData.ScenarioMgr = SavedScenarios : ForceSetManager = SavedForces
-            ProjectName = SavedName : ModelFile_Mod.ModelFilePath = SavedPath : FileIO_Mod.LastCalcDir = SavedDir
-            Directory.Delete(Folder, True)
+            MyBase.Dispose()
         End Sub
     End Class
 
