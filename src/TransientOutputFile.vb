@@ -271,6 +271,12 @@ Partial Friend Class TransientOutputFile
         Me.StartingWHSummaryRecord = 0
         Me.StartingDesignAlertRecord = 0
         Me.StartingCostReportRecord = 0
+        Me.StartingPipeInputRecord = 0
+        Me.StartingJctInputRecord = 0
+        Me.StartingForceSetMaxMinRecord = 0
+        Me.StartingRunCompleteRecord = 0
+        Me.TotalPipeWHSumRecords = 0
+        Me.TotalNumDARecords = 0
         Me.NumPointsPerCalculationStep = 0
         Me.NumPointsPerTransWHStep = 0
         Me.NumWHSummaryRecPerPipe = 0

@@ -136,9 +136,7 @@ Public Class ExampleARun
     End Sub
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
-        ' The output file reader keeps some of this file's layout after closing it: later runs get a new one.
         TestModel.CloseRunAndMainWindow()
-        TransOutFile = New TransientOutputFile
         FORMMDI = Nothing
         SavedModel.Dispose()
         Directory.Delete(Folder, True)
