@@ -129,8 +129,8 @@ Partial Friend Class VisualReport_Form
     ''' <summary>
     ''' Draws the open model on the report, each pipe as its VRObject: along the points the model
     ''' gives it, else straight between its junctions (JunctionPlaces). Then the step slider spans
-    ''' the run's time steps and the pipes are coloured (ShowVisualOutput). Without an output file
-    ''' the report says so and draws nothing.
+    ''' the output file's time steps and the pipes are coloured (ShowVisualOutput). Without an
+    ''' output file the report says so and draws nothing.
     ''' </summary>
     Friend Sub LoadModel()
         If Not CommonFiles.FileExists(ComponentData.ScenarioMgr.ActiveScenario.TransientOutputFileNameFullPath) Then
@@ -175,9 +175,13 @@ Partial Friend Class VisualReport_Form
         ContentExists = True
         SB_PipeInfo.Caption = MaxPipeIndex & " pipes"
         SB_JunctionInfo.Caption = MaxJctIndex & " junctions"
+        GeneratePointsForPipeColoring()
+        ' The run's step count and time step as the output file's header (just read) gives them,
+        ' also for a file from an earlier session.
+        TransientControl.TotalTimeSteps = TransOutFile.GetNumberOfTimeSteps
+        TransientControl.TimeStepSeconds = TransOutFile.GetTimeStepSecondsForData
         RepositoryItemZoomTrackBar3.Maximum = TransientControl.TotalTimeSteps
         RepositoryItemZoomTrackBar3.SmallChange = Math.Max(1, TransientControl.Frequency)
-        GeneratePointsForPipeColoring()
         PipeAnimationMode = AnimationModeEnum.AnimationModeStop
         PipeAnimationCurrentStep = 0
         TB_Step.EditValue = 0

@@ -270,6 +270,8 @@ Partial Friend Class VisualReport_Form
 
         'Remove object properties from view.
         AftPanel1.BringToFront()
+        ' The diagram is docked last, so it fills only what the bars and the links panel leave.
+        DiagramVR.BringToFront()
 
     End Sub
 

@@ -83,6 +83,24 @@ Public Class VisualReportTests
         Assert.Equal(0L, Run.Report.PipeAnimationCurrentStep)
     End Sub
 
+    ''' <summary>
+    ''' The model opened again, its output file from the run beside it and its step count unknown to
+    ''' the session, and its Visual Report opened: the step slider spans the file's time steps, and
+    ''' the last of them falls within a time step of the run's stop time.
+    ''' </summary>
+    <Fact>
+    Public Sub ReopenedModelsReportTakesTheStepsFromItsOutputFile()
+        Dim Steps As Integer = TransOutFile.GetActualNumTimeSteps
+        FORMMDI.OpenModel(IO.Path.Combine(Run.Folder, "a.xstm"))
+        Assert.Equal(0L, ComponentData.TransientControl.TotalTimeSteps)
+        Run.Report.LoadModel()
+        Assert.True(Steps > 0)
+        Assert.Equal(Steps, Run.Report.RepositoryItemZoomTrackBar3.Maximum)
+        With ComponentData.TransientControl
+            Assert.InRange(.StartTimeSeconds + Steps * .TimeStepSeconds, .StopTimeSeconds - .TimeStepSeconds, .StopTimeSeconds + .TimeStepSeconds)
+        End With
+    End Sub
+
     <Fact>
     Public Sub ZoomSliderSetsTheDiagramScale()
         Run.Report.tb_ZoomGlobalTrack.EditValue = 250
