@@ -509,7 +509,7 @@ Partial Friend Class VisualReport_Form
                 ' Once the step reaches the total, the same step is reported again and the loop
                 ' then exits. The speed is read every frame, so changes take effect at once.
                 If i < TransientControl.TotalTimeSteps Then
-                    i += GetStepSize(CInt(TB_Speed.EditValue))
+                    i = Math.Min(i + GetStepSize(CInt(TB_Speed.EditValue)), TransientControl.TotalTimeSteps)
                 End If
                 Dim output As New PipeAnimationBackgroundWorkerOutput
                 output.TimeStep = CInt(i)
