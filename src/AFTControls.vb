@@ -44,7 +44,7 @@ End Class
 
 ''' <summary>
 ''' The list box of the program's dialogs (the bill of materials): an AFTListBox filled by
-''' RENVEVIAListAdd, which remembers the index selected last.
+''' RENVEVIAListAdd.
 ''' </summary>
 Friend Class RENVEVIAListBox
     Inherits AFTListBox
@@ -53,11 +53,6 @@ Friend Class RENVEVIAListBox
 
     Friend Sub RENVEVIAListAdd(ByVal Text As String, ByVal Value As Integer)
         AFTListAdd(Text, Value)
-    End Sub
-
-    Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
-        If SelectedIndex >= 0 Then SelectedIndexLast = SelectedIndex
-        MyBase.OnSelectedIndexChanged(e)
     End Sub
 End Class
 

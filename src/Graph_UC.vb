@@ -11,7 +11,6 @@ Friend Class Graph_UC
 
     ''' <summary>Plot areas of GraphSetTicks.</summary>
     Friend Enum GraphAreaEnum
-        GraphAreaX
         GraphAreaY
     End Enum
 

@@ -5,13 +5,10 @@ Namespace C1.Win.C1FlexGrid
     Public Enum HighLightEnum
         Never = 0
         Always = 1
-        WithFocus = 2
     End Enum
 
     Public Enum ShowSortPositionEnum
         None = 0
-        Top = 1
-        Bottom = 2
     End Enum
 
 End Namespace
@@ -21,17 +18,12 @@ Namespace C1.Win.C1FlexGrid.Classic
     ''' <summary>Whether the user may change cells (here: flip their check boxes).</summary>
     Public Enum EditableSettings
         flexEDNone = 0
-        flexEDKbd = 1
         flexEDKbdMouse = 2
     End Enum
 
     ''' <summary>Cell alignments of the classic API; the values are those of TextAlignEnum.</summary>
     Public Enum AlignmentSettings
         flexAlignLeftCenter = 1
-        flexAlignLeftBottom = 2
-        flexAlignCenterTop = 3
-        flexAlignCenterBottom = 5
-        flexAlignRightBottom = 8
     End Enum
 
     Partial Public Class C1FlexGridClassic
