@@ -13,7 +13,7 @@ Friend Class AnalysisSetup_Form
     Friend ReadOnly Initial As New List(Of DataSection)
     ''' <summary>The working copies the panels' edits go into, in the same order as Initial.</summary>
     Friend ReadOnly Edited As New List(Of DataSection)
-    Private ReadOnly SectionNames() As String = {"Transient Control", "Pipe Sectioning and Output", "Miscellaneous and Advanced Parameters",
+    Friend Shared ReadOnly SectionNames() As String = {"Transient Control", "Pipe Sectioning and Output", "Miscellaneous and Advanced Parameters",
         "Pulsation Frequency Analysis", "Force Sets", "Solution Control", "Environmental Properties", "Goal Seek and Control", "Cost"}
 
     Friend ReadOnly SimulationDurationPanel As AS_SimulationDuration_xStreamUC
@@ -36,10 +36,8 @@ Friend Class AnalysisSetup_Form
         For i As Integer = 1 To MaxPipeIndex
             OriginalGasConstants.Add({PipeObj(i).OutputRg(1), PipeObj(i).OutputRg(2)})
         Next
-        For Each Pass As List(Of DataSection) In {Initial, Edited}
-            Pass.AddRange({New TransientData, New PipeSectioningData, New MiscData, New PulsationData, New ForcesData,
-                           New SolutionControlData, New EnvironmentalPropertiesData, New GoalSeekData, New CostData})
-        Next
+        Initial.AddRange(ModelSections())
+        Edited.AddRange(ModelSections())
 
         SimulationDurationPanel = New AS_SimulationDuration_xStreamUC(EditedTransient)
         TransientInitiationPanel = New AS_TransientInitiation_xStreamUC(EditedTransient)
@@ -75,6 +73,12 @@ Friend Class AnalysisSetup_Form
                                                     End Sub
         RefreshStatus()
     End Sub
+
+    ''' <summary>The data sections of the open model, in the order of SectionNames.</summary>
+    Friend Shared Function ModelSections() As List(Of DataSection)
+        Return New List(Of DataSection) From {New TransientData, New PipeSectioningData, New MiscData, New PulsationData, New ForcesData,
+                                              New SolutionControlData, New EnvironmentalPropertiesData, New GoalSeekData, New CostData}
+    End Function
 
     Private ReadOnly Property EditedTransient As TransientData
         Get

@@ -88,7 +88,7 @@ Partial Friend Class MDI_Form
 
     ''' <summary>
     ''' A small dialog with a box per label, a drop-down of Choices(i) where it has any, starting
-    ''' at Defaults(i); the texts entered, or Nothing when cancelled.
+    ''' at Defaults(i); the texts entered (a drop-down's one of its choices), or Nothing when cancelled.
     ''' </summary>
     Friend Function AskValues(ByVal Title As String, ByVal Labels() As String, ByVal Choices()() As String, ByVal Defaults() As String) As String()
         Using Dialog As New Form With {.Text = Title, .FormBorderStyle = FormBorderStyle.FixedDialog, .MinimizeBox = False, .MaximizeBox = False,
@@ -106,6 +106,16 @@ Partial Friend Class MDI_Form
             Dialog.Controls.AddRange({OK, Cancel})
             Dialog.AcceptButton = OK
             Dialog.CancelButton = Cancel
+            ' A drop-down takes only its choices: OK with any other text names it and keeps the dialog open.
+            AddHandler Dialog.FormClosing, Sub(sender As Object, e As FormClosingEventArgs)
+                                               If Dialog.DialogResult <> DialogResult.OK Then Exit Sub
+                                               For i As Integer = 0 To Labels.Length - 1
+                                                   If Choices(i) Is Nothing OrElse Choices(i).Contains(Boxes(i).Text) Then Continue For
+                                                   ShowMessage("'" & Boxes(i).Text & "' is not one of the choices for " & Labels(i) & ".", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, Dialog)
+                                                   e.Cancel = True
+                                                   Exit Sub
+                                               Next
+                                           End Sub
             If Dialog.ShowDialog(Me) <> DialogResult.OK Then Return Nothing
             Return Boxes.Select(Function(B) B.Text).ToArray()
         End Using

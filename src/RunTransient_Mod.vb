@@ -19,6 +19,10 @@ Module RunTransient_Mod
         ' With the pulsation module's access, a pulsation analysis's input is checked first
         ' (CheckPFADataIsConsistent lists what is wrong); its panel shows again after the run.
         PFA_Mod.HideFreqSelectPanel()
+        If Not CheckModelIsDefined() Then
+            FORMSolutionProgress.Text = "Undefined Model Data"
+            Exit Sub
+        End If
         Dim PFARun As Boolean = FORMMDI.pfaAccess = pfaAccessEnum.pfaAccessUse AndAlso
             ComponentData.PFAParameters.PulsationFrequencyAnalysisMode <> pulsationFreqAnalysisModeEnum.None
         If PFARun AndAlso Not PFA_Mod.CheckPFADataIsConsistent() Then
@@ -75,6 +79,45 @@ Module RunTransient_Mod
             Common_Mod.ShowMessage(ex, FORMMDI, "Error occurred while running Transient Solver.")
         End Try
     End Sub
+
+    ''' <summary>
+    ''' True when the open model may run: no data section of the Analysis Setup (as the dialog builds
+    ''' them from the model) but the pulsation one is Undefined and every pipe is defined (IsPipeDefined). Otherwise
+    ''' lists each undefined section and each undefined pipe with its undefined items, as the PFA input
+    ''' check lists its errors, and returns False.
+    ''' </summary>
+    Friend Function CheckModelIsDefined() As Boolean
+        Dim Undefined As New List(Of String)
+        Dim Sections As List(Of AnalysisSetup.DataSection) = AnalysisSetup_Form.ModelSections()
+        For i As Integer = 0 To Sections.Count - 1
+            ' The pulsation section waits for a pulsation summary that no part of this program
+            ' makes; its input is checked by CheckPFADataIsConsistent when the run takes that path.
+            If TypeOf Sections(i) Is AnalysisSetup.PulsationData OrElse Sections(i).Status() <> AnalysisSetup.Status.Undefined Then Continue For
+            Undefined.Add(AnalysisSetup_Form.SectionNames(i) & " (Analysis Setup): Undefined")
+            Dim GoalSeek As AnalysisSetup.GoalSeekData = TryCast(Sections(i), AnalysisSetup.GoalSeekData)
+            If GoalSeek IsNot Nothing AndAlso GoalSeek.GSCUndefinedText(AnalysisSetup.Section.ALL_SECTIONS_IN_GROUP) <> "" Then
+                Undefined.Add("      " & GoalSeek.GSCUndefinedText(AnalysisSetup.Section.ALL_SECTIONS_IN_GROUP))
+            End If
+        Next
+        Using Items As New AFTListBox
+            For i As Integer = 1 To MaxPipeIndex
+                If PipeObj(i).IsPipeDefined(False) Then Continue For
+                PipeObj(i).ShowSpecWindowStatus(Items)
+                Undefined.Add(PipeObj(i).NumberAndName() & ":")
+                Undefined.AddRange(Items.AFTList.Select(Function(Item) "      " & Item.Text.Trim))
+            Next
+        End Using
+        If Undefined.Count = 0 Then Return True
+        Using UndefinedList As New General_Info_Form
+            UndefinedList.HideHelp()
+            UndefinedList.Text = "Undefined Model Data"
+            UndefinedList.LBL_Header.Text = "The transient cannot run until these are defined:"
+            UndefinedList.ShowDataWithList(0, 0, Undefined, False, True)
+            UndefinedList.StartPosition = FormStartPosition.CenterParent
+            UndefinedList.ShowDialog(FORMMDI)
+        End Using
+        Return False
+    End Function
 
     ''' <summary>
     ''' Analysis > Continue From Checkpoint: reads the checkpoint file into

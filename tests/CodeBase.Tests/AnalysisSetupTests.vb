@@ -123,6 +123,18 @@ Public Class AnalysisSetupTests
     End Sub
 
     <Fact>
+    Public Sub AnUndefinedSectionOrPipeStopsTheRunAndNamesWhatIsUndefined()
+        ' A stop time the duration panel could not read is written as -1; a pipe without diameter units has no diameter.
+        ComponentData.TransientControl.StopTime = -1
+        PipeObj(1).IDUnits = ""
+        Dim Listed As List(Of String) = TestModel.RunListingErrors()
+
+        Assert.Equal("Undefined Model Data", CodeBase.My.MyProject.Forms.FORMSolutionProgress.Text)
+        Assert.Equal(SolutionStageEnum.NotStarted, SolutionStage)
+        Assert.Equal({"Transient Control (Analysis Setup): Undefined", PipeObj(1).NumberAndName() & ":", "1)   Pipe Inner Diameter"}, Listed.Select(Function(Line) Line.Trim))
+    End Sub
+
+    <Fact>
     Public Sub CancelLeavesTheModelUnchanged()
         Dim Before As String = SavedModelText()
         Dim AnalysisTypeBefore = FORMMDI.AnalysisType

@@ -79,25 +79,9 @@ Public Class PulsationTests
         If IO.Directory.Exists(OutDir) Then IO.Directory.Delete(OutDir, True)
     End Sub
 
-    ''' <summary>Analysis > Run Transient; returns the lines of the PFA error lists it showed, each closed at once.</summary>
-    Private Shared Function RunListingErrors() As List(Of String)
-        Dim Listed As New List(Of String)
-        Using Closer As New Timer With {.Interval = 100}
-            AddHandler Closer.Tick, Sub()
-                                        For Each Info As General_Info_Form In Application.OpenForms.OfType(Of General_Info_Form).ToList()
-                                            Listed.AddRange(Info.LST_Data.Items.Cast(Of Object).Select(Function(Item) CStr(Item)))
-                                            Info.Close()
-                                        Next
-                                    End Sub
-            Closer.Start()
-            RunTransient_Mod.RunTransientFromMenu()
-        End Using
-        Return Listed
-    End Function
-
     ''' <summary>Analysis > Run Transient, which must complete.</summary>
     Private Shared Sub RunFromMenu()
-        Assert.Empty(RunListingErrors())
+        Assert.Empty(TestModel.RunListingErrors())
         Assert.Equal(SolutionStageEnum.TransientComplete, SolutionStage)
     End Sub
 
@@ -167,7 +151,7 @@ Public Class PulsationTests
     Public Sub APulseJunctionWithoutItsPulseStopsTheRunWithTheErrorsListed()
         OpenPulseModel(pfaAccessEnum.pfaAccessUse)
         JctObj(1).JFlowKnown.ClearAllTransientData(0)
-        Dim Listed As List(Of String) = RunListingErrors()
+        Dim Listed As List(Of String) = TestModel.RunListingErrors()
         Assert.Equal("Pulsation Data Errors", CodeBase.My.MyProject.Forms.FORMSolutionProgress.Text)
         Assert.Equal(SolutionStageEnum.NotStarted, SolutionStage)
         Assert.Contains(Listed, Function(Line) Line.Contains("where the pulse was applied is no longer valid"))

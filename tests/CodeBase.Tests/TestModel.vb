@@ -99,6 +99,22 @@ Friend Class TestModel
         End Using
     End Sub
 
+    ''' <summary>Analysis > Run Transient; returns the lines of the error lists (PFA input, undefined model data) it showed, each closed at once.</summary>
+    Friend Shared Function RunListingErrors() As List(Of String)
+        Dim Listed As New List(Of String)
+        Using Closer As New Timer With {.Interval = 100}
+            AddHandler Closer.Tick, Sub()
+                                        For Each Info As General_Info_Form In Application.OpenForms.OfType(Of General_Info_Form).ToList()
+                                            Listed.AddRange(Info.LST_Data.Items.Cast(Of Object).Select(Function(Item) CStr(Item)))
+                                            Info.Close()
+                                        Next
+                                    End Sub
+            Closer.Start()
+            RunTransient_Mod.RunTransientFromMenu()
+        End Using
+        Return Listed
+    End Function
+
     ''' <summary>Runs a menu command; no message box may appear.</summary>
     Friend Shared Sub RunWithoutMessageBoxes(ByVal Command As Action)
         WatchMessageBoxes(Command)
