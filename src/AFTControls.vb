@@ -326,6 +326,12 @@ Friend Class AFTPanelXpand
         End Set
     End Property
 
+    ''' <summary>The expanded height grows with the form's scaling (a font larger than the designer's), as the panel's content does.</summary>
+    Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        ExpandedHeight = CInt(ExpandedHeight * factor.Height)
+        MyBase.ScaleControl(factor, specified)
+    End Sub
+
     Private Sub LayoutHeader()
         HeaderButton.Image = If(mIsExpanded, mExpandedImage, mCollapsedImage)
         HeaderButton.Bounds = New Rectangle(0, 0, If(FillHeaderWithButton, ClientSize.Width, HeaderButton.PreferredSize.Width), mHeaderHeight)

@@ -47,6 +47,10 @@ Friend Class AnalysisSetup_Form
         AddPanel("Transient Initiation", TransientInitiationPanel)
         AddPanel("Sectioning", SectioningPanel)
         AddPanel("Advanced Parameters", AdvancedPanel)
+        ' A check box's text is wider in this system's font than in the designer's: the label beside it moves past it.
+        With TransientInitiationPanel
+            .LBL_UseATRStronglyRecommended.Left = Math.Max(.LBL_UseATRStronglyRecommended.Left, .CHK_UseArtificialTransientResolution.Right)
+        End With
 
         StatusList.Columns.Add("Section", 260)
         StatusList.Columns.Add("Status", 140)

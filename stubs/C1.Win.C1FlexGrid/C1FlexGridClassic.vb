@@ -1,6 +1,7 @@
 ' Stand-in for the ComponentOne FlexGrid (classic, VSFlexGrid-style API): a control that keeps
-' rows, columns and cells (text, check state, user data, alignment) and draws them, with only
-' the members the program calls. Column widths are in twips, as in the classic API.
+' rows, columns and cells (text, check state, user data, alignment) and draws them, with scroll
+' bars where they do not fit, and only the members the program calls. Column widths are in
+' twips, as in the classic API.
 Namespace C1.Win.C1FlexGrid
 
     Public Enum TextAlignEnum
@@ -60,6 +61,9 @@ Namespace C1.Win.C1FlexGrid.Classic
             Cols = 10
             Rows = 50
             mRow = 1 : mCol = 1 : mRowSel = 1 : mColSel = 1
+            Controls.AddRange({VBar, HBar})
+            AddHandler VBar.Scroll, Sub() TopRow = VBar.Value
+            AddHandler HBar.Scroll, Sub() LeftCol = HBar.Value
         End Sub
 
         Public Property Rows As Integer
@@ -328,8 +332,40 @@ Namespace C1.Win.C1FlexGrid.Classic
 
         ' ---- display ----
 
+        Private ReadOnly VBar As New VScrollBar With {.Dock = DockStyle.Right, .Visible = False}
+        Private ReadOnly HBar As New HScrollBar With {.Dock = DockStyle.Bottom, .Visible = False}
+
+        ''' <summary>
+        ''' Shows a scroll bar where the rows (or columns) do not fit; its range runs from the first
+        ''' scrollable row to the last, and a page is the rows that fit at the end.
+        ''' </summary>
+        Private Sub UpdateScrollBars()
+            Dim Heights As List(Of Integer) = Enumerable.Range(0, Rows).Select(Function(r) RowPixels(r)).ToList()
+            Dim Widths As List(Of Integer) = mColWidth.Select(Function(w) Math.Max(w \ TwipsPerPixel, 1)).ToList()
+            Dim NeedV As Boolean = Heights.Sum() > Height
+            Dim NeedH As Boolean = Widths.Sum() > Width - If(NeedV, VBar.Width, 0)
+            NeedV = Heights.Sum() > Height - If(NeedH, HBar.Height, 0)
+            SetBar(VBar, NeedV, Heights, mFixedRows, Height - If(NeedH, HBar.Height, 0), TopRow)
+            SetBar(HBar, NeedH, Widths, mFixedCols, Width - If(NeedV, VBar.Width, 0), LeftCol)
+        End Sub
+
+        Private Shared Sub SetBar(Bar As ScrollBar, Needed As Boolean, Sizes As List(Of Integer), Fixed As Integer, Room As Integer, First As Integer)
+            Bar.Visible = Needed
+            If Not Needed Then Return
+            Room -= Sizes.Take(Fixed).Sum()
+            Dim Page As Integer = 0
+            Dim i As Integer = Sizes.Count - 1
+            While i >= Fixed AndAlso Room >= Sizes(i)
+                Room -= Sizes(i) : Page += 1 : i -= 1
+            End While
+            Bar.Minimum = Fixed
+            Bar.Maximum = Sizes.Count - 1
+            Bar.LargeChange = Math.Max(Page, 1)
+            Bar.Value = Math.Max(Fixed, Math.Min(First, Sizes.Count - Bar.LargeChange))
+        End Sub
+
         Private Function ColPixels(c As Integer) As Integer
-            If ExtendLastCol AndAlso c = Cols - 1 Then Return Math.Max(mColWidth(c) \ TwipsPerPixel, Width - OtherColsPixels(c))
+            If ExtendLastCol AndAlso c = Cols - 1 Then Return Math.Max(mColWidth(c) \ TwipsPerPixel, Width - If(VBar.Visible, VBar.Width, 0) - OtherColsPixels(c))
             Return Math.Max(mColWidth(c) \ TwipsPerPixel, 1)
         End Function
 
@@ -368,6 +404,7 @@ Namespace C1.Win.C1FlexGrid.Classic
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
+            UpdateScrollBars()
             Dim y As Integer = 0
             For Each r As Integer In Shown(Rows, mFixedRows, mTopRow)
                 Dim h As Integer = RowPixels(r)
