@@ -292,6 +292,9 @@ End Class
 ''' <summary>The workspace layers: which layer colours the pipes by a parameter.</summary>
 Friend Class WorkspaceLayerManager
 
+    ''' <summary>The layer whose settings the layer panel shows (ShowLayerOptionsFromVR); 0 when none.</summary>
+    Friend ShownLayer As Integer
+
     ''' <summary>ID of the colour-map layer in use; -1 when none.</summary>
     Friend ColorMapLayerID As Integer = -1
 
@@ -304,6 +307,7 @@ Friend Class WorkspaceLayerManager
     ''' layer, 2 the layers made from the Visual Report; both colour the pipes as the Visual Report does.
     ''' </summary>
     Friend Sub ShowLayerOptionsFromVR(ByVal Layer As Integer)
+        ShownLayer = Layer
         With Graphics.VisualOutput
             FORMMDI.LBL_LayerOptions.Text = If(Layer = 1, "All Objects layer", "Visual Report layers") & vbNewLine &
                 "Pipes coloured by " & GetVisualOutputParameterName(.AnimateParameter) & " (" & .AnimateParameterUnits & "), " &

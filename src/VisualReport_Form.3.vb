@@ -184,8 +184,9 @@ Partial Friend Class VisualReport_Form
         RepositoryItemZoomTrackBar3.SmallChange = Math.Max(1, TransientControl.Frequency)
         PipeAnimationMode = AnimationModeEnum.AnimationModeStop
         PipeAnimationCurrentStep = 0
-        TB_Step.EditValue = 0
+        ShowStepOnBar(0)
         ShowVisualOutput()
+        If FORMMDI.WorkspaceLayers.ShownLayer > 0 Then FORMMDI.WorkspaceLayers.ShowLayerOptionsFromVR(FORMMDI.WorkspaceLayers.ShownLayer)
         DiagramVR.RescaleToFit()
         tb_ZoomGlobalTrack.EditValue = CInt(DiagramVR.DocScale * 100)
     End Sub
@@ -690,6 +691,9 @@ Partial Friend Class VisualReport_Form
         Me.TB_Step.EditValue = NewVal
         PipeAnimationCurrentStep = CLng(TB_Step.EditValue)
         Call CalculatePipeValuesAnimate(PipeAnimationCurrentStep)
+        ' The step and time boxes show the step taken; the program's own change is not typed input.
+        ManualEdit = False
+        ShowStepOnBar(PipeAnimationCurrentStep)
     End Function
 
     Private Sub RepositoryItemTextEdit5_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles RepositoryItemTextEdit5.KeyPress
