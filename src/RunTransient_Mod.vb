@@ -16,13 +16,14 @@ Module RunTransient_Mod
         My.Forms.FORMSolutionProgress = Nothing
         FORMSolutionProgress.Show(FORMMDI)
         Application.DoEvents()
-        ' With the pulsation module's access, a pulsation analysis's input is checked first
-        ' (CheckPFADataIsConsistent lists what is wrong); its panel shows again after the run.
-        PFA_Mod.HideFreqSelectPanel()
+        ' A model with undefined data does not run (CheckModelIsDefined lists what it lacks).
         If Not CheckModelIsDefined() Then
             FORMSolutionProgress.Text = "Undefined Model Data"
             Exit Sub
         End If
+        ' With the pulsation module's access, a pulsation analysis's input is checked first
+        ' (CheckPFADataIsConsistent lists what is wrong); its panel shows again after the run.
+        PFA_Mod.HideFreqSelectPanel()
         Dim PFARun As Boolean = FORMMDI.pfaAccess = pfaAccessEnum.pfaAccessUse AndAlso
             ComponentData.PFAParameters.PulsationFrequencyAnalysisMode <> pulsationFreqAnalysisModeEnum.None
         If PFARun AndAlso Not PFA_Mod.CheckPFADataIsConsistent() Then
@@ -81,10 +82,10 @@ Module RunTransient_Mod
     End Sub
 
     ''' <summary>
-    ''' True when the open model may run: no data section of the Analysis Setup (as the dialog builds
-    ''' them from the model) but the pulsation one is Undefined and every pipe is defined (IsPipeDefined). Otherwise
-    ''' lists each undefined section and each undefined pipe with its undefined items, as the PFA input
-    ''' check lists its errors, and returns False.
+    ''' True when the open model may run: no data section of the Analysis Setup (as the dialog
+    ''' builds them from the model) but the pulsation one is Undefined, and every pipe is defined
+    ''' (IsPipeDefined). Otherwise lists each undefined section and each undefined pipe with its
+    ''' undefined items, as the PFA input check lists its errors, and returns False.
     ''' </summary>
     Friend Function CheckModelIsDefined() As Boolean
         Dim Undefined As New List(Of String)
