@@ -253,13 +253,13 @@ Public Class AS_AdvancedTransientParameters_xStreamUC
                 TXT_Adv_BranchAbsPressureBand.Text = .BranchAbsolutePressureBand
             End If
 
-            If .BypassArrowInitialPressure_psia > -1 Then
+            If .BypassArrowInitialPressure_psia <> -1 Then
                 TXT_Adv_BypassPressure.Text = .BypassArrowInitialPressure_psia
             End If
-            If .BypassArrowInitialVelocity_fps > -1 Then
+            If .BypassArrowInitialVelocity_fps <> -1 Then
                 TXT_Adv_BypassVelocity.Text = .BypassArrowInitialVelocity_fps
             End If
-            If .BypassArrowInitialTemperature_rankine > -1 Then
+            If .BypassArrowInitialTemperature_rankine <> -1 Then
                 TXT_Adv_BypassTemperature.Text = .BypassArrowInitialTemperature_rankine
             End If
 
@@ -837,7 +837,7 @@ Public Class AS_AdvancedTransientParameters_xStreamUC
         Defaults.LoadDefaults()
 
         ' The defaults go straight into AdvancedTransientData before any TransferData. Boxes whose
-        ' default is -1 or below keep their previous text, since LoadData skips those values.
+        ' default is their not-set value keep their previous text, since LoadData skips those values.
         AdvancedTransientData.GTS_Advanced_Local.CopyMeFrom(Defaults)
 
         'add data to controls.

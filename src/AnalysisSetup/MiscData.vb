@@ -411,9 +411,9 @@ Namespace AnalysisSetup
 
                 'Bypass Arrow
                 If .BranchAbsolutePressureBand <= -1 Then ParamsPopulated = False
-                If .BypassArrowInitialPressure_psia <= -1 Then ParamsPopulated = False
-                If .BypassArrowInitialVelocity_fps <= -1 Then ParamsPopulated = False
-                If .BypassArrowInitialTemperature_rankine <= -1 Then ParamsPopulated = False
+                If .BypassArrowInitialPressure_psia = -1 Then ParamsPopulated = False
+                If .BypassArrowInitialVelocity_fps = -1 Then ParamsPopulated = False
+                If .BypassArrowInitialTemperature_rankine = -1 Then ParamsPopulated = False
             End With
 
             ' Skips the defaults comparison, because a missing value has to be reported as

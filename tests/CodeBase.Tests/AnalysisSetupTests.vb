@@ -57,6 +57,8 @@ Public Class AnalysisSetupTests
                 Dialog.SimulationDurationPanel.OPT_SimMode_ArrowSteady.Checked = True
                 ' The initiation panel holds its own copy of the transient data; its edit must survive too.
                 Dialog.TransientInitiationPanel.CHK_HaltIfSteadyToResolvedMismatchExcessive.Checked = False
+                ' A bypass start in reverse flow: any value but the not-set -1 is kept.
+                Dialog.AdvancedPanel.TXT_Adv_BypassVelocity.Text = "-5"
             End Sub, Function(Dialog) Dialog.OKButton)
 
         Assert.Equal(DialogResult.OK, Result)
@@ -74,6 +76,10 @@ Public Class AnalysisSetupTests
         ModelFile_Mod.OpenModelFile(FilePath)
         Assert.Equal(5.0F, ComponentData.TransientControl.StopTime)
         Assert.Equal(SolverGasTranSettings.SimulationModeEnum.ArrowSteady, ComponentData.GasTranSettings.SimulationMode)
+        Using Dialog As New AnalysisSetup_Form
+            Assert.Equal("-5", Dialog.AdvancedPanel.TXT_Adv_BypassVelocity.Text)
+            Assert.NotEqual(AnalysisSetup.Status.Undefined, Dialog.Edited(2).Status())
+        End Using
     End Sub
 
     <Fact>
