@@ -314,13 +314,13 @@ Namespace AnalysisSetup
         End Function
 
         ''' <summary>
-        ''' A type of 0 means automatic. Any other type shows PFAPulseMagnitudeValue with its units.
+        ''' A type of 0 means automatic. Any other type shows PFAUserPulseMagnitudeValue with its units.
         ''' </summary>
         Private Function PulseMagnitudeString() As String
             If PFAData.PFAPulseMagnitudeType = 0 Then
                 Return "Automatic"
             Else
-                Return "User (" & CType(PFAData.PFAPulseMagnitudeValue, String) & " " & PFAData.PFAPulseMagnitudeUnits & ")"
+                Return "User (" & CType(PFAData.PFAUserPulseMagnitudeValue, String) & " " & PFAData.PFAPulseMagnitudeUnits & ")"
             End If
         End Function
 
