@@ -940,146 +940,149 @@ Friend Module PFA_Mod
             pipeIndexList.Add(CInt(pipeAndSection(1)))
         Next
 
-        ' One open covers all selections; the matching close comes after the loop.
+        ' One open covers all selections; the matching close is in the Finally after the loop.
         TransOutFile.OpenFile(False, -1, False, False)
+        Try
 
-        ' for now just get pressure data (a potential division by zero error in the FFT was found otherwise)
-        For mCounter = 0 To pipeNumList.Count - 1
+            ' for now just get pressure data (a potential division by zero error in the FFT was found otherwise)
+            For mCounter = 0 To pipeNumList.Count - 1
 
-            Dim i As Integer
-            Dim pipeIndex As Integer = PipeIndexFromTag(pipeNumList.Item(mCounter))
-
-
-            Dim mSection As Integer = pipeIndexList.Item(mCounter)
-            Dim StartBlock As Integer = 0
-            Dim EndBlock As Integer = ComponentData.TransientControl.TotalTimeSteps - 1
-
-            ' Get parameters
-            TimeStep = ComponentData.TransientControl.TimeStepSeconds
-
-            ' List holding frequency results of FFT
-            Dim ForcingFunctionFreqList As New List(Of Double)
-            Dim ForcingFunctionMagnitudeList As New List(Of Double)
-
-            Dim PumpPressureFreqList As New List(Of Double)
-            Dim PumpPressureMagnitudeList As New List(Of Double)
-
-            Dim YArray() As Single
-
-            If ComponentData.ScenarioMgr.ActiveScenario.ScenarioTypeFlag = 0 Then
-                BlockSize = mvarPressureResponseBlockSize
-                sampleRate = mvarPressureResponseSampleRate
-
-            Else
-                BlockSize = mvarForcingFunctionBlockSize
-                sampleRate = mvarForcingFunctionSampleRate
-                decimationFactor = 1
-            End If
-
-            Dim FFTList(BlockSize - 1) As Single
-            Dim ComplexDataArrayPres(BlockSize - 1) As ComplexDouble
-            Dim ComplexDataArrayWH(BlockSize - 1) As ComplexDouble
+                Dim i As Integer
+                Dim pipeIndex As Integer = PipeIndexFromTag(pipeNumList.Item(mCounter))
 
 
-            ReDim FFTList(BlockSize - 1)
-            TransOutFile.GetRangePipeXStreamValues(GlobalDeclarations.transFilePipeEnum.transFilePipePressureStatic,
-                    PipeObj(pipeIndex).Number, mSection, i, YArray,
-                    0, -1, StartBlock, EndBlock, PressureUnits, False, False, Nothing)
+                Dim mSection As Integer = pipeIndexList.Item(mCounter)
+                Dim StartBlock As Integer = 0
+                Dim EndBlock As Integer = ComponentData.TransientControl.TotalTimeSteps - 1
 
-            If ComponentData.ScenarioMgr.ActiveScenario.ScenarioTypeFlag = 0 Then
-                If mvarDecimationFactor = 0 Then decimationFactor = 1
+                ' Get parameters
+                TimeStep = ComponentData.TransientControl.TimeStepSeconds
 
-                ' Applies only for scenario type 0 with TransientControl.Frequency = 1. Keeps
-                ' every decimationFactor-th sample: factor 2 on samples 0–9 keeps 0, 2, 4, 6 and
-                ' 8, and factor 1 copies them all.
-                If ComponentData.TransientControl.Frequency = 1 Then
-                    Dim DecimatedData() As Single
-                    'redim the decimation array according to the decimation factor
-                    Dim IndexCounter As Integer = 0
-                    ReDim DecimatedData(CInt(Int(i / decimationFactor)))
+                ' List holding frequency results of FFT
+                Dim ForcingFunctionFreqList As New List(Of Double)
+                Dim ForcingFunctionMagnitudeList As New List(Of Double)
 
+                Dim PumpPressureFreqList As New List(Of Double)
+                Dim PumpPressureMagnitudeList As New List(Of Double)
 
-                    For count = 0 To YArray.Length - 1 Step decimationFactor
-                        DecimatedData(IndexCounter) = YArray(count)
-                        IndexCounter += 1
-                    Next count
+                Dim YArray() As Single
 
-                    'reset the data array at this point (clean-up), assign the decimated results
-                    YArray = Nothing
-                    YArray = DecimatedData
+                If ComponentData.ScenarioMgr.ActiveScenario.ScenarioTypeFlag = 0 Then
+                    BlockSize = mvarPressureResponseBlockSize
+                    sampleRate = mvarPressureResponseSampleRate
 
-                    'clean-up
-                    DecimatedData = Nothing
-
+                Else
+                    BlockSize = mvarForcingFunctionBlockSize
+                    sampleRate = mvarForcingFunctionSampleRate
+                    decimationFactor = 1
                 End If
-            End If
-            'frequency and phase computation
 
-            FFTPSIForGraphing(YArray, ForcingFunctionFreqList, ForcingFunctionMagnitudeList, ComplexDataArrayPres)
+                Dim FFTList(BlockSize - 1) As Single
+                Dim ComplexDataArrayPres(BlockSize - 1) As ComplexDouble
+                Dim ComplexDataArrayWH(BlockSize - 1) As ComplexDouble
 
-            Select Case FlowUnits
-                Case Is = "None"
 
-                    For Index = 0 To ForcingFunctionFreqList.Count - 1
+                ReDim FFTList(BlockSize - 1)
+                TransOutFile.GetRangePipeXStreamValues(GlobalDeclarations.transFilePipeEnum.transFilePipePressureStatic,
+                        PipeObj(pipeIndex).Number, mSection, i, YArray,
+                        0, -1, StartBlock, EndBlock, PressureUnits, False, False, Nothing)
 
-                        Dim XX As Double = ForcingFunctionFreqList.Item(Index)
-                        Dim YY As Double = ForcingFunctionMagnitudeList.Item(Index)
+                If ComponentData.ScenarioMgr.ActiveScenario.ScenarioTypeFlag = 0 Then
+                    If mvarDecimationFactor = 0 Then decimationFactor = 1
 
-                        AddRowToFrequencyResponseDataTable(pipeNumList.Item(mCounter), mSection, iCounter, XX, YY)
+                    ' Applies only for scenario type 0 with TransientControl.Frequency = 1. Keeps
+                    ' every decimationFactor-th sample: factor 2 on samples 0–9 keeps 0, 2, 4, 6 and
+                    ' 8, and factor 1 copies them all.
+                    If ComponentData.TransientControl.Frequency = 1 Then
+                        Dim DecimatedData() As Single
+                        'redim the decimation array according to the decimation factor
+                        Dim IndexCounter As Integer = 0
+                        ReDim DecimatedData(CInt(Int(i / decimationFactor)))
 
-                        iCounter += 1
 
-                    Next
+                        For count = 0 To YArray.Length - 1 Step decimationFactor
+                            DecimatedData(IndexCounter) = YArray(count)
+                            IndexCounter += 1
+                        Next count
 
-                    ' Skips the flow spectrum; both branches meet again at the
-                    ' frequency-resolution step.
-                    GoTo SkipPumpPressureComputations
+                        'reset the data array at this point (clean-up), assign the decimated results
+                        YArray = Nothing
+                        YArray = DecimatedData
 
-                Case Else
+                        'clean-up
+                        DecimatedData = Nothing
 
-                    'Calculate FRF for Pump Data (we use the scenario pump in the PFA module here)
-                    Dim PipeJctIndexFromPipeIndex As Integer = JctIndexFromTag(ComponentData.PFAParameters.PFAPulseLocationTag)
+                    End If
+                End If
+                'frequency and phase computation
 
-                    Dim DownstreamPipe As Integer
-                    Dim DownstreamPipeSection As Integer
-                    Dim dummy1 As Integer = 0
-                    Dim dummy2 As Integer = -1
+                FFTPSIForGraphing(YArray, ForcingFunctionFreqList, ForcingFunctionMagnitudeList, ComplexDataArrayPres)
 
-                    Call SolverGasTransLoop.GetConnectingPipeSectionNums(PipeJctIndexFromPipeIndex, DownstreamPipe, DownstreamPipeSection, dummy1, dummy2)
+                Select Case FlowUnits
+                    Case Is = "None"
 
-                    TransOutFile.GetRangePipeWHValues(GlobalDeclarations.transFilePipeEnum.transFilePipeMassFlow, PipeObj(DownstreamPipe).Number,
-                        DownstreamPipeSection, i, FFTList, 0, -1, StartBlock, EndBlock, FlowUnits, False, False, Nothing)
+                        For Index = 0 To ForcingFunctionFreqList.Count - 1
 
-                    FFTForcingFunctionForGraphing(FFTList, PumpPressureFreqList, PumpPressureMagnitudeList, ComplexDataArrayWH)
+                            Dim XX As Double = ForcingFunctionFreqList.Item(Index)
+                            Dim YY As Double = ForcingFunctionMagnitudeList.Item(Index)
 
-                    For index = 0 To BlockSize - 1
+                            AddRowToFrequencyResponseDataTable(pipeNumList.Item(mCounter), mSection, iCounter, XX, YY)
 
-                        ' The bin-by-bin ratio of the pressure and flow spectra gives the pressure
-                        ' response per unit flow at each frequency. Both spectra have BlockSize
-                        ' bins.
-                        Dim PRESS As ComplexDouble = ComplexDataArrayPres(index) / ComplexDataArrayWH(index)
-                        AddRowToFrequencyResponseDataTable(pipeNumList.Item(mCounter), mSection, iCounter, ForcingFunctionFreqList.Item(index), PRESS.Magnitude)
+                            iCounter += 1
 
-                        iCounter += 1
+                        Next
 
-                    Next
+                        ' Skips the flow spectrum; both branches meet again at the
+                        ' frequency-resolution step.
+                        GoTo SkipPumpPressureComputations
 
-            End Select
+                    Case Else
+
+                        'Calculate FRF for Pump Data (we use the scenario pump in the PFA module here)
+                        Dim PipeJctIndexFromPipeIndex As Integer = JctIndexFromTag(ComponentData.PFAParameters.PFAPulseLocationTag)
+
+                        Dim DownstreamPipe As Integer
+                        Dim DownstreamPipeSection As Integer
+                        Dim dummy1 As Integer = 0
+                        Dim dummy2 As Integer = -1
+
+                        Call SolverGasTransLoop.GetConnectingPipeSectionNums(PipeJctIndexFromPipeIndex, DownstreamPipe, DownstreamPipeSection, dummy1, dummy2)
+
+                        TransOutFile.GetRangePipeWHValues(GlobalDeclarations.transFilePipeEnum.transFilePipeMassFlow, PipeObj(DownstreamPipe).Number,
+                            DownstreamPipeSection, i, FFTList, 0, -1, StartBlock, EndBlock, FlowUnits, False, False, Nothing)
+
+                        FFTForcingFunctionForGraphing(FFTList, PumpPressureFreqList, PumpPressureMagnitudeList, ComplexDataArrayWH)
+
+                        For index = 0 To BlockSize - 1
+
+                            ' The bin-by-bin ratio of the pressure and flow spectra gives the pressure
+                            ' response per unit flow at each frequency. Both spectra have BlockSize
+                            ' bins.
+                            Dim PRESS As ComplexDouble = ComplexDataArrayPres(index) / ComplexDataArrayWH(index)
+                            AddRowToFrequencyResponseDataTable(pipeNumList.Item(mCounter), mSection, iCounter, ForcingFunctionFreqList.Item(index), PRESS.Magnitude)
+
+                            iCounter += 1
+
+                        Next
+
+                End Select
 
 SkipPumpPressureComputations:
-            'One can get this number by answering the following design question:
-            'What is the longest expected pressure pulsation duration in the circuit? All 1/rev components must have died out by this time. The longest pulse is due to the acoustic wave reflection between the pump and the "nearest" change in impedance in the direction of the pluse travel."
+                'One can get this number by answering the following design question:
+                'What is the longest expected pressure pulsation duration in the circuit? All 1/rev components must have died out by this time. The longest pulse is due to the acoustic wave reflection between the pump and the "nearest" change in impedance in the direction of the pluse travel."
 
-            If ComponentData.PFAParameters.PFAPulseSource = ComponentData.PFAPulseSourceEnum.PFAPulseSourcePDPump Then 'Assume that when source is a PD Pump, the deltaFreq is always the same. So the first value will work.
-                ' The second frequency entry equals the bin spacing, rate ÷ block size; 1000 Hz
-                ' over 1000 points gives 1 Hz. Only the first selection sets it, and at least two
-                ' bins are needed.
-                If deltaFreq = 0 Then deltaFreq = ForcingFunctionFreqList.Item(1)
-            End If
+                If ComponentData.PFAParameters.PFAPulseSource = ComponentData.PFAPulseSourceEnum.PFAPulseSourcePDPump Then 'Assume that when source is a PD Pump, the deltaFreq is always the same. So the first value will work.
+                    ' The second frequency entry equals the bin spacing, rate ÷ block size; 1000 Hz
+                    ' over 1000 points gives 1 Hz. Only the first selection sets it, and at least two
+                    ' bins are needed.
+                    If deltaFreq = 0 Then deltaFreq = ForcingFunctionFreqList.Item(1)
+                End If
 
-        Next
+            Next
 
-        TransOutFile.CloseFile(False)
+        Finally
+            TransOutFile.CloseFile(False)
+        End Try
 
         If ComponentData.PFAParameters.PFAPulseSource = ComponentData.PFAPulseSourceEnum.PFAPulseSourcePDPump Then
             'update the pulsation module with the delta freq
@@ -1834,6 +1837,17 @@ SkipPumpPressureComputations:
     End Structure
 
     ''' <summary>
+    ''' Orders keys ascending and never reports two keys as equal, so equal keys are all kept.
+    ''' </summary>
+    Private Class DuplicateKeyComparer
+        Implements IComparer(Of Single)
+        Public Function Compare(ByVal x As Single, ByVal y As Single) As Integer Implements IComparer(Of Single).Compare
+            If x < y Then Return -1
+            Return 1
+        End Function
+    End Class
+
+    ''' <summary>
     ''' Works on the solver's in-memory static pressures, indexed by time step, then pipe index − 1,
     ''' then station. Each station is flagged when its minimum pressure falls below 1.1 × vp(1).
     ''' Each spectrum bin below the cutoff is checked against Plimit / √(f / rev-per-second), where
@@ -1860,7 +1874,7 @@ SkipPumpPressureComputations:
         Dim minPressureValue As Single
 
         Dim maxExceedanceData As maxAPIViolationForPipeSection
-        Dim sortedViolations As New SortedList(Of Single, maxAPIViolationForPipeSection)
+        Dim sortedViolations As New SortedList(Of Single, maxAPIViolationForPipeSection)(New DuplicateKeyComparer())
 
         Dim numberOfLoadedViolations As Integer
         Dim numberOfErrorsDisplayed As Integer
@@ -1966,8 +1980,7 @@ SkipPumpPressureComputations:
                 If maxExceedanceData.violatedAPILimitation Then
                     numberOfErrorsDisplayed += 1
                     ' Keyed by percent, so the list sorts by severity in ascending order.
-                    ' SortedList.Add throws ArgumentException when two stations reach exactly the
-                    ' same percent.
+                    ' Stations that reach exactly the same percent are all kept.
                     sortedViolations.Add(maxExceedanceData.maxPercentOfLimit, maxExceedanceData)
                 End If
 
@@ -2106,7 +2119,7 @@ SkipPumpPressureComputations:
         Dim sectionNumberPressureMax As Single
 
         Dim maxExceedanceData As maxAPIViolationForPipeSection
-        Dim sortedViolations As New SortedList(Of Single, maxAPIViolationForPipeSection)
+        Dim sortedViolations As New SortedList(Of Single, maxAPIViolationForPipeSection)(New DuplicateKeyComparer())
         Dim errorPeakLimit As Integer
 
         Dim numberOfLoadedViolations As Integer

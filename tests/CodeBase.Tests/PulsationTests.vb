@@ -33,41 +33,44 @@ Public Class PulsationTests
     ''' <summary>
     ''' Air at 530 R: an assigned flow of 1 lbm/s pulsing by ±0.8 lbm/s at 10 Hz (J1) into 100 ft
     ''' of 2 in pipe ending at a 100 psia reservoir (J2), for 1 s, set for a steady pulsation
-    ''' analysis of a 600 rpm reciprocating compressor against API 618.
+    ''' analysis of a 600 rpm reciprocating compressor against API 618. Systems above 1 adds that
+    ''' many identical, separate copies (J3, P2, J4 and on).
     ''' </summary>
-    Private Shared Sub BuildPulsingCompressorModel(ByVal Access As pfaAccessEnum)
+    Private Shared Sub BuildPulsingCompressorModel(ByVal Access As pfaAccessEnum, Optional ByVal Systems As Integer = 1)
         NewMainWindow(Access)
         TestModel.UseAir(1, 20)
         ComponentData.GasTranSettings.UseSettlingCriteria = False
         ProjectName = "PulsationTest"
-        Dim J1 As New JunctionCommon With {.Number = 1, .JctType = JunctionTypes.jnctypFLOWKNOWNSTATIC, .ElevationUnits = "feet"}
-        With J1.JFlowKnown
-            .Flow = 1 : .FlowUnits = "lbm/sec" : .FlowSolver = 1 : .Temperature = 530 : .TemperatureUnits = "deg. R" : .TemperatureSolver = 530
-            .Periodic = True : .AmplitudeSolver = 0.8 : .Frequency = 10
-            .TransientData(0).ResetNumYGroups(2)
-            .TransientData(0).XUnits = "seconds"
-            .TransientData(0).YUnits(1) = "lbm/sec"
-            .TransientData(0).YUnits(2) = "deg. R"
-            For Each T As Single In {0, 10}
-                .TransientData(0).AddXYData(T, 1, 1, 0)
-                .TransientData(0).AddXYData(T, 530, 2, .TransientData(0).NumDataPoints)
-            Next
-        End With
-        Dim J2 As New JunctionCommon With {.Number = 2, .JctType = JunctionTypes.jnctypPRESSUREKNOWN, .ElevationUnits = "feet"}
-        With J2.JPresKnown
-            .Pressure = 100 : .PressureUnits = "psia" : .PressureSolver = 100 : .TemperatureSolver = 530
-        End With
-        JctObj.Add(J1) : JctObj.Add(J2)
-        MaxJctIndex = 2
-        Dim P As New Pipe_Cls
-        PipeObj.Add(P)
-        MaxPipeIndex = 1
-        P.PipeIndex = 1 : P.Number = 1 : P.UpstreamJctLabel = 1 : P.DownstreamJctLabel = 2
-        P.LengthUnits = "feet" : P.AddLengthSegment(100, 0)
-        P.ID = 2.067F : P.IDUnits = "inches" : P.Roughness = 0.00015 : P.RoughnessUnits = "feet"
-        P.UpdatePipeOnMSTAndIDChange()
-        P.InitialFlow = 1 : P.InitialFlowUnits = "lbm/sec"
-        J1.SetConnectedPipes(False) : J2.SetConnectedPipes(False)
+        For N As Integer = 1 To Systems
+            Dim J1 As New JunctionCommon With {.Number = 2 * N - 1, .JctType = JunctionTypes.jnctypFLOWKNOWNSTATIC, .ElevationUnits = "feet"}
+            With J1.JFlowKnown
+                .Flow = 1 : .FlowUnits = "lbm/sec" : .FlowSolver = 1 : .Temperature = 530 : .TemperatureUnits = "deg. R" : .TemperatureSolver = 530
+                .Periodic = True : .AmplitudeSolver = 0.8 : .Frequency = 10
+                .TransientData(0).ResetNumYGroups(2)
+                .TransientData(0).XUnits = "seconds"
+                .TransientData(0).YUnits(1) = "lbm/sec"
+                .TransientData(0).YUnits(2) = "deg. R"
+                For Each T As Single In {0, 10}
+                    .TransientData(0).AddXYData(T, 1, 1, 0)
+                    .TransientData(0).AddXYData(T, 530, 2, .TransientData(0).NumDataPoints)
+                Next
+            End With
+            Dim J2 As New JunctionCommon With {.Number = 2 * N, .JctType = JunctionTypes.jnctypPRESSUREKNOWN, .ElevationUnits = "feet"}
+            With J2.JPresKnown
+                .Pressure = 100 : .PressureUnits = "psia" : .PressureSolver = 100 : .TemperatureSolver = 530
+            End With
+            JctObj.Add(J1) : JctObj.Add(J2)
+            MaxJctIndex = 2 * N
+            Dim P As New Pipe_Cls
+            PipeObj.Add(P)
+            MaxPipeIndex = N
+            P.PipeIndex = N : P.Number = N : P.UpstreamJctLabel = J1.Number : P.DownstreamJctLabel = J2.Number
+            P.LengthUnits = "feet" : P.AddLengthSegment(100, 0)
+            P.ID = 2.067F : P.IDUnits = "inches" : P.Roughness = 0.00015 : P.RoughnessUnits = "feet"
+            P.UpdatePipeOnMSTAndIDChange()
+            P.InitialFlow = 1 : P.InitialFlowUnits = "lbm/sec"
+            J1.SetConnectedPipes(False) : J2.SetConnectedPipes(False)
+        Next
         ComponentData.PFAParameters = New ComponentData.PFAParamsStruct With {
             .PulsationFrequencyAnalysisMode = pulsationFreqAnalysisModeEnum.SteadyStatePulsation, .EvaluatingAPI618 = True,
             .IsReciprocatingCompressorAnalysis = True, .PFAPumpSpeed = 600, .PFAPumpNumHeads = 1,
@@ -164,6 +167,12 @@ Public Class PulsationTests
         Dim Posted As List(Of MessageMgr.messageTypeEnum) = MessageManager.Messages.Select(Function(M) M.MessageType).ToList()
         Assert.Contains(MessageMgr.messageTypeEnum.PFANumMaxPeakExceeded, Posted)
         Assert.Contains(MessageMgr.messageTypeEnum.PSItemsPSI, Posted)
+        ' Two identical systems exceed the limit by the same percent at their stations: the run ends and lists both.
+        BuildPulsingCompressorModel(pfaAccessEnum.pfaAccessUse, 2)
+        TestModel.RunMenu(AddressOf RunTransient_Mod.RunTransientFromMenu)
+        Dim Stations As List(Of String) = MessageManager.Messages.Where(Function(M) M.MessageType = MessageMgr.messageTypeEnum.PSItemsPSI).Select(Function(M) M.Text).ToList()
+        Assert.Contains(Stations, Function(S) S.StartsWith("Pipe 1 station 2:"))
+        Assert.Contains(Stations, Function(S) S.StartsWith("Pipe 2 station 2:"))
     End Sub
 
     <Fact>
