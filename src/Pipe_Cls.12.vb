@@ -508,7 +508,8 @@ Partial Friend Class Pipe_Cls
                     End If
                 Else
                     AreaNew = 0.0#
-                    mvarIDFeet = 0.0#
+                    DiaNew = 0.0#
+                    If diaChangeTypeBase = GlobalDeclarations.diaChangeEnum.diaInput Then mvarIDFeet = 0.0#
                 End If
                 DiaNewReduced = DiaNew
                 AreaNewReduced = AreaNew
