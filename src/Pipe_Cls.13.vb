@@ -395,6 +395,7 @@ Partial Friend Class Pipe_Cls
                     End If
                     RowString.Append(vbTab & ValueString)
                 Case 41 'Show On Worksheet
+                    ValueString = ""
                     Select Case ShowOnWorkspace
                         Case 0
                             ValueString = "Not Shown"
@@ -403,6 +404,7 @@ Partial Friend Class Pipe_Cls
                     End Select
                     RowString.Append(vbTab & ValueString)
                 Case 42 ' Show results
+                    ValueString = ""
                     Select Case ShowInOutput
                         Case DisplayOptionsEnum.Show
                             ValueString = "Shown"
@@ -761,7 +763,7 @@ Partial Friend Class Pipe_Cls
                     If HeatTransferModel = HT.Convection_HeatTrace Then
                         If UnitsExist(NumTurnsPerLenUnits) Then
                             RowString.Append(vbTab & NumTurnsPerLen)
-                            RowString.Append(vbTab & "turns/" & GetCustomDisplayUnit(14, NumTurnsPerLenUnits))
+                            RowString.Append(vbTab & "turns/" & GetCustomDisplayUnit(0, NumTurnsPerLenUnits))
                         Else
                             RowString.Append(vbTab & vbTab)
                         End If
@@ -793,7 +795,7 @@ Partial Friend Class Pipe_Cls
                 Case 131
                     If UnitsExist(ModulusElasticityUnits) Then
                         RowString.Append(vbTab & ToSTR(ModulusElasticity))
-                        RowString.Append(vbTab & GetCustomDisplayUnit(10, ModulusElasticityUnits))
+                        RowString.Append(vbTab & GetCustomDisplayUnit(12, ModulusElasticityUnits))
                     Else
                         RowString.Append(vbTab & vbTab)
                     End If
@@ -827,7 +829,7 @@ Partial Friend Class Pipe_Cls
                     End If
                 Case 155
                     ' Only Soil_Weak shows the percent, and a negative value leaves its cell
-                    ' blank. Other restraint types get two "N/A" cells.
+                    ' blank. Other restraint types get one "N/A" cell.
                     If RestraintType = Restraint_Types.Soil_Weak Then
                         If BuriedPipePercentWavespeedIncreased >= 0 Then
                             RowString.Append(vbTab & ToSTR(BuriedPipePercentWavespeedIncreased))
@@ -835,7 +837,6 @@ Partial Friend Class Pipe_Cls
                             RowString.Append(vbTab)
                         End If
                     Else
-                        RowString.Append(vbTab + "N/A")
                         RowString.Append(vbTab + "N/A")
                     End If
                 Case 139 ' Reference Pressure

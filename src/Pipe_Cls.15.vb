@@ -474,7 +474,7 @@ Partial Friend Class Pipe_Cls
 
             Case ModelDataIDs.mdPIPE_ModulusElasticity
                 If CommonStrings.UnitsExist(ModulusElasticityUnits) = True Then
-                    Return ToSTR(ModulusElasticity) & " " & Units_Mod.GetCustomDisplayUnit(10, ModulusElasticityUnits)
+                    Return ToSTR(ModulusElasticity) & " " & Units_Mod.GetCustomDisplayUnit(12, ModulusElasticityUnits)
                 Else
                     Return My.Resources.CommonStrings.UndefinedValue
                 End If
@@ -833,7 +833,7 @@ Partial Friend Class Pipe_Cls
                     If CommonStrings.UnitsExist(NumTurnsPerLenUnits) = True Then
                         ' The unit text is appended after "turns/", so only the length unit comes
                         ' from the unit family.
-                        Return NumTurnsPerLen & " turns/" & Units_Mod.GetCustomDisplayUnit(14, NumTurnsPerLenUnits)
+                        Return NumTurnsPerLen & " turns/" & Units_Mod.GetCustomDisplayUnit(0, NumTurnsPerLenUnits)
                     Else
                         Return My.Resources.CommonStrings.UndefinedValue
                     End If

@@ -503,7 +503,7 @@ Partial Friend Class Pipe_Cls
 
 						If UnitsExist(NumTurnsPerLenUnits) Then
 							NumLines = NumLines + 1
-							PopUpData(NumLines) = "Number Turns= " & NumTurnsPerLen & " turns per " & GetCustomDisplayUnit(14, NumTurnsPerLenUnits)
+							PopUpData(NumLines) = "Number Turns= " & NumTurnsPerLen & " turns per " & GetCustomDisplayUnit(0, NumTurnsPerLenUnits)
 							ListItemData(NumLines) = 148
 						End If
 
