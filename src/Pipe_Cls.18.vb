@@ -411,6 +411,7 @@ Partial Friend Class Pipe_Cls
             For DesignAlertValIndex = 1 To DesignAlertMgr.DesignAlertSet(DesignAlertSetIndex).NumDesignAlertParams
                 DesignAlertName = DesignAlertMgr.DesignAlertSet(DesignAlertSetIndex).DASetName
                 Dim TempDesignAlert As DesignAlert = DesignAlertMgr.DesignAlertSet(DesignAlertSetIndex).DesignAlertParam(DesignAlertValIndex)
+                DAHit = False
 
                 ' The mapping from GraphParam to alert Parameter code depends on the analysis
                 ' type. With isProfile True, an XTS analysis falls through to the Else mapping.
