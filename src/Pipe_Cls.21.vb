@@ -623,6 +623,7 @@ Partial Friend Class Pipe_Cls
                 Else
                     'Update label position only when necessary
                     If (mvarX(mid_index) < mvarX(1)) Then
+                        LabelX = mvarX(mid_index)
                         LabelY = mvarY(mid_index) - hgt
                     Else
                         LabelX = mvarX(mid_index) + HorizontalCoordinateOffset
@@ -737,6 +738,7 @@ Partial Friend Class Pipe_Cls
             If isJctConnector Then
                 GoPipe.Label.SCLabelText = "C"
             Else
+                GoPipe.Label.SCLabelText = ""
                 If ComponentData.WorkspacePref.UseClosedSymbols = True Then
                     If SpecialCondition = 1 Then
                         GoPipe.Label.SCLabelText = ComponentData.WorkspacePref.ClosedPipeSymbol.ToString.Trim
