@@ -356,6 +356,11 @@ Partial Friend Class Pipe_Cls
                             Next i
                         Next j
                     Else
+                        For j = 1 To TotalItems
+                            For i = 1 To mvarMaxNumConstParams
+                                GetIntegerData(ArchiveString, ReadLocation, NumItems, TempInt, ErrFlag)
+                            Next i
+                        Next j
                         ResetContinousConstraintStatus(0)
                     End If
                     ' Two string fields are read and discarded before the original cost.
@@ -408,6 +413,11 @@ Partial Friend Class Pipe_Cls
                             Next i
                         Next j
                     Else
+                        For j = 1 To TotalItems
+                            For i = 1 To mvarMaxNumConstParams
+                                GetIntegerData(ArchiveString, ReadLocation, NumItems, TempInt, ErrFlag)
+                            Next i
+                        Next j
                         ResetContinousConstraintStatus(0)
                     End If
                     GetStringData(ArchiveString, ReadLocation, NumItems, TempString, ErrFlag, True)
@@ -477,6 +487,11 @@ Partial Friend Class Pipe_Cls
                             Next i
                         Next j
                     Else
+                        For j = 1 To TotalItems
+                            For i = 1 To mvarMaxNumConstParams
+                                GetIntegerData(ArchiveString, ReadLocation, NumItems, TempInt, ErrFlag)
+                            Next i
+                        Next j
                         ResetContinousConstraintStatus(0)
                     End If
                     GetStringData(ArchiveString, ReadLocation, NumItems, TempString, ErrFlag, True)
