@@ -521,7 +521,7 @@ Partial Friend Class Pipe_Cls
                 NewFriction = .FrictionDataSetDefault
 
                 'Dealing with missing Friction Data
-                iFriction = .FrictionDataSetIndex(RoughnessDB, -1)
+                iFriction = .FrictionDataSetIndex(NewFriction, -1)
             Else
                 NewFriction = sRoughnessDB
             End If
