@@ -392,7 +392,7 @@ Partial Friend Class Pipe_Cls
                 If NearRealNumbers(UpEndElev, DnEndElev, 0.99999) And _
                     (PipeOrientation = pipeorientationEnum.pipeorientationHorizontal Or Element = 1) Then
                     PipeOrientation = pipeorientationEnum.pipeorientationHorizontal
-                ElseIf NearRealNumbers(Math.Abs(UpEndElev - DnEndElev), mvarLengthSegmentLengthFeet(1), 0.99999) And _
+                ElseIf NearRealNumbers(Math.Abs(UpEndElev - DnEndElev), mvarLengthSegmentLengthFeet(Element), 0.99999) And _
                     (PipeOrientation = pipeorientationEnum.pipeorientationVertical Or Element = 1) Then
                     PipeOrientation = pipeorientationEnum.pipeorientationVertical
                 Else
