@@ -911,6 +911,7 @@ Partial Friend Class Pipe_Cls
         Set(ByVal Value As Single)
             If EXE_Mode Then On Error Resume Next
             If Index > 0 And Index <= DirectCast(mGoPipe.RealLink, GoStroke).PointsCount Then
+                mvarZ(Index) = Value
             End If
         End Set
     End Property
