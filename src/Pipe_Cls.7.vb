@@ -106,7 +106,7 @@ Partial Friend Class Pipe_Cls
                             v2 = AddCheckBoxGridRow(GEGrid, "Wetted Perimeter", noneText, 0, 58, "", False, "")
                         End If
                     Case GlobalDeclarations.PipeGeoTyp.pgeoCoiled
-                        If UnitsExist(NonCylinderDimension1Units) Then
+                        If UnitsExist(IDUnits) Then
                             v2 = AddCheckBoxGridRow(GEGrid, "Hydraulic Diameter", ToSTR(mvarID) & " " & GetCustomDisplayUnit(10, IDUnits), 0, 9, "", False, "")
                         Else
                             v2 = AddCheckBoxGridRow(GEGrid, "Hydraulic Diameter", noneText, 0, 9, "", False, "")
@@ -452,8 +452,8 @@ Partial Friend Class Pipe_Cls
                                 Else
                                     v2 = AddCheckBoxGridRow(GEGrid, "Heat Trace Power per Length", noneText, 0, 147, "", False, "")
                                 End If
-                                If UnitsExist(CStr(NumTurnsPerLen)) Then
-                                    v2 = AddCheckBoxGridRow(GEGrid, "Number Turns per Length", CStr(NumTurnsPerLen) & " turns/" & GetCustomDisplayUnit(14, NumTurnsPerLenUnits), 0, 148, "", False, "")
+                                If UnitsExist(NumTurnsPerLenUnits) Then
+                                    v2 = AddCheckBoxGridRow(GEGrid, "Number Turns per Length", CStr(NumTurnsPerLen) & " turns/" & GetCustomDisplayUnit(0, NumTurnsPerLenUnits), 0, 148, "", False, "")
                                 Else
                                     v2 = AddCheckBoxGridRow(GEGrid, "Number Turns per Length", noneText, 0, 148, "", False, "")
                                 End If
