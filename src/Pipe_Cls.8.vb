@@ -1070,9 +1070,6 @@ Partial Friend Class Pipe_Cls
                                                     If mvarHTResistance(5).ConductivitySourceType = ConductivitySourceTypeEnum.User Then
                                                         mvarHTResistance(5).Conductivity = mvarHTResistance(5).Conductivity * Convert_To_Btu_p_hr_ft_R(ConductivityUnits) * Convert_From_Btu_p_hr_ft_R(.ConductivityUnits)
                                                     End If
-                                                    If HeatTransferModel = HT.BuriedPipe Then
-                                                        mvarHTResistance(6).Conductivity = mvarHTResistance(6).Conductivity * Convert_To_Btu_p_hr_ft_R(ConductivityUnits) * Convert_From_Btu_p_hr_ft_R(.ConductivityUnits)
-                                                    End If
                                                 End If
                                                 ConductivityUnits = .ConductivityUnits
                                             End If
@@ -1093,9 +1090,6 @@ Partial Friend Class Pipe_Cls
                                                     End If
                                                     If mvarHTResistance(5).ConductivitySourceType = ConductivitySourceTypeEnum.User Then
                                                         mvarHTResistance(5).Conductivity = mvarHTResistance(5).Conductivity * Convert_To_Btu_p_hr_ft_R(ConductivityUnits) * Convert_From_Btu_p_hr_ft_R(.ConductivityUnits)
-                                                    End If
-                                                    If HeatTransferModel = HT.BuriedPipe Then
-                                                        mvarHTResistance(6).Conductivity = mvarHTResistance(6).Conductivity * Convert_To_Btu_p_hr_ft_R(ConductivityUnits) * Convert_From_Btu_p_hr_ft_R(.ConductivityUnits)
                                                     End If
                                                 End If
                                                 ConductivityUnits = .ConductivityUnits
