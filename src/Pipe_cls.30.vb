@@ -105,7 +105,6 @@ Partial Friend Class Pipe_Cls
                     Else
                         'this will be executed when a GSC is exited ... reset the GSC storage value to the corresponding
                         'public user-specified value
-                        mvareps = mvarStoredRoughness
                         Select Case mvarRoughnessType
                             ' Eps-based types restore mvareps from the saved value, while absolute
                             ' and relative types restore mvarRoughness. mvarRoughnessDB stays
@@ -614,7 +613,6 @@ Partial Friend Class Pipe_Cls
         Me.CopyMeFrom(pTemp, 5)
         Me.isJctConnector = True
 
-        Me.isJctConnector = False
         Me.Defined = bIsDefined
         ' A connector keeps a single length segment of zero length and zero rise.
         Call Me.ClearAllLengthSegments()
