@@ -826,7 +826,7 @@ Friend Class SolverGasTranSettings
         GasTranDebug_CurrentTime = -1
 
 
-        ' Only result flags, their times and locations, and the actual maximum Mach are cleared
+        ' Only result flags, their times and locations, and the actual maximum Mach and temperature are cleared
         ' here. The amount and margin settings are configuration and must survive between runs.
         Warn_ArrowToMOCSteady_VelocityDiff = False
         Warn_MOCSteady_SteadyNotFound = False
@@ -846,6 +846,7 @@ Friend Class SolverGasTranSettings
         Warn_MaxMachHigherThanEstimate = False
         Warn_MaxMachLowerThanEstimate = False
         Warn_MaxMach_Actual = 0
+        Warn_MaxTransTemperature_Actual = 0
         Warn_MaxFluidTemp_Margin = False
         Warn_MaxFluidTemp_Violation = False
         Warn_MinFluidTemp_Margin = False
