@@ -114,7 +114,10 @@ Partial Module SolverGasTransCalc
 
                             Try
                                 ' A zero pressure guess is reported as errored.
-                                If evalValue = 0.0 Then T_NR.AddErroredEvaluation(evalValue)
+                                If evalValue = 0.0 Then
+                                    T_NR.AddErroredEvaluation(evalValue)
+                                    Continue Do
+                                End If
 
                                 Dim Hnew As Double
 
@@ -328,7 +331,7 @@ Partial Module SolverGasTransCalc
                             'Construct Jacobian for Simultaneous Linear Solution
                             Dim Jac1 As Double = StaticMassDensB * Pr_dP - e_dP
                             Dim Jac2 As Double = StaticMassDensB * Pr_dT - e_dT
-                            Dim Jac3 As Double = StaticMassDensB * Tr_dP + RhoH_New_PartTwo - f_dP
+                            Dim Jac3 As Double = StaticMassDensB * Tr_dP + RhoH_New_PartTwo / 0.0069444438888889 * 0.00128506746 - f_dP
                             Dim Jac4 As Double = StaticMassDensB * Tr_dT - f_dT
                             ' Determinant of the 2x2 Jacobian; the next two lines solve for the
                             ' Newton step by Cramer's rule.
