@@ -570,9 +570,9 @@ Friend Sub JctCalc_PressureKnown(jct As Integer, CurrentTime As Single, Optional
     ' JPresKnown before the loop, because NewPressureSolver is reused as the pressure slot in the
     ' boundary calls.
     If Not IsBranch Then
-      ' On this stagnation path the periodic term is applied without checking TransientExists,
-      ' unlike the static path below.
-      If JctObj(jct).JPresKnown.Periodic Then
+      ' On this stagnation path the periodic term is applied only when a transient exists, as on
+      ' the static path below.
+      If JctObj(jct).JPresKnown.Periodic And JctObj(jct).TransientExists Then
         Dim PeriodicComponent As Double = JctObj(jct).JPresKnown.AmplitudeSolver * Math.Sin(6.2831854 * JctObj(jct).JPresKnown.Frequency * CurrentTime)
         If JctObj(jct).JPresKnown.ChoppedSine Then
           PeriodicComponent = Math.Abs(PeriodicComponent)
@@ -585,8 +585,9 @@ Friend Sub JctCalc_PressureKnown(jct As Integer, CurrentTime As Single, Optional
       End If
     End If
 
-    ' Choked is reassigned for each pipe, so the message logic below reflects only the last pipe
-    ' processed.
+    ' Choked is reassigned for each pipe, so the choked state of any pipe is gathered here and
+    ' used by the message logic below.
+    Dim AnyPipeChoked As Boolean = False
     For i As Integer = 0 To NumberOfPipes - 1
       PipeIndex = JctObj(jct).PipeIndex(i + 1)
       PipeSection = Get_PipeSectionAtEnd(jct, PipeIndex, -1)
@@ -599,7 +600,9 @@ Friend Sub JctCalc_PressureKnown(jct As Integer, CurrentTime As Single, Optional
       End If
       If TransientSolverError Then Exit Sub
       Set_PipeParametersFromPVRho(NewGasVelDensitySolver, NewGasVelDensitySolverOld, NewPressureSolver, PipeSection, PipeIndex)
+      If Choked Then AnyPipeChoked = True
     Next
+    Choked = AnyPipeChoked
   Else
     ' A static-pressure junction sets only its first pipe, using loss factors K_In(1) and
     ' K_Out(1).
