@@ -37,7 +37,7 @@ Partial Module SolverGasTransCalc
         ' -cx / cx2 is the velocity at which hA + hB * v falls to zero pressure, so the search
         ' never reaches it. For example, cx = 100 and cx2 = -2 give 50.
         VMax = Math.Min(PipeObj(upPipeNum).GridSpeed / GasTranSettings.GridCourantFactor, -cx / cx2)
-        VMin = Math.Min(-PipeObj(downPipeNum).GridSpeed / GasTranSettings.GridCourantFactor, -cx_d / cx2_d)
+        VMin = Math.Max(-PipeObj(downPipeNum).GridSpeed / GasTranSettings.GridCourantFactor, -cx_d / cx2_d)
 
         Dim changeFactor As Double = 0.05
 
@@ -393,7 +393,7 @@ Partial Module SolverGasTransCalc
         Dim cx4_d As Double
         Get_CompatibilityConstants(cx_d, cx2_d, cx3_d, cx4_d, downPipeSection, downPipeNum)
         VMax = Math.Min(PipeObj(upPipeNum).GridSpeed / GasTranSettings.GridCourantFactor, -cx / cx2)
-        VMin = Math.Min(-PipeObj(downPipeNum).GridSpeed / GasTranSettings.GridCourantFactor, -cx_d / cx2_d)
+        VMin = Math.Max(-PipeObj(downPipeNum).GridSpeed / GasTranSettings.GridCourantFactor, -cx_d / cx2_d)
 
 
         Dim changeFactor As Double = 0.10
@@ -619,11 +619,13 @@ Partial Module SolverGasTransCalc
                 endSection = upPipeSection
                 strtNum = downPipeNum
                 strtSection = downPipeSection
+                v = 1.0 ' Start the sonic calculation in the forward direction
             Else
                 endNum = downPipeNum
                 endSection = downPipeSection
                 strtNum = upPipeNum
                 strtSection = upPipeSection
+                v = -1.0 ' Start the sonic calculation in the reverse direction
             End If
 
             ' Adjust upstream static pressure to give max mass flow rate
