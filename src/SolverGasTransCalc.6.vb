@@ -108,19 +108,19 @@ Partial Module SolverGasTransCalc
                             Dim P1, P2, PTot As Double
                             ' The pipe's reduced inside diameter is converted from feet to inches
                             ' so it shares units with xA.
-                            P1 = 0.5 * ((1.0 - xA / (PipeObj.item(PipeNum).IDFeet(diaChangeEnum.diaSolverReduced) * 12.0) ^ 2.0) ^ 2.0)
+                            P1 = 0.5 * ((1.0 - (xA / (PipeObj.item(PipeNum).IDFeet(diaChangeEnum.diaSolverReduced) * 12.0)) ^ 2.0) ^ 2.0)
                             P2 = 1.0 - (xA / (PipeObj.item(PipeNum).IDFeet(diaChangeEnum.diaSolverReduced) * 12.0)) ^ 4.0
                             PTot = P1 + P2
                             ' Worked example: XT = 0.7, xA = 2, a 4-inch pipe bore, Cv = 100 and
-                            ' CvFactor = 1 give P1 = 0.5*(1 - 2/16)^2 = 0.383, P2 = 1 - 0.5^4 =
-                            ' 0.9375 and PTot = 1.320. With (Cv/xA^2)^2 = 625, Pd = 0.7 / (1 +
-                            ' 0.7*1.320/1000*625) = 0.7/1.578 = 0.444.
+                            ' CvFactor = 1 give P1 = 0.5*(1 - 0.5^2)^2 = 0.281, P2 = 1 - 0.5^4 =
+                            ' 0.9375 and PTot = 1.219. With (Cv/xA^2)^2 = 625, Pd = 0.7 / (1 +
+                            ' 0.7*1.219/1000*625) = 0.7/1.533 = 0.457.
                             Pd = XT / (CvFactor ^ 2.0) / (1.0 + XT * PTot / EngUnitConversionFactor * (Cv / xA ^ 2) ^ 2.0)
                         End If
 
 
-                        ' With the numbers above and a section gamma of 1.3, Pdrop = 0.929 * 0.444
-                        ' = 0.412.
+                        ' With the numbers above and a section gamma of 1.3, Pdrop = 0.929 * 0.457
+                        ' = 0.424.
                         Pdrop = GammaFactor * Pd
 
                     End If

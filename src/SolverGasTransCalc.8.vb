@@ -525,7 +525,7 @@ Partial Module SolverGasTransCalc
                     Dim DiaphramResistance As Double
                     ' The pipe ID is converted from feet to inches with ×12 so the ratio with
                     ' BetaDiam is dimensionless.
-                    Beta1Part = 0.5 * (1 - BetaDiam / (PipeObj(JunctionNum_Unknown_15Law).IDFeet(diaChangeEnum.diaSolverReduced) * 12) ^ 2) ^ 2
+                    Beta1Part = 0.5 * (1 - (BetaDiam / (PipeObj(JunctionNum_Unknown_15Law).IDFeet(diaChangeEnum.diaSolverReduced) * 12)) ^ 2) ^ 2
                     Beta2Part = 1 - (BetaDiam / (PipeObj(JunctionNum_Unknown_15Law).IDFeet(diaChangeEnum.diaSolverReduced) * 12)) ^ 4
                     DiaphramResistance = Beta1Part + Beta2Part
                     DischargeCoefficient = XT / ValveOpeningFrac ^ 2 / (1 + XT * DiaphramResistance / FlowCharChoked * (Cv / BetaDiam ^ 2) ^ 2)

@@ -522,6 +522,20 @@ Public Class TransientRunTests
         End If
     End Sub
 
+    <Fact>
+    Public Sub AValveWhoseBoreIsThePipeBoreFlowsAsOneWithNoBoreGiven()
+        BuildJunctionModel("ValveCv")
+        SaveAndReopen("ValveNoBore")
+        RunFromMenu()
+        Dim NoBore As Double = PipeObj(2).FlowUpSecNew(0)
+        BuildJunctionModel("ValveCv")
+        ' The bore of the 6.065 in pipes: d/D = 1, so the piping factors 1 - (d/D)^2 and 1 - (d/D)^4 are 0.
+        JctObj(2).JValve.IDSolver = 6.065 / 12
+        SaveAndReopen("ValveFullBore")
+        RunFromMenu()
+        Assert.InRange(PipeObj(2).FlowUpSecNew(0), NoBore * 0.99999, NoBore * 1.00001)
+    End Sub
+
     ''' <summary>File > Save and File > Open of the built model, so the run reads it from its file.</summary>
     Private Shared Sub SaveAndReopen(ByVal Name As String)
         Dim ModelFile As String = IO.Path.Combine(OutDir, Name & ".xstm")
