@@ -596,9 +596,9 @@ Module SolverGasTransFluidProperties
                             Dim dampening As Double = 0.5
                             Dim TRankineLastError As SolverErrorEnum = SolveMod.SolverError
 
-                            ' If all 100 passes miss the tolerance, the Select ends with no
-                            ' Return. The function then returns 0, and the solver error from the
-                            ' last pass is left for the Finally check.
+                            ' If all 100 passes miss the tolerance, the error state from entry
+                            ' is restored and a PropertyModelException is thrown instead of
+                            ' returning a temperature.
                             For x As Integer = 1 To 100
                                 SolveMod.SolverError = SolverErrorEnum.NO_ERRORS 'make sure we start fresh
                                 ' Fixed-point solve of T = P / (rho * Rg * Z(T) *
@@ -627,6 +627,8 @@ Module SolverGasTransFluidProperties
                                     End If
                                 End If
                             Next
+                            SolveMod.SolverError = TRankineLastError
+                            Throw New PropertyModelException("Property Temperature Failure")
 
                         Else
                             ' Non-table XStream models go through the equation-of-state inversion
@@ -1037,55 +1039,61 @@ Module SolverGasTransFluidProperties
         Dim PropFile As New StreamReader("C:\Users\jdoe\Desktop\AFT Stuff\Properties.txt")
         Dim currentline(2) As String
         Dim output As New List(Of List(Of Double))
+        Try
 
-        Do
-            Dim PropertiesForThisPoint As New List(Of Double)
-            'reading in file
-            currentline(0) = PropFile.ReadLine
-            ' ReadLine returns Nothing at end of file, which ends the loop.
-            If currentline(0) Is Nothing Then Exit Do
+            Do
+                Dim PropertiesForThisPoint As New List(Of Double)
+                'reading in file
+                currentline(0) = PropFile.ReadLine
+                ' ReadLine returns Nothing at end of file, which ends the loop.
+                If currentline(0) Is Nothing Then Exit Do
 
-            'breaking file down
-            currentline = currentline(0).Split(","c)
+                'breaking file down
+                currentline = currentline(0).Split(","c)
 
-            'setting variables for this file
-            Dim Pstat As Double = System.Convert.ToDouble(currentline(0))
-            Dim Dens As Double = System.Convert.ToDouble(currentline(1))
+                'setting variables for this file
+                Dim Pstat As Double = System.Convert.ToDouble(currentline(0))
+                Dim Dens As Double = System.Convert.ToDouble(currentline(1))
 
-            'calculating property verification
-            Dim Enthalpy As Double = XStream_Enthalpy_Static(Pstat, Dens)
-            Dim Temperature As Double = XStream_Temp_Static(Pstat, Dens)
-            Dim SonicVel As Double = XStream_SonicVelocity(Pstat, Dens)
-            Dim Beta As Double = XStream_Beta(Pstat, Dens)
-            Dim Gamma As Double = XStream_Gamma(Pstat, Dens)
-            Dim Cp As Double = XStream_Cp_SpecificHeat(Pstat, Dens)
+                'calculating property verification
+                Dim Enthalpy As Double = XStream_Enthalpy_Static(Pstat, Dens)
+                Dim Temperature As Double = XStream_Temp_Static(Pstat, Dens)
+                Dim SonicVel As Double = XStream_SonicVelocity(Pstat, Dens)
+                Dim Beta As Double = XStream_Beta(Pstat, Dens)
+                Dim Gamma As Double = XStream_Gamma(Pstat, Dens)
+                Dim Cp As Double = XStream_Cp_SpecificHeat(Pstat, Dens)
 
-            'building the output
-            PropertiesForThisPoint.Add(Pstat)
-            PropertiesForThisPoint.Add(Dens)
-            PropertiesForThisPoint.Add(Enthalpy)
-            PropertiesForThisPoint.Add(Temperature)
-            PropertiesForThisPoint.Add(SonicVel)
-            PropertiesForThisPoint.Add(Beta)
-            PropertiesForThisPoint.Add(Gamma)
-            PropertiesForThisPoint.Add(Cp)
-            output.Add(PropertiesForThisPoint)
+                'building the output
+                PropertiesForThisPoint.Add(Pstat)
+                PropertiesForThisPoint.Add(Dens)
+                PropertiesForThisPoint.Add(Enthalpy)
+                PropertiesForThisPoint.Add(Temperature)
+                PropertiesForThisPoint.Add(SonicVel)
+                PropertiesForThisPoint.Add(Beta)
+                PropertiesForThisPoint.Add(Gamma)
+                PropertiesForThisPoint.Add(Cp)
+                output.Add(PropertiesForThisPoint)
 
-        Loop
+            Loop
 
-        PropFile.Close()
+        Finally
+            PropFile.Close()
+        End Try
 
         Dim WriteOutput As New StreamWriter("C:\Users\jdoe\Desktop\AFT Stuff\PropertiesOut.txt")
 
         Dim TextOutputString As String
+        Try
 
-        For Each outputFromFile In output
-            TextOutputString = String.Join(",", outputFromFile)
-            WriteOutput.WriteLine(TextOutputString)
-        Next
+            For Each outputFromFile In output
+                TextOutputString = String.Join(",", outputFromFile)
+                WriteOutput.WriteLine(TextOutputString)
+            Next
 
-        'close
-        WriteOutput.Close()
+        Finally
+            'close
+            WriteOutput.Close()
+        End Try
     End Sub
 
 #End Region 'Defintions-Functions
