@@ -461,6 +461,8 @@ Partial Friend Class TransientOutputFile
                             End Select
                         Next
                     Next
+                Else
+                    StartRecord = StartRecord + (MaxArrayCount * 4)
                 End If
             Next i
         Catch ex As Exception
