@@ -30,8 +30,8 @@ Partial Friend Class TransientOutputFile
         Dim CurrentForceDataPtr As Long
         Dim CurrentLine As String
         Dim FrictionForceVal As Single
-        ' Any exception is swallowed here. The method then returns with NumPoints already set to
-        ' the full count and the arrays filled only up to the step that failed.
+        ' Any exception is swallowed here. The method then returns with NumPoints set to 0, so
+        ' no partly filled data is reported.
         Try
             'Get the index of the current transient force set in the transient output file.
             ForceSetIndexInFile = GetForceSetIndexInFile(ForceSetID)
@@ -124,7 +124,7 @@ Partial Friend Class TransientOutputFile
                 TransientForceArray(CInt(TimeStepCount)) = MomentumValue
             Next
         Catch ex As Exception
-
+            NumPoints = 0
         End Try
 
     End Sub
