@@ -621,11 +621,11 @@ Partial Friend Class TransientOutputFile
             ' Preserve keeps the fixed slots already filled.
             ReDim Preserve HeaderVals(NumGeneralHeaderLines)
             For i = 1 To NumPAmbientTablePairs
-                ' Table pairs are appended after slot 58, with X at 58 + 2i - 1 and Y at 58 + 2i.
-                ' For example, 3 pairs at version 9 or later grow the header to 64, with X in 59,
-                ' 61, 63 and Y in 60, 62, 64.
-                HeaderVals(58 + (2 * i) - 1) = ComponentData.SystemData.AmbientPressureTable.XValueSolverUnits(i)
-                HeaderVals(58 + (2 * i)) = ComponentData.SystemData.AmbientPressureTable.YValueSolverUnits(i, 1)
+                ' Table pairs are appended after the 53 or 58 general values, with X at base + 2i - 1
+                ' and Y at base + 2i. For example, 3 pairs at version 9 or later grow the header to
+                ' 64, with X in 59, 61, 63 and Y in 60, 62, 64.
+                HeaderVals((NumGeneralHeaderLines - (NumPAmbientTablePairs * 2)) + (2 * i) - 1) = ComponentData.SystemData.AmbientPressureTable.XValueSolverUnits(i)
+                HeaderVals((NumGeneralHeaderLines - (NumPAmbientTablePairs * 2)) + (2 * i)) = ComponentData.SystemData.AmbientPressureTable.YValueSolverUnits(i, 1)
             Next
         End If
         For xstreamheadercount = 1 To NumGeneralHeaderLines
