@@ -135,7 +135,7 @@ Partial Friend Class TransientOutputFile
             NumFluidPramsPerJct = CInteger(Values(45), False)
         Else
         End If
-        If FileVersion = 4 Then
+        If FileVersion = 4 And XTSVersion <> appNumbers.appNumberArrow Then
             NumParamsPerPipeCostReport = CInteger(Values(40), False)
             NumParamsPerJctCostReport = CInteger(Values(41), False)
         ElseIf FileVersion >= 5 Then
