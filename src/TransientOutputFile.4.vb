@@ -328,7 +328,9 @@ NextJct:
                         If Not ASCIIFile Then
                             FilePut(OutFileNum, NullValue)
                             FilePut(OutFileNum, NullValue)
+                            FilePut(OutFileNum, NullValue)
                         Else
+                            PrintLine(OutFileNum, NullValue)
                             PrintLine(OutFileNum, NullValue)
                             PrintLine(OutFileNum, NullValue)
                         End If
@@ -336,7 +338,9 @@ NextJct:
                         If Not ASCIIFile Then
                             FilePut(OutFileNum, NullValue)
                             FilePut(OutFileNum, NullValue)
+                            FilePut(OutFileNum, NullValue)
                         Else
+                            PrintLine(OutFileNum, NullValue)
                             PrintLine(OutFileNum, NullValue)
                             PrintLine(OutFileNum, NullValue)
                         End If
