@@ -521,7 +521,7 @@ Partial Friend Class TransientOutputFile
         'If scenario is different, make sure that way is open, get info
         'Then update the bottom scen data 
         '##ModelAccess
-        If FileIsOpen Then Exit Sub
+        If FileIsOpen AndAlso ScenarioIndexForFile = If(ScenarioIndex < 1, ComponentData.ScenarioMgr.CurrentNumber, ScenarioIndex) Then Exit Sub
         CloseFile(ClearAndRereadFileInfo)
 
         Dim n As Integer
