@@ -203,12 +203,14 @@ Partial Friend Class TransientOutputFile
                        If IsPressureUnits Then
                            'read the value in base units (absolute pressure)
                            MaxMinVal = GetMaxMinXStreamSummaryValue(Param, PipeTag, TimeStep, MaxMin, "None", True)
-                           'always need to convert ambient pressure
-                           'get the ambient pressure at the current time, assume one pressure for all JC's for now
-                           AmbientPressure = GetPAmbientTransValue(GetPipeZSecElev(FilePipeIndex, TimeStep))
-                           ' Stored absolute pressure is turned into the requested gauge or head
-                           ' unit with the ambient pressure at this section's elevation.
-                           MaxMinVal = ConvertPressure(MaxMinVal, UnitFamily(6).BaseUnit, Units, AmbientPressure)
+                           ' Values at or below flag 0 are no-data markers and skip the conversion.
+                           If MaxMinVal > GetSpecialOutputFlags(0, True) Then
+                               'get the ambient pressure at the current time, assume one pressure for all JC's for now
+                               AmbientPressure = GetPAmbientTransValue(GetPipeZSecElev(FilePipeIndex, TimeStep))
+                               ' Stored absolute pressure is turned into the requested gauge or head
+                               ' unit with the ambient pressure at this section's elevation.
+                               MaxMinVal = ConvertPressure(MaxMinVal, UnitFamily(6).BaseUnit, Units, AmbientPressure)
+                           End If
                        Else
                            MaxMinVal = GetMaxMinXStreamSummaryValue(Param, PipeTag, TimeStep, MaxMin, Units, ReturnInBaseUnits)
                        End If
@@ -651,12 +653,13 @@ Partial Friend Class TransientOutputFile
                    'app num and version num are on records 2 and 3 - assume these are strings
                    'note - these may not exist in earlier versions of files, but
                    'that is ok since we have default values for app and version num
-                   Seek(OutFileNum, 2)
                    strl = LineInput(OutFileNum)
                    OrigFileAppNum = CInteger(strl, False)
-                   Seek(OutFileNum, 3)
                    strl = LineInput(OutFileNum)
                    OrigFileAppVer = CInteger(strl, False)
+                   ' ReadHeaderInfo reads the text header on from line 2, so the file is left there.
+                   Seek(OutFileNum, 1)
+                   strl = LineInput(OutFileNum)
                End If
            End If
 
