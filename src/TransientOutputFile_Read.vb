@@ -273,7 +273,7 @@ Partial Friend Class TransientOutputFile
                     Case GlobalDeclarations.transJctOutEnum.transJctOutPumpTorqueHydraulic
                         Dim WS As Single
                         If ASCIIFile Then
-                            Seek(OutFileNum, rtn)
+                            Seek(OutFileNum, rtn + 1)
                             s1 = LineInput(OutFileNum)
                             WS = CommonNumbers.CSingle(s1, False, False)
                         Else
@@ -293,12 +293,24 @@ Partial Friend Class TransientOutputFile
                         Dim temperature As Single
                         ' Value here is the tank's first slot, stagnation pressure. rtn + 1 is the
                         ' slot read for stagnation temperature. Density is computed from the two.
-                        FileGet(OutFileNum, temperature, rtn + 1)
+                        If ASCIIFile Then
+                            Seek(OutFileNum, rtn + 1)
+                            s1 = LineInput(OutFileNum)
+                            temperature = CommonNumbers.CSingle(s1, False, False)
+                        Else
+                            FileGet(OutFileNum, temperature, rtn + 1)
+                        End If
                         Value = SolverGasTransFluidProperties.XStream_Density_Static(Value, temperature, -1)
                     Case GlobalDeclarations.transJctOutEnum.transJctOutFiniteTankEnthalpy
                         Dim temperature As Single
                         ' Enthalpy uses the same pressure and temperature slots as density.
-                        FileGet(OutFileNum, temperature, rtn + 1)
+                        If ASCIIFile Then
+                            Seek(OutFileNum, rtn + 1)
+                            s1 = LineInput(OutFileNum)
+                            temperature = CommonNumbers.CSingle(s1, False, False)
+                        Else
+                            FileGet(OutFileNum, temperature, rtn + 1)
+                        End If
                         Value = SolverGasTransFluidProperties.XStream_Enthalpy_Static(Value, -1, temperature)
                 End Select
             End If
