@@ -486,7 +486,7 @@ Module GlobalDeclarations
         StagCurve = 1
     End Enum
 
-    ''' <summary>What a pipe end links to. No pump pressure type has the value of ToValve (see SolverGasTransCalc.7).</summary>
+    ''' <summary>What a pipe end links to. No pump pressure type has the value of ToValve (see SolverGasTransCalc.CompressorBoundaries).</summary>
     Friend Enum PipeLinkToTypeEnum
         ToValve = -1
     End Enum

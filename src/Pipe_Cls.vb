@@ -236,7 +236,7 @@ Partial Friend Class Pipe_Cls
     Public Gridspeed As Double
     Private mGoPipe As AFTView_Pipe
     ''' <summary>
-    ''' _VRObject backs the VRObject property (Pipe_Cls.2.vb). It neither reads nor writes
+    ''' _VRObject backs the VRObject property (Pipe_Cls.SectionProperties.vb). It neither reads nor writes
     ''' mGoPipe.
     ''' </summary>
     Private _VRObject As AFTView_Pipe
@@ -366,7 +366,7 @@ Partial Friend Class Pipe_Cls
     Friend PipeSoilDepthUnits As String
     Friend Output_hcExtAvg As Single
     ''' <summary>
-    ''' These fields back the properties of the same name in Pipe_Cls.3.vb. Their values start at
+    ''' These fields back the properties of the same name in Pipe_Cls.DisplayAndCostProperties.vb. Their values start at
     ''' the type default: 0, Nothing or False.
     ''' </summary>
     Private _TraceType As GlobalDeclarations.TraceTypeEnum
