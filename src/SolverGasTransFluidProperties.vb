@@ -739,7 +739,7 @@ Module SolverGasTransFluidProperties
                 Return RefProp.GetVaporPressure_FromT(TStat, GlobalDeclarations.PipeObj(Index).FluidComposition)
             Case DataFluidModel.XStream
                 ' Every temperature gets a fixed 10000 psia here, not a computed value.
-                Return 10000 'high pressure warning #1837
+                Return 10000 'high pressure warning
 
         End Select
 
