@@ -389,8 +389,8 @@ Partial Module SolverGasTransCalc
         Dim Pressure As Double
         Dim Temperature As Double
         Dim Flow As Double
-        Dim MinPStat As Double
         Dim MaxPStat As Double
+        Dim MinPStat As Double
         Dim PipeNum As Integer
         Dim Section As Integer
         Dim JctSec As Integer
@@ -454,10 +454,10 @@ Partial Module SolverGasTransCalc
             End Select
 
             ' Find range of static pressures from connecting pipes
-            MinPStat = Double.NegativeInfinity
-            ' MinPStat ends as the highest end pressure and MaxPStat as the lowest, so below they
-            ' become the upper and lower search bounds.
-            MaxPStat = Double.PositiveInfinity
+            MaxPStat = Double.NegativeInfinity
+            ' MaxPStat ends as the highest end pressure and MinPStat as the lowest: the upper and
+            ' lower search bounds below.
+            MinPStat = Double.PositiveInfinity
             For JunctIdx = 1 To jctLen
                 PipeNum = JctObj(jct).PipeIndexSigned(JunctIdx)
                 Section = Math.Abs(PipeNum)
@@ -469,14 +469,14 @@ Partial Module SolverGasTransCalc
                         Get_CompatibilityConstants(Pressure, Flow, Mass, Temperature, 0, Section)
                     End If
 
-                    If Pressure > MinPStat Then MinPStat = Pressure
-                    If Pressure < MaxPStat Then MaxPStat = Pressure
+                    If Pressure > MaxPStat Then MaxPStat = Pressure
+                    If Pressure < MinPStat Then MinPStat = Pressure
                 End With
             Next JunctIdx
 
             ' Construct bounds for pressure search.
-            DownPressure = MaxPStat
-            UpPressure = MinPStat
+            DownPressure = MinPStat
+            UpPressure = MaxPStat
             ' The lower bound is kept non-negative. A starting guess outside the bracket moves to
             ' its midpoint; for example, bounds 80 and 100 with a stored 120 start at 90.
             If DownPressure < 0.0# Then DownPressure = 0.0#
