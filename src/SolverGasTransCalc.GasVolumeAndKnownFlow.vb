@@ -834,7 +834,7 @@ Partial Module SolverGasTransCalc
 
         Dim evalValue As Double
         Dim error_T_NR As CommonRootFinders.RootFinderErrorEnum
-        Dim PStatLoopValue, Hloop As Double
+        Dim PStatLoopValue, RhoStatLoopValue As Double
 
         Do
 
@@ -856,20 +856,20 @@ Partial Module SolverGasTransCalc
                         Select Case StatePropertyType
 
                             Case StatePropertyTypeEnum.hStat
-                                ' Hloop receives the density from XStream_Density_Static and is
+                                ' RhoStatLoopValue receives the density from XStream_Density_Static and is
                                 ' later returned as RhoStat.
-                                Hloop = XStream_Density_Static(PStatLoopValue, -1, StatePropertyValue)
+                                RhoStatLoopValue = XStream_Density_Static(PStatLoopValue, -1, StatePropertyValue)
 
                             Case StatePropertyTypeEnum.hStag
                                 'hstag = hstat + vel^2*Cvel2/2 implies hstatic = hstag - Cvel2*vel2/2
-                                Hloop = XStream_Density_Static(PStatLoopValue, -1, StatePropertyValue - 0.00001997056415669279 * evalValue ^ 2)
+                                RhoStatLoopValue = XStream_Density_Static(PStatLoopValue, -1, StatePropertyValue - 0.00001997056415669279 * evalValue ^ 2)
 
                             Case StatePropertyTypeEnum.TStat
-                                Hloop = XStream_Density_Static(PStatLoopValue, StatePropertyValue, -1)
+                                RhoStatLoopValue = XStream_Density_Static(PStatLoopValue, StatePropertyValue, -1)
 
                             Case StatePropertyTypeEnum.TStag
                                 'tstag = tstat*(1+((gamma-1)/2)mach^2) implies tstat = tstag / (1+((gamma-1)/2)mach^2)
-                                Hloop = XStream_Density_Static(PStatLoopValue, StatePropertyValue / (1 + (PipeObj(Pipe).GammaSecOld(Sec) - 1) / 2), -1)
+                                RhoStatLoopValue = XStream_Density_Static(PStatLoopValue, StatePropertyValue / (1 + (PipeObj(Pipe).GammaSecOld(Sec) - 1) / 2), -1)
 
                         End Select
 
@@ -877,13 +877,13 @@ Partial Module SolverGasTransCalc
 
                         ' Outflow in a reference direction uses the linear density relation from
                         ' the compatibility constants.
-                        Hloop = K3 + K4 * PStatLoopValue
+                        RhoStatLoopValue = K3 + K4 * PStatLoopValue
 
                     Case ExitFlowStateEnum.Outflow_ReversalPosToNeg, ExitFlowStateEnum.Outflow_ReversalNegToPos
 
                         ' Reversing outflow takes density from the old stagnation temperature at
                         ' Mach 1.
-                        Hloop = XStream_Density_Static(PStatLoopValue, PipeObj(Pipe).TStagSecOld(Sec) / (1 + (PipeObj(Pipe).GammaSecOld(Sec) - 1) / 2), -1)
+                        RhoStatLoopValue = XStream_Density_Static(PStatLoopValue, PipeObj(Pipe).TStagSecOld(Sec) / (1 + (PipeObj(Pipe).GammaSecOld(Sec) - 1) / 2), -1)
 
                 End Select
 
@@ -895,12 +895,12 @@ Partial Module SolverGasTransCalc
                         ' Zero when the velocity equals the local sound speed at the trial state;
                         ' the negative branch mirrors this for flow against the reference
                         ' direction.
-                        Sdot_part_two = XStream_SonicVelocity(PStatLoopValue, Hloop) - evalValue
+                        Sdot_part_two = XStream_SonicVelocity(PStatLoopValue, RhoStatLoopValue) - evalValue
 
                     Case ExitFlowStateEnum.Inflow_RefNegative, ExitFlowStateEnum.Inflow_ReversalPosToNeg,
                               ExitFlowStateEnum.Outflow_RefNegative, ExitFlowStateEnum.Outflow_ReversalPosToNeg
 
-                        Sdot_part_two = -XStream_SonicVelocity(PStatLoopValue, Hloop) - evalValue
+                        Sdot_part_two = -XStream_SonicVelocity(PStatLoopValue, RhoStatLoopValue) - evalValue
 
                 End Select
 
@@ -924,16 +924,16 @@ Partial Module SolverGasTransCalc
 
                         ' Velocity is returned as the sound speed at the final state, not the last
                         ' trial value.
-                        Vel = XStream_SonicVelocity(PStatLoopValue, Hloop)
+                        Vel = XStream_SonicVelocity(PStatLoopValue, RhoStatLoopValue)
 
                     Case ExitFlowStateEnum.Inflow_RefNegative, ExitFlowStateEnum.Inflow_ReversalPosToNeg,
                               ExitFlowStateEnum.Outflow_RefNegative, ExitFlowStateEnum.Outflow_ReversalPosToNeg
 
-                        Vel = -XStream_SonicVelocity(PStatLoopValue, Hloop)
+                        Vel = -XStream_SonicVelocity(PStatLoopValue, RhoStatLoopValue)
 
                 End Select
 
-                RhoStat = Hloop
+                RhoStat = RhoStatLoopValue
 
             ' On failure PStat, Vel and RhoStat keep their incoming values.
             Case Else

@@ -325,7 +325,7 @@ Partial Module SolverGasTransCalc
         ' Energy is divided by volume, so this target is energy per cubic foot, not per pound.
         ObjectiveEnergy_BTUperlbm_static = Energy_BTU / Volume_ft3
 
-        Dim thisCirnStratum As Single = JctObj(Jct).JPump.DesignFlowHead
+        Dim DesignFlowHead As Single = JctObj(Jct).JPump.DesignFlowHead
         Dim Objective As Double
 
         Dim sectionObj As CommonRootFinders.Brent
@@ -334,7 +334,7 @@ Partial Module SolverGasTransCalc
         Dim minCv As Double = 0.1
         ' The upper bracket scales with DesignFlowHead, e.g. a 100 psia guess with a factor of 1.5
         ' searches 0 to 300 psia.
-        Dim MaxPressure As Double = 2 * InitialGuessPressure_psia * thisCirnStratum
+        Dim MaxPressure As Double = 2 * InitialGuessPressure_psia * DesignFlowHead
 
         sectionObj = New CommonRootFinders.Brent(InitialGuessPressure_psia, minCp, minCv, 0, MaxPressure, GasTranSettings.GeneralInternalIterationLimit,
                                                  GasTranSettings.FiniteTankPStag_Tol, GasTranSettings.AllowSmallObjectiveConvergence, 5, 0)

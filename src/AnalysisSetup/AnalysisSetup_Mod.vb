@@ -186,17 +186,16 @@ Namespace AnalysisSetup
             Return ReturnStatus
         End Function
         Private Function SolutionMethodStatus() As Status
-            Dim Undefined As Boolean = False
+            Dim DiffersFromDefault As Boolean = False
             Dim DefaultLengthSegments As Single = 10
 
             With gq
-                ' Undefined here only means the settings differ from the default: method 5, 10
-                ' segments, Mach 0.01 and no segment units. It turns the result into
-                ' OptionalUserDefined, not Undefined.
+                ' The defaults are method 5, 10 segments, Mach 0.01 and no segment units; a difference
+                ' turns the result into OptionalUserDefined.
                 If .SolutionMethod <> 5 Then
-                    Undefined = True
+                    DiffersFromDefault = True
                 Else
-                    If .LengthSegments <> DefaultLengthSegments Or .MachSize <> Convert.ToSingle(0.01) Or CommonStrings.UnitsExist(.LengthSegmentUnits) Then Undefined = True
+                    If .LengthSegments <> DefaultLengthSegments Or .MachSize <> Convert.ToSingle(0.01) Or CommonStrings.UnitsExist(.LengthSegmentUnits) Then DiffersFromDefault = True
                 End If
 
 
@@ -221,33 +220,33 @@ Namespace AnalysisSetup
                 End Select
             End With
 
-            If Undefined Then
+            If DiffersFromDefault Then
                 Return AnalysisSetup.Status.OptionalUserDefined
             Else
                 Return AnalysisSetup.Status.OptionalDefault
             End If
         End Function
         Private Function ToleranceStatus() As Status
-            Dim Undefined As Boolean = True
+            Dim Defined As Boolean = True
 
             With gq
                 ' PressureType 0 checks only the absolute value and 1 only the relative value; any
                 ' other type checks both. The same pattern applies to temperature/enthalpy and
                 ' flow. A zero in a checked value makes the section Undefined.
-                If .PressureType <> 0 And .RelPressure = 0 Then Undefined = False
-                If .PressureType <> 1 And .AbsPressure = 0 Then Undefined = False
+                If .PressureType <> 0 And .RelPressure = 0 Then Defined = False
+                If .PressureType <> 1 And .AbsPressure = 0 Then Defined = False
 
                 ' Temperature/enthalpy tolerances only count when heat transfer is modeled.
                 If Output_Mod.IsHeatTransferModeled() Then
-                    If .TemperatureEnthalpyType <> 0 And .RelTemperatureEnthalpy = 0 Then Undefined = False
-                    If .TemperatureEnthalpyType <> 1 And .AbsTemperatureEnthalpy = 0 Then Undefined = False
+                    If .TemperatureEnthalpyType <> 0 And .RelTemperatureEnthalpy = 0 Then Defined = False
+                    If .TemperatureEnthalpyType <> 1 And .AbsTemperatureEnthalpy = 0 Then Defined = False
                 End If
 
-                If .FlowType <> 0 And .RelFlow = 0 Then Undefined = False
-                If .FlowType <> 1 And .AbsFlow = 0 Then Undefined = False
+                If .FlowType <> 0 And .RelFlow = 0 Then Defined = False
+                If .FlowType <> 1 And .AbsFlow = 0 Then Defined = False
             End With
 
-            If Undefined Then
+            If Defined Then
                 Dim SolutionCtrl As ComponentData.SolutionInfo
                 Call ComponentData.LoadSolutionCtrlPrefDefaults(SolutionCtrl, True)
                 ' Only the Tolerance subsection is compared, so the transient settings this
@@ -265,19 +264,19 @@ Namespace AnalysisSetup
 
         End Function
         Private Function IterationStatus() As Status
-            Dim Undefined As Boolean = True
+            Dim Defined As Boolean = True
 
             With gq
                 ' Relaxation factors are only required when RelaxationType is 1.
                 ' MaxIterBetweenFlowChangeLowering must be above 10, not just nonzero.
-                If .RelaxationType = 1 And (.FlowRelaxation = 0 Or .PressureRelaxation = 0 Or .ResistanceRelaxation = 0) Then Undefined = False
+                If .RelaxationType = 1 And (.FlowRelaxation = 0 Or .PressureRelaxation = 0 Or .ResistanceRelaxation = 0) Then Defined = False
 
-                If .MaxIterations = 0 Then Undefined = False
-                If .MaxIterBetweenFlowChangeLowering <= 10 Then Undefined = False
-                If .Max_Local_Iterations = 0 Then Undefined = False
+                If .MaxIterations = 0 Then Defined = False
+                If .MaxIterBetweenFlowChangeLowering <= 10 Then Defined = False
+                If .Max_Local_Iterations = 0 Then Defined = False
             End With
 
-            If Undefined Then
+            If Defined Then
                 Dim SolutionCtrl As ComponentData.SolutionInfo
                 Call ComponentData.LoadSolutionCtrlPrefDefaults(SolutionCtrl, True)
                 Dim ControlToCompare As New SolutionControlData
