@@ -716,7 +716,7 @@ Partial Friend Class Pipe_Cls
                                                 If ThicknessUnits <> "None" Then
                                                     'Convert to feet and then to the new units to avoid division by zero errors (Could happen with inches to feet conversion if the value entered is 1.)
                                                     '2008-06-10
-                                                    'Bug 586: Values should be adjusted as the unit type change
+                                                    'Values are adjusted when the unit type changes
                                                     mvarHTResistance(3).Thickness = mvarHTResistance(3).Thickness * Convert_To_Feet(ThicknessUnits) * Convert_From_Feet(.ThicknessUnits)
                                                     mvarHTResistance(4).Thickness = mvarHTResistance(4).Thickness * Convert_To_Feet(ThicknessUnits) * Convert_From_Feet(.ThicknessUnits)
                                                     mvarHTResistance(5).Thickness = mvarHTResistance(5).Thickness * Convert_To_Feet(ThicknessUnits) * Convert_From_Feet(.ThicknessUnits)

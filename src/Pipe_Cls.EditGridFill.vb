@@ -21,7 +21,6 @@ Imports CodeBase.GlobalDeclarations.diaChangeEnum
 Partial Friend Class Pipe_Cls
 
 #Region "Flexigrid Routines"
-    '20231024 - Fix the bug 20162
     Friend Overloads Function FillEditGrid(ByRef GEGrid As C1.Win.C1FlexGrid.Classic.C1FlexGridClassic) As Boolean
         ' Rebuilds the pipe property grid in a fixed order: General Data, Pipe Model, Fittings &
         ' Losses, Heat Transfer or Insulation, Design Alerts, Optional and Notes. When EXE_Mode is
@@ -49,7 +48,6 @@ Partial Friend Class Pipe_Cls
             Else
                 v2 = AddCheckBoxGridRow(GEGrid, "Material", noneText, 0, 4, "", False, "")
             End If
-            '20240618 - Fix the bug 20296
             If Not EmptyString(Material) Then
                 v2 = AddCheckBoxGridRow(GEGrid, "Nominal Size", Size, 0, 5, "", False, "")
             End If
@@ -72,7 +70,6 @@ Partial Friend Class Pipe_Cls
 
                 ' A Geometry value not listed here adds no dimension rows at all.
                 Select Case Geometry
-                            '20240618 - Fix the bug 20296
                     Case GlobalDeclarations.PipeGeoTyp.pgeoCircularDuct
                         If UnitsExist(IDUnits) Then
                             v2 = AddCheckBoxGridRow(GEGrid, "Inner Diameter", ToSTR(mvarID) & " " & GetCustomDisplayUnit(10, IDUnits), 0, 9, "", False, "")
@@ -116,7 +113,6 @@ Partial Friend Class Pipe_Cls
                         Else
                             v2 = AddCheckBoxGridRow(GEGrid, "Coil Diameter", noneText, 0, 9, "", False, "")
                         End If
-                '20240618 - Fix the bug 20296
                     Case GlobalDeclarations.PipeGeoTyp.pgeoDuct
                         If UnitsExist(NonCylinderDimension1Units) Then
                             v2 = AddCheckBoxGridRow(GEGrid, "Duct Width", ToSTR(NonCylinderDimension1) & " " & GetCustomDisplayUnit(10, NonCylinderDimension1Units), 0, 66, "", False, "")

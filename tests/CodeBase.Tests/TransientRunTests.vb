@@ -324,7 +324,7 @@ Public Class TransientRunTests
 
 #End Region
 
-#Region "Gas properties (J12)"
+#Region "Gas properties"
 
     <Fact>
     Public Sub AirAsAnIdealGasHasItsTextbookDensityAndSonicSpeed()
@@ -358,7 +358,7 @@ Public Class TransientRunTests
 
 #End Region
 
-#Region "The run (J10)"
+#Region "The run"
 
     <Fact>
     Public Sub ClosingTheValveRaisesTheJoukowskyPressureAndTheWaveReachesTheReservoirAfterLOverA()
@@ -473,7 +473,7 @@ Public Class TransientRunTests
 
 #End Region
 
-#Region "Junction boundaries (J11)"
+#Region "Junction boundaries"
 
     <Theory>
     <InlineData("AreaChange")>
