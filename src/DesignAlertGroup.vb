@@ -394,8 +394,8 @@ Friend Class DesignAlertGroup
         Dim SectionIndex As Long
         Dim JctTag As Integer
         Dim JctIndex As Integer
-        Dim UpJctIndex As Integer
-        Dim DnJctIndex As Integer
+        Dim UpPipeIndex As Integer
+        Dim DnPipeIndex As Integer
         Dim PBackDn As Single
         Dim Pressure_Is_Known As Integer
 
@@ -523,8 +523,8 @@ Friend Class DesignAlertGroup
                             JctIndex = Me.ObjectDictionary(JctTag)
 
                             'We need to get the pipe indexes so use the pressure data from the pipe nearest the jct
-                            UpJctIndex = JctObj(JctIndex).PipeIndex(1)
-                            DnJctIndex = JctObj(JctIndex).PipeIndex(2)
+                            UpPipeIndex = JctObj(JctIndex).PipeIndex(1)
+                            DnPipeIndex = JctObj(JctIndex).PipeIndex(2)
 
                             'Get the jct index for a tag, then loop through the jcts, finding pipes going into and out of each
                             ' jct and grabbing and checking the data
@@ -534,70 +534,70 @@ Friend Class DesignAlertGroup
 
                             Select Case Me.DesignAlertParam(DAParamIndex).Parameter
                                 Case ComponentData.dalertTypeEnum.dalertPdrop        'Pstatic of last upstream section
-                                    ParamValue = PipeObj(UpJctIndex).PStaticSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).PStaticSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertPstat        'Pstatic of nearest downstream section
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(DnJctIndex).PStaticSecNew(0)
+                                        ParamValue = PipeObj(DnPipeIndex).PStaticSecNew(0)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertPstag        'Pstag of last upstream section
-                                    ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertPBackDnJct       'Pstag of nearest downstream section
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(DnJctIndex).PStagSecNew(0)
+                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertPdropAmb     'Difference in last static pressures
-                                    ParamValue = PipeObj(UpJctIndex).PStaticSecNew(PipeObj(UpJctIndex).NSections)
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    ParamValue = PipeObj(UpPipeIndex).PStaticSecNew(PipeObj(UpPipeIndex).NSections)
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, PBackDn, Pressure_Is_Known)
                                     Else
-                                        PBackDn = PipeObj(DnJctIndex).PStaticSecNew(0)
+                                        PBackDn = PipeObj(DnPipeIndex).PStaticSecNew(0)
                                     End If
                                     ' Upstream last-section static pressure minus the downstream
                                     ' side. For example, 50 upstream and 42 downstream give 8.
                                     ParamValue = ParamValue - PBackDn
 
                                 Case ComponentData.dalertTypeEnum.dalertPdropAmbStag
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, PBackDn, Pressure_Is_Known)
-                                        ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections) - PBackDn
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) - PBackDn
                                     Else
-                                        ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections) -
-                                                PipeObj(DnJctIndex).PStagSecNew(0)
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) -
+                                                PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertPstagInHt     'Pstag in ht of H2O of last upstream section
-                                    ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
                                     ' Heights use JctElevation(1) with the upstream pipe's HToP,
                                     ' and JctElevation(2) with the downstream pipe's HToP.
-                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(1), 0)) / PipeObj(UpJctIndex).HToP + JctObj(JctIndex).JctElevation(1)
+                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(1), 0)) / PipeObj(UpPipeIndex).HToP + JctObj(JctIndex).JctElevation(1)
 
                                 Case ComponentData.dalertTypeEnum.dalertPstatInHt     'Pstatic in ht of H2O of nearest downstream section
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(DnJctIndex).PStaticSecNew(0)
+                                        ParamValue = PipeObj(DnPipeIndex).PStaticSecNew(0)
                                     End If
-                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(DnJctIndex).HToP + JctObj(JctIndex).JctElevation(2)
+                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(DnPipeIndex).HToP + JctObj(JctIndex).JctElevation(2)
 
                                 Case ComponentData.dalertTypeEnum.dalertPstagUpInHt     'Pstag in ht of H2O of last upstream section
-                                    ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections)
-                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(1), 0)) / PipeObj(UpJctIndex).HToP + JctObj(JctIndex).JctElevation(1)
+                                    ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
+                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(1), 0)) / PipeObj(UpPipeIndex).HToP + JctObj(JctIndex).JctElevation(1)
 
                                 Case ComponentData.dalertTypeEnum.dalertPBackDnInHt       'Pstag in ht of H2O of nearest downstream section
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(DnJctIndex).PStagSecNew(0)
+                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
-                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(DnJctIndex).HToP + JctObj(JctIndex).JctElevation(2)
+                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(DnPipeIndex).HToP + JctObj(JctIndex).JctElevation(2)
 
                             End Select
 
@@ -639,14 +639,14 @@ Friend Class DesignAlertGroup
 
                             'We need to get the pipe indexes so use the pressure data from the pipe nearest the jct
                             '>>> Must handle pump operations when the pump becomes submerged before we can call that pipe up and down <<<
-                            UpJctIndex = JctObj(JctIndex).PipeIndex(1)
-                            DnJctIndex = JctObj(JctIndex).PipeIndex(2)
+                            UpPipeIndex = JctObj(JctIndex).PipeIndex(1)
+                            DnPipeIndex = JctObj(JctIndex).PipeIndex(2)
                             ' For a submerged pump, pipe 1 is treated as the downstream pipe and
-                            ' UpJctIndex becomes 0. The zero sends the upstream-pressure cases
+                            ' UpPipeIndex becomes 0. The zero sends the upstream-pressure cases
                             ' below to GetJctBackOrExitPressure.
                             If JctObj(JctIndex).JPump.SubmergedPump Then
-                                DnJctIndex = UpJctIndex
-                                UpJctIndex = 0
+                                DnPipeIndex = UpPipeIndex
+                                UpPipeIndex = 0
                             End If
 
                             'Get the jct index for a tag, then loop through the jcts, finding pipes going into and out of each
@@ -657,41 +657,41 @@ Friend Class DesignAlertGroup
 
                             Select Case Me.DesignAlertParam(DAParamIndex).Parameter
                                 Case ComponentData.dalertTypeEnum.dalertPump_dPEnd, ComponentData.dalertTypeEnum.dalertPump_dPAmb 'Upstag - DnStag or BackDn Stag
-                                    If Is_Exit_Type(JctIndex) OrElse UpJctIndex = 0 Then
-                                        ParamValue = PipeObj(DnJctIndex).PStagSecNew(0) - ParamValue
+                                    If Is_Exit_Type(JctIndex) OrElse UpPipeIndex = 0 Then
+                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0) - ParamValue
                                     Else    'No special case since this could be the end of a pump at the end of the system
-                                        ParamValue = PipeObj(DnJctIndex).PStagSecNew(0) -
-                                                PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections)
+                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0) -
+                                                PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertFlow, ComponentData.dalertTypeEnum.dalertFlowAbs
                                     ' Pump flow is taken at section 0 of the downstream pipe.
-                                    ParamValue = PipeObj(DnJctIndex).FlowUpSecNew(0)
+                                    ParamValue = PipeObj(DnPipeIndex).FlowUpSecNew(0)
 
                                 Case ComponentData.dalertTypeEnum.dalertPump_RPM
                                     ParamValue = JctObj(JctIndex).JPump.LastSpeed
 
                                 Case ComponentData.dalertTypeEnum.dalertPumpUpSta      'Pstatic of nearest upstream section OR
                                     '(in last sec of pump if exists)
-                                    If Is_Exit_Type(JctIndex) OrElse UpJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse UpPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(UpJctIndex).PStaticSecNew(PipeObj(UpJctIndex).NSections)
+                                        ParamValue = PipeObj(UpPipeIndex).PStaticSecNew(PipeObj(UpPipeIndex).NSections)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertPumpDnSta     'Pstatic of first section nearest downstream
-                                    ParamValue = PipeObj(DnJctIndex).PStaticSecNew(0)
+                                    ParamValue = PipeObj(DnPipeIndex).PStaticSecNew(0)
 
 
                                 Case ComponentData.dalertTypeEnum.dalertPumpUpStag     'Pstag of nearest upstream section
-                                    If Is_Exit_Type(JctIndex) OrElse UpJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse UpPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections)
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertPumpDnStag   'Pstag of nearest downstream section
-                                    ParamValue = PipeObj(DnJctIndex).PStagSecNew(0)
+                                    ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0)
                             End Select
 
                             Select Case Me.DesignAlertParam(DAParamIndex).MinMax
@@ -727,31 +727,31 @@ Friend Class DesignAlertGroup
                             JctIndex = Me.ObjectDictionary(JctTag)
 
                             'We need to get the pipe indexes so use the pressure data from the pipe nearest the jct
-                            UpJctIndex = JctObj(JctIndex).PipeIndex(1)
-                            DnJctIndex = JctObj(JctIndex).PipeIndex(2)
+                            UpPipeIndex = JctObj(JctIndex).PipeIndex(1)
+                            DnPipeIndex = JctObj(JctIndex).PipeIndex(2)
 
                             'If we get here, no hits have already been posted for this DApipe set, so scan all sections
                             HitDA = False    'Claim no DAHit on this set
 
                             Select Case Me.DesignAlertParam(DAParamIndex).Parameter
                                 Case ComponentData.dalertTypeEnum.dalertValve_dPEnd
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
-                                        ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections) - ParamValue
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) - ParamValue
                                     Else
-                                        ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections) -
-                                                PipeObj(DnJctIndex).PStagSecNew(0)
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) -
+                                                PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertValve_dPAmb
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
-                                        ParamValue = PipeObj(DnJctIndex).PStagSecNew(0) - ParamValue
+                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0) - ParamValue
                                     Else
-                                        ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections) -
-                                                PipeObj(DnJctIndex).PStagSecNew(0)
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) -
+                                                PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
-                                    ParamValue *= HToP(UpJctIndex, G, True, False)
+                                    ParamValue *= HToP(UpPipeIndex, G, True, False)
 
                                 Case ComponentData.dalertTypeEnum.dalertValveCv  'Cv of valves or rv only
                                     Select Case JctObj(JctIndex).JctType
@@ -795,7 +795,7 @@ Friend Class DesignAlertGroup
                                         Case JctTypeEnum.jcteeRelief
                                             ParamValue = JctObj(JctIndex).JReliefValve.LastCv * JctObj(JctIndex).DesignFactor ^ 0.5
                                     End Select
-                                    ParamValue = K_From_Cv_Fathom(UpJctIndex, ParamValue)
+                                    ParamValue = K_From_Cv_Fathom(UpPipeIndex, ParamValue)
 
                                 Case ComponentData.dalertTypeEnum.dalertValveOpenPct
                                     Select Case JctObj(JctIndex).JctType
@@ -917,19 +917,19 @@ Friend Class DesignAlertGroup
                                     End Select
 
                                 Case ComponentData.dalertTypeEnum.dalertValveFlow
-                                    ParamValue = PipeObj(UpJctIndex).FlowUpSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).FlowUpSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertValveFlowAbs
-                                    ParamValue = PipeObj(UpJctIndex).FlowUpSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).FlowUpSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertValvePStatUp
-                                    ParamValue = PipeObj(UpJctIndex).PStaticSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).PStaticSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertValvePStagDn
-                                    If Is_Exit_Type(JctIndex) OrElse DnJctIndex = 0 Then
+                                    If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(DnJctIndex).PStaticSecNew(0)
+                                        ParamValue = PipeObj(DnPipeIndex).PStaticSecNew(0)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertEnd_By_Pass_Valve_Active
@@ -976,8 +976,8 @@ Friend Class DesignAlertGroup
                             JctIndex = Me.ObjectDictionary(JctTag)
 
                             'We need to get the pipe indexes so use the pressure data from the pipe nearest the jct
-                            UpJctIndex = JctObj(JctIndex).PipeIndex(1)
-                            DnJctIndex = JctObj(JctIndex).PipeIndex(2)
+                            UpPipeIndex = JctObj(JctIndex).PipeIndex(1)
+                            DnPipeIndex = JctObj(JctIndex).PipeIndex(2)
 
                             'Get the jct index for a tag, then loop through the jcts, finding pipes going into and out of each
                             ' jct and grabbing and checking the data
@@ -987,17 +987,17 @@ Friend Class DesignAlertGroup
 
                             Select Case Me.DesignAlertParam(DAParamIndex).Parameter
                                 Case ComponentData.dalertTypeEnum.dalertHex_dP
-                                    ParamValue = PipeObj(UpJctIndex).PStagSecNew(PipeObj(UpJctIndex).NSections) -
-                                            PipeObj(DnJctIndex).PStagSecNew(0)
+                                    ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) -
+                                            PipeObj(DnPipeIndex).PStagSecNew(0)
 
                                 Case ComponentData.dalertTypeEnum.dalertHex_Flow
-                                    ParamValue = PipeObj(DnJctIndex).FlowUpSecNew(0)
+                                    ParamValue = PipeObj(DnPipeIndex).FlowUpSecNew(0)
 
                                 Case ComponentData.dalertTypeEnum.dalertHex_TStat      'TStatic of last section
-                                    ParamValue = PipeObj(UpJctIndex).TStaticSecNew(PipeObj(UpJctIndex).NSections)
+                                    ParamValue = PipeObj(UpPipeIndex).TStaticSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertHex_TStat2     'TStatic of first downstream section
-                                    ParamValue = PipeObj(DnJctIndex).TStaticSecNew(0)
+                                    ParamValue = PipeObj(DnPipeIndex).TStaticSecNew(0)
 
                                 Case ComponentData.dalertTypeEnum.dalertHex_UT, ComponentData.dalertTypeEnum.dalertHex_QOT, ComponentData.dalertTypeEnum.dalertHex_Requested_TOut
 

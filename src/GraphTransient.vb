@@ -2954,7 +2954,7 @@ Friend Class GraphTransient
         Y2Min = 0
         Y2Max = 0
         Dim numYPlots As Integer = 1
-        Dim IsPressAbsoluteY1 As Boolean
+        Dim IsGaugeUnits As Boolean
 
 
         'DIR--This is for pressures...
@@ -2995,15 +2995,15 @@ Friend Class GraphTransient
                         Dim TempPt As Integer
                         Dim plotTemp As Integer
                         plotTemp = ProfileFlowPathIndexForPlot(FlowPathIndex)
-                        ' IsPressAbsoluteY1 ends up True only for units in family 6 that
+                        ' IsGaugeUnits ends up True only for units in family 6 that
                         ' IsPressAbsolute rejects, that is, gauge units.
-                        IsPressAbsoluteY1 = False
+                        IsGaugeUnits = False
                         If yplots = 1 Then
                             unitfamilyenum = 6
                             ' looking to see if Pressure in Y1 is gauge
                             If IsUnitsInFamily(unitfamilyenum, YUnits) Then
                                 If Not IsPressAbsolute(YUnits) Then
-                                    IsPressAbsoluteY1 = True
+                                    IsGaugeUnits = True
                                 End If
                             End If
                         Else
@@ -3011,7 +3011,7 @@ Friend Class GraphTransient
                             unitfamilyenum = 6
                             If IsUnitsInFamily(unitfamilyenum, YUnitsY2) Then
                                 If Not IsPressAbsolute(YUnitsY2) Then
-                                    IsPressAbsoluteY1 = True
+                                    IsGaugeUnits = True
                                 End If
                             End If
                         End If
@@ -3025,7 +3025,7 @@ Friend Class GraphTransient
                                     ' Gauge values are requested already in graph units,
                                     ' because converting them needs the ambient pressure and
                                     ' cannot be done with FactorY0.
-                                    If IsPressAbsoluteY1 Then
+                                    If IsGaugeUnits Then
                                         'DIR--Gauge pressures are returned directly in the graph units
                                         If yplots = 1 Then
                                             'DIR--Get the max of the maxima

@@ -92,13 +92,13 @@ Partial Friend Class Pipe_Cls
 
                         Case pipelistItems.pipelistShow
                             'Change the data properties of the object
-                            Dim isNameShown As Boolean = .IsTextShownOnWksp(1)
+                            Dim isNumberShown As Boolean = .IsTextShownOnWksp(1)
                             ' The masks 1, 2, 4 and 8 read here pair with bit positions 1 to 4 in
                             ' the PutBit calls below, so mask = 2^(position - 1). For example,
                             ' mask 4 pairs with position 3.
-                            Dim isDescriptionShown As Boolean = .IsTextShownOnWksp(2)
-                            Dim isMSTShown As Boolean = .IsTextShownOnWksp(4)
-                            Dim isNumberShown As Boolean = .IsTextShownOnWksp(8)
+                            Dim isNameShown As Boolean = .IsTextShownOnWksp(2)
+                            Dim isSizeShown As Boolean = .IsTextShownOnWksp(4)
+                            Dim isScheduleShown As Boolean = .IsTextShownOnWksp(8)
 
                             'Change the data properties of the object
                             Select Case CommonStrings.GetGEPipeGridComboListEnum(gePipeShowOnWorkspaceComboText)
@@ -113,22 +113,22 @@ Partial Friend Class Pipe_Cls
                                 Case geDialComboEnum.DialRadioModifyCombo
 
                                     'Turn on the diagram names indicated by the dialog
-                                    If isNameShown Then CommonNumbers.PutBit(1, 1, ShowNameNum)
+                                    If isNumberShown Then CommonNumbers.PutBit(1, 1, ShowNameNum)
                                     ' Modify only turns bits on. A label the source does not show
                                     ' keeps this pipe's current setting.
-                                    If isDescriptionShown Then CommonNumbers.PutBit(1, 2, ShowNameNum)
-                                    If isMSTShown Then CommonNumbers.PutBit(1, 3, ShowNameNum)
-                                    If isNumberShown Then CommonNumbers.PutBit(1, 4, ShowNameNum)
+                                    If isNameShown Then CommonNumbers.PutBit(1, 2, ShowNameNum)
+                                    If isSizeShown Then CommonNumbers.PutBit(1, 3, ShowNameNum)
+                                    If isScheduleShown Then CommonNumbers.PutBit(1, 4, ShowNameNum)
 
                                     'Removes the dialog settings with those from the grid
                                 Case geDialComboEnum.DialRadioRemoveCombo
 
                                     ' Remove only turns off bits the source shows. Other bits stay
                                     ' as they were.
-                                    If isNameShown Then CommonNumbers.PutBit(0, 1, ShowNameNum)
-                                    If isDescriptionShown Then CommonNumbers.PutBit(0, 2, ShowNameNum)
-                                    If isMSTShown Then CommonNumbers.PutBit(0, 3, ShowNameNum)
-                                    If isNumberShown Then CommonNumbers.PutBit(0, 4, ShowNameNum)
+                                    If isNumberShown Then CommonNumbers.PutBit(0, 1, ShowNameNum)
+                                    If isNameShown Then CommonNumbers.PutBit(0, 2, ShowNameNum)
+                                    If isSizeShown Then CommonNumbers.PutBit(0, 3, ShowNameNum)
+                                    If isScheduleShown Then CommonNumbers.PutBit(0, 4, ShowNameNum)
 
                             End Select
                         Case pipelistItems.pipelistSpecial

@@ -181,14 +181,14 @@ Partial Friend Class Pipe_Cls
             ' Both branches refresh gePipeLossesComboText, but only the losses row passes it to
             ' the grid.
             If ShowEquivalentLengths Then
-                Dim EquivLenFlowRate As Single
+                Dim EquivLength As Single
                 ' PipeTotalEquivLengthFeet is multiplied by the Convert_From_Feet factor for
                 ' EquivLengthUnits. For example, a factor of 0.3048 on 120 gives 36.576. The
                 ' result is a Single, so only about seven significant digits survive. The unit
                 ' label is EquivLengthUnits as stored, not passed through GetCustomDisplayUnit.
-                EquivLenFlowRate = Convert_From_Feet(EquivLengthUnits) * PipeTotalEquivLengthFeet
+                EquivLength = Convert_From_Feet(EquivLengthUnits) * PipeTotalEquivLengthFeet
                 gePipeLossesComboText = GetGEPipeGridComboListText(0)
-                v2 = AddCheckBoxGridRow(GEGrid, "Equivalent Length", ToSTR(EquivLenFlowRate) & " " & EquivLengthUnits, 0, 13, "", False, "")
+                v2 = AddCheckBoxGridRow(GEGrid, "Equivalent Length", ToSTR(EquivLength) & " " & EquivLengthUnits, 0, 13, "", False, "")
             Else
                 ' A negative mvarLosses leaves the losses row out entirely, while zero still shows
                 ' it.

@@ -38,7 +38,7 @@ Partial Friend Class Pipe_Cls
         Dim j As Integer
         Dim k As Integer
         Dim m As Integer
-        Dim pctReduction As Single
+        Dim scaledDiameter As Single
 
         ' mvarMDParameters is read 1-based from 1 to mvarNumMDParameters and fixes the column
         ' order. With zero parameters the row holds only the number cell.
@@ -684,11 +684,11 @@ Partial Friend Class Pipe_Cls
                             'we need to convert the displayed ID to the unscaled ID that will be displayed during input when the paint brush is clicked
                             'since the ID on the main wksp is scaled simply by incrementing by the Scale Factor amount,
                             'we need to scale backwards from the actual ID to get the ID on the main wksp
-                            pctReduction = mvarID * (100 - ScalingFactor(diaChangeEnum.diaInput)) / 100
+                            scaledDiameter = mvarID * (100 - ScalingFactor(diaChangeEnum.diaInput)) / 100
                         Else
-                            pctReduction = mvarID
+                            scaledDiameter = mvarID
                         End If
-                        RowString.Append(vbTab & ToSTR(pctReduction) & vbTab & GetCustomDisplayUnit(10, IDUnits))
+                        RowString.Append(vbTab & ToSTR(scaledDiameter) & vbTab & GetCustomDisplayUnit(10, IDUnits))
                     Else
                         RowString.Append(vbTab & vbTab)
                     End If

@@ -124,7 +124,7 @@ Partial Friend Class Pipe_Cls
     Friend Function UpdateJctTag(ByRef SgnPipeTag As Integer, ByRef JctTag As Integer, ByRef JctIndex As Integer, ByRef OnlyUpdateTag As Boolean, Optional ByVal FromLoad As Boolean = False) As Integer
         Dim CurrentJctIndex As Integer
         Dim JctNum As Integer
-        Dim ErrLegend As Integer
+        Dim PrevJctIndex As Integer
         Dim ContinueFlag As Boolean
 
 
@@ -145,12 +145,12 @@ Partial Friend Class Pipe_Cls
         ' The old junction drops this pipe only on a real change of junction, with both tags
         ' positive and OnlyUpdateTag False.
         If JctNum <> JctTag And JctNum > 0 And JctTag > 0 And OnlyUpdateTag = False Then 'remove this pipe from the previously connected junction
-            ErrLegend = JctIndexFromTag(JctNum)
-            If ErrLegend > 0 Then
+            PrevJctIndex = JctIndexFromTag(JctNum)
+            If PrevJctIndex > 0 Then
                 ' With both ends on the same junction, removing the pipe there would also
                 ' detach the other end, so the pipe is kept.
                 If UpstreamJctLabel <> DownstreamJctLabel Then
-                    UpdateJctTag = JctObj(ErrLegend).RemovePipe(mvarNumber)
+                    UpdateJctTag = JctObj(PrevJctIndex).RemovePipe(mvarNumber)
                 End If
             End If
         End If

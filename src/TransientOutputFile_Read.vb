@@ -96,7 +96,7 @@ Partial Friend Class TransientOutputFile
         Dim TimeStep As Long
         Dim rtn As Long
         Dim Value As Single
-        Dim FileVersion10AndUp As Boolean = False
+        Dim ValueNotInFile As Boolean = False
         Dim s1 As String
         Dim UnitsFactor As Single
 
@@ -172,17 +172,17 @@ Partial Friend Class TransientOutputFile
                 ' When the flag is set, every point is returned as 0, because files older than
                 ' version 10 did not record compressor values. Tank total volume needs version 14.
                 If FileVersion < 10 Then
-                    FileVersion10AndUp = True
+                    ValueNotInFile = True
                 End If
             Case GlobalDeclarations.transJctOutEnum.transJctOutFiniteTankTotalVolume
                 If FileVersion < 14 Then
-                    FileVersion10AndUp = True
+                    ValueNotInFile = True
                 End If
         End Select
 
         For ii = 1 To NumPoints
 
-            If FileVersion10AndUp Then
+            If ValueNotInFile Then
                 'This is necessary until the strip charts can handle parameters that
                 'pre-v10 didn't record.
                 Value = 0

@@ -388,7 +388,7 @@ Partial Friend Class VisualReport_Form
         Dim i As Long = PipeAnimationCurrentStep
         Dim slope As Single = 1
         Dim intercept As Single = 0
-        Dim PressAbsolute As Boolean = False
+        Dim IsGaugeUnits As Boolean = False
 
         TransOutFile.OpenFile(False, -1, False, False)
 
@@ -409,7 +409,7 @@ Partial Friend Class VisualReport_Form
             ' the ambient pressure at each section's elevation, which is cached per section before
             ' the frame loop.
             If IsUnitsInFamily(UnitTypeEnum.Pressure, Graphics.VisualOutput.AnimateParameterUnits) Then
-                If Not IsPressAbsolute(Graphics.VisualOutput.AnimateParameterUnits) Then PressAbsolute = True
+                If Not IsPressAbsolute(Graphics.VisualOutput.AnimateParameterUnits) Then IsGaugeUnits = True
             End If
 
             ' Relative mode caches the steady-state values in display units and subtracts them
@@ -423,11 +423,11 @@ Partial Friend Class VisualReport_Form
                         .VRAnimateFilePipeIndex = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeObj(j).Number, 0)
                         If Not TransOutFile.GetPipeWHValuesForEntirePipe(Graphics.VisualOutput.AnimateParameter, PipeObj(j).Number, 0, pwL1, SS_Values, PipeObj(j).VRAnimateFilePipeIndex) Then Throw New Exception("GetPipeWHValuesForEntirePipe Failed")
                         ReDim PipeObj(j).VRAnimateSSVal(pwL1)
-                        If PressAbsolute Then
+                        If IsGaugeUnits Then
                             ReDim PipeObj(j).VRAnimatePAmb(pwL1)
                         End If
                         For k As Long = 0 To pwL1 - 1
-                            If PressAbsolute Then
+                            If IsGaugeUnits Then
                                 PipeObj(j).VRAnimatePAmb(k) = GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, PipeObj(j).ZSec(k), 0)
                                 PipeObj(j).VRAnimateSSVal(k) = ConvertPressure(SS_Values(k), UnitFamily(UnitTypeEnum.Pressure).BaseUnit, Graphics.VisualOutput.AnimateParameterUnits, PipeObj(j).VRAnimatePAmb(k))
                             Else
@@ -442,7 +442,7 @@ Partial Friend Class VisualReport_Form
                     With PipeObj(j)
                         .VRAnimateFilePipeIndex = TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypePipe, PipeObj(j).Number, 0)
                         If Not TransOutFile.GetPipeWHValuesForEntirePipe(-1, PipeObj(j).Number, i, pwL1, SS_Values, PipeObj(j).VRAnimateFilePipeIndex) Then Throw New Exception("GetPipeWHValuesForEntirePipe Failed")
-                        If PressAbsolute Then
+                        If IsGaugeUnits Then
                             ReDim PipeObj(j).VRAnimatePAmb(pwL1)
                             For k As Long = 0 To pwL1 - 1
                                 PipeObj(j).VRAnimatePAmb(k) = GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, PipeObj(j).ZSec(k), 0)
@@ -471,7 +471,7 @@ Partial Friend Class VisualReport_Form
                     Dim Start As Single = 0
                     If Graphics.VisualOutput.AnimateDataType = Graphics.PipeAnimationTypeEnum.Relative Then
                         For x As Integer = 0 To pwL - 1
-                            If PressAbsolute Then
+                            If IsGaugeUnits Then
                                 StepValues(x) = ConvertPressure(StepValues(x), UnitFamily(UnitTypeEnum.Pressure).BaseUnit, Graphics.VisualOutput.AnimateParameterUnits, PipeObj(j).VRAnimatePAmb(x)) - PipeObj(j).VRAnimateSSVal(x)
                             Else
                                 StepValues(x) = StepValues(x) * slope + intercept - PipeObj(j).VRAnimateSSVal(x)
@@ -482,7 +482,7 @@ Partial Friend Class VisualReport_Form
                         Next
                     Else
                         For x As Integer = 0 To pwL - 1
-                            If PressAbsolute Then
+                            If IsGaugeUnits Then
                                 StepValues(x) = ConvertPressure(StepValues(x), UnitFamily(UnitTypeEnum.Pressure).BaseUnit, Graphics.VisualOutput.AnimateParameterUnits, PipeObj(j).VRAnimatePAmb(x))
                             Else
                                 StepValues(x) = StepValues(x) * slope + intercept
