@@ -170,7 +170,7 @@ Partial Module SolverGasTransCalc
 
     End Sub
     Friend Sub JctCalc_Valve(ByVal jct As Integer, ByVal CurrentTime As Single)
-        Dim CdAIn As Double 'KnownMassFlow of junction considered non-area change (what is known about the junction)
+        Dim Cv As Double 'KnownMassFlow of junction considered non-area change (what is known about the junction)
         '                     NOTE - component can set to known sonic model to allow sonic passage
         '                     for junction solver when non-sonic, all area change exists
         Dim XT As Double
@@ -196,20 +196,20 @@ Partial Module SolverGasTransCalc
                     Select Case JctObj(jct).JValve.LossType
                         Case LossTypeEnum.Cv
                             OpenPct = GetControlParameterValue(jct, CurrentTime, JctObj(jct).JValve.GetOpenPctFromCV(JctObj(jct).JValve.SteadyCv, False) / 100, -1, -1, False, False, False, 1, 0.0F) * 100.0
-                            CdAIn = JctObj(jct).JValve.OpenPctInfo.GetInterpolatedValue(OpenPct, 1, True, False, 0)
+                            Cv = JctObj(jct).JValve.OpenPctInfo.GetInterpolatedValue(OpenPct, 1, True, False, 0)
                         Case LossTypeEnum.Kv
                             OpenPct = GetControlParameterValue(jct, CurrentTime, JctObj(jct).JValve.GetOpenPctFromCV(JctObj(jct).JValve.SteadyKv, False) / 100, -1, -1, False, False, False, 1, 0.0F) * 100.0
                             ' Kv values are converted to Cv, so the rest of the routine works in
                             ' Cv only.
-                            CdAIn = Units_Mod.Kv_To_Cv(JctObj(jct).JValve.OpenPctInfo.GetInterpolatedValue(OpenPct, 1, True, False, 0))
+                            Cv = Units_Mod.Kv_To_Cv(JctObj(jct).JValve.OpenPctInfo.GetInterpolatedValue(OpenPct, 1, True, False, 0))
                     End Select
                     XT = JctObj(jct).JValve.OpenPctInfo.GetInterpolatedValue(OpenPct, 3, True, False, 0)
                 Else
                     Select Case JctObj(jct).JValve.LossType
                         Case LossTypeEnum.Cv
-                            CdAIn = GetControlParameterValue(jct, CurrentTime, JctObj(jct).JValve.SteadyCv, -1, -1, False, False, False, 1, 0.0F)
+                            Cv = GetControlParameterValue(jct, CurrentTime, JctObj(jct).JValve.SteadyCv, -1, -1, False, False, False, 1, 0.0F)
                         Case LossTypeEnum.Kv
-                            CdAIn = Units_Mod.Kv_To_Cv(GetControlParameterValue(jct, CurrentTime, JctObj(jct).JValve.SteadyKv, -1, -1, False, False, False, 1, 0.0F))
+                            Cv = Units_Mod.Kv_To_Cv(GetControlParameterValue(jct, CurrentTime, JctObj(jct).JValve.SteadyKv, -1, -1, False, False, False, 1, 0.0F))
                     End Select
                     ' Otherwise the control parameter drives Cv or Kv and XT directly, each under
                     ' its own parameter index, 1 and 2.
@@ -218,11 +218,11 @@ Partial Module SolverGasTransCalc
                 If JctObj(jct).JValve.ExitType = ExitTypeEnum.Vented Then
                     Dim BackPressure As Double = JctObj(jct).JValve.BackPressureSolver
                     Dim BackTemperature As Double = Units_Mod.ConvertTemperature(JctObj(jct).JValve.BackTemperature, JctObj(jct).JValve.BackTemperatureUnits, "")
-                    Boundary_Exit_Cv(InternalPStat_1, InternalVel_1, InternalRhoStat_1, BackPressure, BackTemperature, InternalIsChoked, jct, CdAIn, XT)
+                    Boundary_Exit_Cv(InternalPStat_1, InternalVel_1, InternalRhoStat_1, BackPressure, BackTemperature, InternalIsChoked, jct, Cv, XT)
                 Else
                     Boundary_Inline_Cv(InternalPStat_1, InternalVel_1, InternalRhoStat_1,
                                        InternalPStat_2, InternalVel_2, InternalRhoStat_2,
-                                       InternalIsChoked, jct, CdAIn, XT)
+                                       InternalIsChoked, jct, Cv, XT)
                 End If
             ' A vented KFactor exit solves against static back conditions. An inline KFactor exit
             ' uses CdA as the sonic limit.
@@ -264,10 +264,10 @@ Partial Module SolverGasTransCalc
         End If
 
         'storage
-        JctObj(jct).JValve.LastCv = Convert.ToSingle(CdAIn)
-        ' The stored Cv, Kv and XT are zero for the KFactor loss type, where CdAIn and XT are
+        JctObj(jct).JValve.LastCv = Convert.ToSingle(Cv)
+        ' The stored Cv, Kv and XT are zero for the KFactor loss type, where Cv and XT are
         ' never assigned.
-        JctObj(jct).JValve.LastKv = Units_Mod.Cv_To_Kv(Convert.ToSingle(CdAIn))
+        JctObj(jct).JValve.LastKv = Units_Mod.Cv_To_Kv(Convert.ToSingle(Cv))
         JctObj(jct).JValve.LastXt = Convert.ToSingle(XT)
     End Sub
     ''' <summary>
@@ -392,9 +392,9 @@ Partial Module SolverGasTransCalc
         Dim ex As Double, Cri As Double, LastPend As Double, PendStep As Double, MdotStep As Double
         Dim UsePStag_Amb As Boolean
         Dim ErrorEncountered As Boolean
-        Dim dBug_pstat As Double
-        Dim dBug_rstat As Double
-        Dim dBug_mdot As Double
+        Dim PStat_Result As Double
+        Dim RhoStat_Result As Double
+        Dim Vel_Result As Double
 
         Dim SonicVelocity As Double
         Dim KnownSonicVelocity As Double
@@ -440,14 +440,14 @@ Partial Module SolverGasTransCalc
         ' search is skipped.
         If exitFlowState = ExitFlowStateEnum.NoFlow Then
             'if no flow occurs, just set everything to the same as the stationary pipe section
-            dBug_mdot = 0.0
-            dBug_pstat = Cochran
+            Vel_Result = 0.0
+            PStat_Result = Cochran
             ' When RhoStat_CochrSec is zero, the path-line density is not used and density comes
             ' from the old stagnation enthalpy.
             If RhoStat_CochrSec <> 0.0 Then
-                dBug_rstat = RhoStat_CochrSec + DeltaMdot * dBug_pstat
+                RhoStat_Result = RhoStat_CochrSec + DeltaMdot * PStat_Result
             Else
-                dBug_rstat = XStream_Density_Static(dBug_pstat, -1.0, PipeObj(PipeNum).EnthalpyStagSecOld(SectionNum))
+                RhoStat_Result = XStream_Density_Static(PStat_Result, -1.0, PipeObj(PipeNum).EnthalpyStagSecOld(SectionNum))
             End If
 
             GoTo ExitNow
@@ -598,13 +598,13 @@ Partial Module SolverGasTransCalc
 
         ' Results are taken from the last trial evaluated in the loop.
         If Not IsInflow Then
-            dBug_pstat = curPStat
-            dBug_mdot = VelSec_MdotSec
-            dBug_rstat = curRhoStat
+            PStat_Result = curPStat
+            Vel_Result = VelSec_MdotSec
+            RhoStat_Result = curRhoStat
         Else
-            dBug_pstat = KnownPStat
-            dBug_mdot = KnownVel
-            dBug_rstat = KnownRhoStat
+            PStat_Result = KnownPStat
+            Vel_Result = KnownVel
+            RhoStat_Result = KnownRhoStat
         End If
 ExitNow:
         ' A zero CdA_Sonic, the default, skips the sonic limit. If the flow needs more sonic area
@@ -616,7 +616,7 @@ ExitNow:
                 UsePStag_Amb = True
                 'solves with the same areas (actually different areas, but with velocity check for change the same)
                 'but, using the chocked CdA
-                Call Boundary_Exit_CdA(dBug_pstat, dBug_mdot, dBug_rstat, Junction, CdA_Sonic, PStag_Ambient, TStag_Ambient)
+                Call Boundary_Exit_CdA(PStat_Result, Vel_Result, RhoStat_Result, Junction, CdA_Sonic, PStag_Ambient, TStag_Ambient)
             End If
         End If
 
@@ -624,9 +624,9 @@ ExitNow:
         If ErrorEncountered Or UsePStag_Amb Then
             IsChoked = True
         End If
-        PStat_Internal = dBug_pstat
-        RhoStat_Internal = dBug_rstat
-        Vel_Internal = dBug_mdot
+        PStat_Internal = PStat_Result
+        RhoStat_Internal = RhoStat_Result
+        Vel_Internal = Vel_Result
     End Sub
 
     ''' <summary>
@@ -724,8 +724,8 @@ ExitNow:
                 Dim maxVelOfFlowDir As Double
 
                 Dim gamma2 As Double = PipeObj(PipeNum).GammaSecOld(SectionNum)
-                Dim GammaMin As Double = 10.0
-                Dim GammaMax As Double = 0.1
+                Dim AbsoluteStep As Double = 10.0
+                Dim RelativeStep As Double = 0.1
 
                 ' Only velocities in the outflow direction are bracketed. The range runs from zero
                 ' to the grid speed limit or to the zero-pressure velocity of the compatibility
@@ -739,7 +739,7 @@ ExitNow:
                         maxVelOfFlowDir = 0.0
                 End Select
 
-                Dim ExitCdaFinder As New CommonRootFinders.Brent(VelSec_MARCH, GammaMax, GammaMin, minVelOfFlowDir, maxVelOfFlowDir, ComponentData.GasTranSettings.GeneralInternalIterationLimit, ComponentData.GasTranSettings.ExitCdA_Tol, ComponentData.GasTranSettings.AllowSmallObjectiveConvergence, 5, 0.0)
+                Dim ExitCdaFinder As New CommonRootFinders.Brent(VelSec_MARCH, RelativeStep, AbsoluteStep, minVelOfFlowDir, maxVelOfFlowDir, ComponentData.GasTranSettings.GeneralInternalIterationLimit, ComponentData.GasTranSettings.ExitCdA_Tol, ComponentData.GasTranSettings.AllowSmallObjectiveConvergence, 5, 0.0)
                 Dim currentExitCdaError As Double
                 Dim finderIterationState As CommonRootFinders.RootFinderErrorEnum
                 Dim RhoStat As Double = XStream_Density_Static(PStag_Ambient, TStag_Ambient, -1.0)

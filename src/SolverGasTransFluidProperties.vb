@@ -40,8 +40,8 @@ Module SolverGasTransFluidProperties
     ''' <remarks></remarks>
     Friend Function XStream_Beta(ByVal StaticPressure_psia As Double, ByVal Density_lbmft3 As Double) As Double
         Dim Index As Integer = 1
-        Dim PMinus As Double
-        Dim PPlus As Double
+        Dim TMinus As Double
+        Dim TPlus As Double
         Dim DensPlus As Double
         Dim DensMinus As Double
         Dim Temperature_R As Double
@@ -52,21 +52,21 @@ Module SolverGasTransFluidProperties
             'Find the temp first
             Temperature_R = XStream_Temp_Static(StaticPressure_psia, Density_lbmft3)
 
-            ' PPlus and PMinus are temperatures 0.1 R either side of the point. Both densities are
-            ' taken at the same fixed pressure.
-            PPlus = Temperature_R + 0.1
-            PMinus = Temperature_R - 0.1
+            ' Temperatures 0.1 R either side of the point; both densities are taken at the same fixed
+            ' pressure.
+            TPlus = Temperature_R + 0.1
+            TMinus = Temperature_R - 0.1
 
             Select Case ComponentData.SystemData.DatabaseSource
                 Case DataFluidModel.AFT
-                    DensMinus = Chempak.AFTGetChempakPropertyPT(2, StaticPressure_psia, PMinus, 0, ChempakError, 1, True, 1)
-                    DensPlus = Chempak.AFTGetChempakPropertyPT(2, StaticPressure_psia, PPlus, 0, ChempakError, 1, True, 1)
+                    DensMinus = Chempak.AFTGetChempakPropertyPT(2, StaticPressure_psia, TMinus, 0, ChempakError, 1, True, 1)
+                    DensPlus = Chempak.AFTGetChempakPropertyPT(2, StaticPressure_psia, TPlus, 0, ChempakError, 1, True, 1)
                 Case DataFluidModel.Refprop
-                    DensMinus = SteamCalcProp(stmcalcPropEnum.stmcalcPressure, stmcalcPropEnum.stmcalcTemperature, stmcalcPropEnum.stmcalcDensity, StaticPressure_psia, PMinus, 1, True, 1)
-                    DensPlus = SteamCalcProp(stmcalcPropEnum.stmcalcPressure, stmcalcPropEnum.stmcalcTemperature, stmcalcPropEnum.stmcalcDensity, StaticPressure_psia, PPlus, 1, True, 1)
+                    DensMinus = SteamCalcProp(stmcalcPropEnum.stmcalcPressure, stmcalcPropEnum.stmcalcTemperature, stmcalcPropEnum.stmcalcDensity, StaticPressure_psia, TMinus, 1, True, 1)
+                    DensPlus = SteamCalcProp(stmcalcPropEnum.stmcalcPressure, stmcalcPropEnum.stmcalcTemperature, stmcalcPropEnum.stmcalcDensity, StaticPressure_psia, TPlus, 1, True, 1)
                 Case DataFluidModel.XStream
-                    DensPlus = SOLVMOD2.rho(Index, StaticPressure_psia, PPlus, -1, -1)
-                    DensMinus = SOLVMOD2.rho(Index, StaticPressure_psia, PMinus, -1, -1)
+                    DensPlus = SOLVMOD2.rho(Index, StaticPressure_psia, TPlus, -1, -1)
+                    DensMinus = SOLVMOD2.rho(Index, StaticPressure_psia, TMinus, -1, -1)
                 Case DataFluidModel.CoolProp
                     ' This branch returns beta straight from the library using pressure and
                     ' density, skipping the finite difference.
@@ -77,7 +77,7 @@ Module SolverGasTransFluidProperties
             ' Central difference giving beta = -(1/rho)(d rho/dT) at constant pressure over a 0.2
             ' R step. For example, rho 1.0 with densities 0.9997 at +0.1 R and 0.9999 at -0.1 R
             ' gives -(1/1)(-0.0002/0.2) = 0.001 per R.
-            Return (-1 / Density_lbmft3) * (DensPlus - DensMinus) / (PPlus - PMinus)
+            Return (-1 / Density_lbmft3) * (DensPlus - DensMinus) / (TPlus - TMinus)
 
         Catch ex As Exception
             Throw New PropertyModelException("Property Beta Failure", ex)
