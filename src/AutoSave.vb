@@ -27,7 +27,7 @@ Friend Class AutoSave
             ' starts on the first call after both clear.
             If AutoSaveStarted = False And FORMMDI.AutoSave_BackgroundWorker.IsBusy = False Then
                 AutoSaveStarted = True
-                Title = CStr(ToUpperAFT(ProjectName)).Trim
+                Title = ToUpperAFT(ProjectName).Trim
 
                 If Title <> "UNTITLED" Then
 

@@ -2914,11 +2914,11 @@ Friend Class GraphTransient
                         End If
                     Next
                 End If
-                TickNum = CDbl(CommonNumbers.RoundNumber(Increment / 2, 0, 4))
+                TickNum = CommonNumbers.RoundNumber(Increment / 2, 0, 4)
                 ' WholeRange is assigned again just below with the unrounded MaxVal and
                 ' MinVal, so those are the bounds that remain on the axis.
                 FRMGraph.GraphAxisY.WholeRange.SetMinMaxValues(CommonNumbers.RoundNumber(MinVal, -1, 2), CommonNumbers.RoundNumber(MaxVal, 1, 2))
-                FRMGraph.GraphSetTicks(FRMGraph.GRA_Data, Graph_UC.GraphAreaEnum.GraphAreaY, GraphAxisXYEnum.GraphAxisY, CDbl(CommonNumbers.RoundNumber(Increment, 0, 4)))
+                FRMGraph.GraphSetTicks(FRMGraph.GRA_Data, Graph_UC.GraphAreaEnum.GraphAreaY, GraphAxisXYEnum.GraphAxisY, CommonNumbers.RoundNumber(Increment, 0, 4))
 
                 FRMGraph.GraphAxisY.WholeRange.MaxValue = MaxVal
                 FRMGraph.GraphAxisY.WholeRange.MinValue = MinVal

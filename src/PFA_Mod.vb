@@ -164,7 +164,7 @@ Friend Module PFA_Mod
                             With .JFlowKnown
                                 Select Case .FlowType
                                     Case Is = 0, Is = 1
-                                        mvarInitialSteadyStateFlow = CSng(.Flow)
+                                        mvarInitialSteadyStateFlow = .Flow
                                         ComponentData.PFAParameters.PFAPulseMagnitudeUnits = .FlowUnits
                                 End Select
                             End With
@@ -370,7 +370,7 @@ Friend Module PFA_Mod
                     Dim timeInequality As Single = timeindex * .TimeStep
                     Select Case timeInequality
                         Case Is < mvarPulseStartTimeInUnits
-                            ReturnSet.AddXYData(timeindex * .TimeStep, CommonNumbers.CSingle(CStr(0), False, False), 1, timeindex + 1, False)
+                            ReturnSet.AddXYData(timeindex * .TimeStep, 0.0F, 1, timeindex + 1, False)
                         Case Is >= mvarPulseStartTimeInUnits
                             If CheckPulse = False Then
                                 ReturnSet.AddXYData(timeindex * .TimeStep, CommonNumbers.CSingle(mvarPulseMagnitudeInUnits.ToString, False, False) - CommonNumbers.CSingle(mvarSteadyStateFlowInUnits.ToString, False, False), 1, timeindex + 1, False)
@@ -380,7 +380,7 @@ Friend Module PFA_Mod
                                     CheckPulse = True
                                 End If
                             Else
-                                ReturnSet.AddXYData(timeindex * .TimeStep, CommonNumbers.CSingle(CStr(0), False, False), 1, timeindex + 1, False)
+                                ReturnSet.AddXYData(timeindex * .TimeStep, 0.0F, 1, timeindex + 1, False)
                             End If
                     End Select
                 Next timeindex
@@ -460,7 +460,7 @@ Friend Module PFA_Mod
             dblMagnitude = ComplexDataArray(FreqIndex).Magnitude
             ' Scaling by 2/N makes a sine of amplitude A that fills whole cycles read A at its
             ' bin; the DC bin reads twice the mean.
-            dblPower = ((2 / CDbl(mvarForcingFunctionBlockSize)) * CDbl(dblMagnitude))
+            dblPower = ((2 / CDbl(mvarForcingFunctionBlockSize)) * dblMagnitude)
 
             ReturnCodeBasedFFT.AddXYData(dblFreq, dblPower, 1, FreqIndex + 1, False)
 
@@ -607,7 +607,7 @@ Friend Module PFA_Mod
 
             dblFreq = ((FreqIndex * mvarForcingFunctionSampleRate) / mvarForcingFunctionBlockSize)
             dblMagnitude = ComplexDataArray(FreqIndex).Magnitude
-            dblPower = ((2 / CDbl(mvarForcingFunctionBlockSize)) * CDbl(dblMagnitude))
+            dblPower = ((2 / CDbl(mvarForcingFunctionBlockSize)) * dblMagnitude)
 
             ReturnCodeBasedFFT.AddXYData(dblFreq, dblPower, 1, FreqIndex + 1, False)
 
@@ -1160,12 +1160,12 @@ SkipPumpPressureComputations:
                 Case JunctionTypes.jnctypFLOWKNOWNSTATIC
                     CountOfValidJunctions += 1
                     ValidJunction(CountOfValidJunctions) = GraphboxIndex
-                    JunctionReference(CountOfValidJunctions) = CInt(JctObj(GraphboxIndex).Number)
+                    JunctionReference(CountOfValidJunctions) = JctObj(GraphboxIndex).Number
                 Case JunctionTypes.jnctypPUMP
                     If JctObj(GraphboxIndex).JPump.PumpType = 2 Then
                         CountOfValidJunctions += 1
                         ValidJunction(CountOfValidJunctions) = GraphboxIndex
-                        JunctionReference(CountOfValidJunctions) = CInt(JctObj(GraphboxIndex).Number)
+                        JunctionReference(CountOfValidJunctions) = JctObj(GraphboxIndex).Number
                     End If
                 Case Else
                     'nothing here

@@ -108,8 +108,8 @@ Partial Friend Class Pipe_Cls
         ' property has no case and propAdd stays 0. The chain must never lead back to an earlier
         ' property, or the recursion never ends.
         If (propAdd <> 0) Then
-            dependentPipeProperties.Add(CInt(propAdd))
-            GetPipePropertiesDependentOnPipeProperty(GEGrid, CInt(propAdd), dependentPipeProperties)
+            dependentPipeProperties.Add(propAdd)
+            GetPipePropertiesDependentOnPipeProperty(GEGrid, propAdd, dependentPipeProperties)
         End If
 	End Sub
 		

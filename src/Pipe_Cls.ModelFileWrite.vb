@@ -116,7 +116,7 @@ Partial Friend Class Pipe_Cls
         tString.Append("," & CDecimalWrite(ToSTR(FluidType)))
         ' A null or empty fluid name writes an empty field. Otherwise the trimmed name goes
         ' through RemoveFluidComma before being joined.
-        tString.Append("," & CStr(If(Not String.IsNullOrEmpty(FluidName), RemoveFluidComma(FluidName.Trim, "", True), "")))
+        tString.Append("," & If(Not String.IsNullOrEmpty(FluidName), RemoveFluidComma(FluidName.Trim, "", True), ""))
 
         ' Pressure and its units are written only for fluid types 2, 3, 4, 6 and 7. For any
         ' other type both fields are absent, so the reader has to branch on the FluidType
@@ -124,10 +124,10 @@ Partial Friend Class Pipe_Cls
         Select Case FluidType
             Case 2, 3, 4, 6, 7
                 tString.Append("," & CDecimalWrite(ToSTR(FluidPressure)))
-                tString.Append("," & CStr(If(Not String.IsNullOrEmpty(FluidPressureUnits), FluidPressureUnits.Trim, "")))
+                tString.Append("," & If(Not String.IsNullOrEmpty(FluidPressureUnits), FluidPressureUnits.Trim, ""))
         End Select
         tString.Append("," & CDecimalWrite(ToSTR(FluidTemperature)))
-        tString.Append("," & CStr(If(Not String.IsNullOrEmpty(FluidTemperatureUnits), FluidTemperatureUnits.Trim, "")))
+        tString.Append("," & If(Not String.IsNullOrEmpty(FluidTemperatureUnits), FluidTemperatureUnits.Trim, ""))
 
         tString.Append("," & CDecimalWrite(ToSTR(FluidDensity)))
         tString.Append("," & FluidDensityUnits.Trim)
@@ -139,7 +139,7 @@ Partial Friend Class Pipe_Cls
 
         tString.Append("," & CDecimalWrite(ToSTR(ModelStatus)))
         ' An unset PipeClosedBy is written as "None" rather than as an empty field.
-        tString.Append("," & CStr(If(Not String.IsNullOrEmpty(PipeClosedBy), PipeClosedBy, "None")))
+        tString.Append("," & If(Not String.IsNullOrEmpty(PipeClosedBy), PipeClosedBy, "None"))
         tString.Append("," & CDecimalWrite(ToSTR(WorkspaceID)))
         If OutputDependentDataOnly = False Then
             tString.Append("," & CDecimalWrite(LabelX.ToString))

@@ -487,7 +487,7 @@ Partial Friend Class Pipe_Cls
                     ' Other cases read the elevation at that station's distance. For 100 ft and 4
                     ' sections, XSec 1 reads at 25 ft. The value passes through Single, so
                     ' precision drops to single.
-                    mvarZSec(XSec) = CType(IntermedElevFt((CSng(LengthTotalFeet * CDbl(XSec) / CDbl(NSections)))), Single)
+                    mvarZSec(XSec) = IntermedElevFt(CSng(LengthTotalFeet * CDbl(XSec) / CDbl(NSections)))
                 End If
             End If
             If XSec > 0 Then

@@ -729,7 +729,7 @@ Bye:
 
         ' Math.Sign throws if the stored velocity is NaN. A previous velocity of zero counts as
         ' positive for the Ref states but never produces a reversal.
-        Dim LastVelocitySign As Integer = CInt(Sign(PipeObj(Pipe).VelSecOld(Sec)))
+        Dim LastVelocitySign As Integer = Sign(PipeObj(Pipe).VelSecOld(Sec))
 
         ' The pressure direction flips between ends. At section 0 a pressure above mvarWaveCM
         ' means inflow, while at the far end a pressure below mvarWaveCP means outflow. Likewise a

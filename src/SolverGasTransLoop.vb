@@ -1393,7 +1393,7 @@ Module SolverGasTransLoop
 
         If CheckpointIsActive Then
             ' Resumes with the step after the one saved in the checkpoint.
-            startingTimeStep = CInt(GlobalDeclarations.Checkpoint.AnalysisData.CurrentStep + 1)
+            startingTimeStep = GlobalDeclarations.Checkpoint.AnalysisData.CurrentStep + 1
             ' If the checkpoint file is to be appended to the OUT file of a previous run
             If GlobalDeclarations.CheckpointAppendMode Then
                 ' In append mode the last step counts from StartTimeSeconds, rounded to the

@@ -180,7 +180,7 @@ Partial Friend Class TransientOutputFile
                 ' ViscosityVal is a scratch Single in this method. It holds density here, and
                 ' pressures and flows further down.
                 ViscosityVal = CurrentPipeRef.Rho
-                FilePut(OutFileNum, CSng(ViscosityVal)) 'Fluid density
+                FilePut(OutFileNum, ViscosityVal) 'Fluid density
                 FilePut(OutFileNum, CSng(CurrentPipeRef.Area(GlobalDeclarations.diaChangeEnum.diaSolverReduced))) 'Cross sectional area
                 FilePut(OutFileNum, CSng(CurrentPipeRef.HToP)) 'Friction loss factor
                 ' Tags and counts are stored as Single, which holds whole numbers exactly only up
@@ -245,7 +245,7 @@ Partial Friend Class TransientOutputFile
                     Case GlobalDeclarations.JunctionTypeEnum.jOrifice
                         If SolveMod.Is_Exit_Type(CurrentJctIndexCount) = True Then
                             ViscosityVal = Junction_Mod.ConvertExitValueToPressure(CurrentJctIndexCount, CType(CurrentJctRef.JOrifice.BackPressureType, GlobalDeclarations.PressureTypeEnum), CurrentJctRef.JOrifice.BackPressure, CurrentJctRef.JOrifice.BackPressureUnits, 2)
-                            FilePut(OutFileNum, CSng(ViscosityVal))
+                            FilePut(OutFileNum, ViscosityVal)
                         Else
                             FilePut(OutFileNum, CSng(0))
                         End If
@@ -254,7 +254,7 @@ Partial Friend Class TransientOutputFile
                         FilePut(OutFileNum, CSng(CurrentJctRef.JPump.RatedSpeed))
                         If SolveMod.Is_Exit_Type(CurrentJctIndexCount) = True Then
                             ViscosityVal = Junction_Mod.ConvertExitValueToPressure(CurrentJctIndexCount, CType(CType(CurrentJctRef.JPump, Pump_Cls).SubmergedPumpSurfaceType, GlobalDeclarations.PressureTypeEnum), CType(CurrentJctRef.JPump, Pump_Cls).SubmergedPumpPressure, CType(CurrentJctRef.JPump, Pump_Cls).SubmergedPumpPressureUnits, 1)
-                            FilePut(OutFileNum, CSng(ViscosityVal)) 'Pressure on an exit node
+                            FilePut(OutFileNum, ViscosityVal) 'Pressure on an exit node
                         Else
                             FilePut(OutFileNum, CSng(0)) 'Pressure on an exit node
                         End If
@@ -267,7 +267,7 @@ Partial Friend Class TransientOutputFile
                                 Else
                                     ViscosityVal = PumpConfigRef.AORHighFlowFullSpeed * Units_Mod.Convert_To_lbm_s(PumpConfigRef.AORFlowUnits)
                                 End If
-                                FilePut(OutFileNum, CSng(ViscosityVal))
+                                FilePut(OutFileNum, ViscosityVal)
                             Else
                                 ' -1 marks an AOR flow with no units. When there is no current
                                 ' config, the Else branch writes -1 for all four limits.
@@ -279,7 +279,7 @@ Partial Friend Class TransientOutputFile
                                 Else
                                     ViscosityVal = PumpConfigRef.AORLowFlowFullSpeed * Units_Mod.Convert_To_lbm_s(PumpConfigRef.AORFlowUnits)
                                 End If
-                                FilePut(OutFileNum, CSng(ViscosityVal))
+                                FilePut(OutFileNum, ViscosityVal)
                             Else
                                 FilePut(OutFileNum, CSng(-1))
                             End If
@@ -307,7 +307,7 @@ Partial Friend Class TransientOutputFile
                         TotalInputRecLength = TotalInputRecLength + 2
                     Case GlobalDeclarations.JunctionTypeEnum.jSpray
                         ViscosityVal = Junction_Mod.ConvertExitValueToPressure(CurrentJctIndexCount, CType(CType(CurrentJctRef.JSpray, SprayHead_Cls).ExitPressureType, GlobalDeclarations.PressureTypeEnum), CType(CurrentJctRef.JSpray, SprayHead_Cls).ExitPressure, CType(CurrentJctRef.JSpray, SprayHead_Cls).ExitPressureUnits, 2)
-                        FilePut(OutFileNum, CSng(ViscosityVal))
+                        FilePut(OutFileNum, ViscosityVal)
                         TotalInputRecLength = TotalInputRecLength + 1
                     Case GlobalDeclarations.JunctionTypeEnum.jTank
                         FilePut(OutFileNum, CSng(CType(CurrentJctRef.JTank, Tank_Cls).BottomTankElevationFt)) 'Elevation of bottom of tank
@@ -315,7 +315,7 @@ Partial Friend Class TransientOutputFile
                     Case GlobalDeclarations.JunctionTypeEnum.jValve
                         If SolveMod.Is_Exit_Type(CurrentJctIndexCount) = True Then
                             ViscosityVal = Junction_Mod.ConvertExitValueToPressure(CurrentJctIndexCount, CType(CurrentJctRef.JValve.BackPressureType, GlobalDeclarations.PressureTypeEnum), CurrentJctRef.JValve.BackPressure, CurrentJctRef.JValve.BackPressureUnits, 2)
-                            FilePut(OutFileNum, CSng(ViscosityVal))
+                            FilePut(OutFileNum, ViscosityVal)
                         Else
                             FilePut(OutFileNum, CSng(0))
                         End If

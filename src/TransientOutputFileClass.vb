@@ -239,7 +239,7 @@ Partial Friend Class TransientOutputFile
                         PureFluidID(i) = CommonNumbers.CLong(RecNumStr)
                     End If
                 Next i
-                TotalRecsRead = TotalRecsRead + CInt(NumPureFluidsInFile) * PureFluidIDSplitCount
+                TotalRecsRead = TotalRecsRead + NumPureFluidsInFile * PureFluidIDSplitCount
             ElseIf FileFluidSource = FluidIRLib.FluidSources.ThermoFluids Then
                 ' A ThermoFluids ID is stored as three records, which MakeFluidIRFromStrings
                 ' joins. Example: fluid 2 is read from TotalRecsRead + 4, 5 and 6.
@@ -261,7 +261,7 @@ Partial Friend Class TransientOutputFile
                         PureFluidID(i) = MakeFluidIRFromStrings(ss1, ss2, ss3)
                     End If
                 Next i
-                TotalRecsRead = TotalRecsRead + CInt(NumPureFluidsInFile) * PureFluidIDSplitCount
+                TotalRecsRead = TotalRecsRead + NumPureFluidsInFile * PureFluidIDSplitCount
             End If
 
             'get fluid dependent parameter order

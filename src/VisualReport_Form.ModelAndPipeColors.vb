@@ -328,7 +328,7 @@ Partial Friend Class VisualReport_Form
                 Percent = 0
                 For I As Integer = 0 To (NumPts - 1)
                     Vals(I) = TransOutFile.GetMaxMinTransWHSummaryValue(Graphics.VisualOutput.AnimateParameter, PipeObj(PipeIndex).Number, I, MaxOrMin, Graphics.VisualOutput.AnimateParameterUnits, False)
-                    Colors(I) = SelectColorFromSpectrum(CType(FORMVisual.PipeAnimationColors, Color()), _
+                    Colors(I) = SelectColorFromSpectrum(FORMVisual.PipeAnimationColors, _
                                                         Vals(I), Graphics.VisualOutput.AnimateScaleMin, _
                                                         Graphics.VisualOutput.AnimateScaleMax)
                     PercentsNorm(I) = Percent
