@@ -280,7 +280,7 @@ Public Class AS_Sectioning_xStreamUC
                             ChempakInitialize(1, SystemData.NumberOfProjectFluids, Nothing)
                             Dim ChempakError As Integer
                             With FluidData
-                                .FluidRg = 1.9858532979618 / Chempak.RENVEVIAGetChempakPropertyPT(9, w, MaxTemp, 0, ChempakError, 0, True, 1)
+                                .FluidRg = GasProperties_Mod.UniversalGasConstant / Chempak.RENVEVIAGetChempakPropertyPT(9, w, MaxTemp, 0, ChempakError, 0, True, 1)
                             End With
                             SetupSolverOnlyArrays_Arrow(False)
 
@@ -307,7 +307,7 @@ Public Class AS_Sectioning_xStreamUC
                             ElseIf ComponentData.SystemData.FractionUnitsType = 2 Then
                                 RefProp.WMOLdll(ComponentData.SystemData.ProjectFluid(1).RefPropComposition(0), XMOLE)
                             End If
-                            FluidData.FluidRg = 1.9858532979618 / XMOLE
+                            FluidData.FluidRg = GasProperties_Mod.UniversalGasConstant / XMOLE
 
                             'Setup RefProp for Heat Transfer stuff - Non flow related, like getting the diameter, wall properties and fluid temp parameters,
                             'along with insulation and ground values too.
@@ -323,7 +323,7 @@ Public Class AS_Sectioning_xStreamUC
                         Case Is = 1, DataFluidModel.XStream       ' GasDyn, the program's own gas model
                             SetupTPLimits()
                             SetupSolverOnlyArrays_Arrow(False)
-                            FluidData.FluidRg = 1.9858532979618 / ComponentData.SystemData.ProjectFluid(1).MolecularWeight
+                            FluidData.FluidRg = GasProperties_Mod.UniversalGasConstant / ComponentData.SystemData.ProjectFluid(1).MolecularWeight
                     End Select
 
                     FluidData.FluidInitialized = True

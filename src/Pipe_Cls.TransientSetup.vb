@@ -441,7 +441,7 @@ Partial Friend Class Pipe_Cls
             ' For gamma = 1.4 and Mach 0.5, the factor is 1 + 0.2 * 0.25 = 1.05.
             mvarTStagSecNew(XSec) = mvarTStaticSecNew(XSec) * (1 + ((mvarGammaSecNew(XSec) - 1.0) * (mvarMachSecNew(XSec) ^ 2) / 2))
             ' Add KE Sp Enthalpy to Sp Enthalpy to get Sp Enthalpy Stag
-            mvarEnthalpyStagSecNew(XSec) = mvarEnthalpyStaticSecNew(XSec) + 0.5 * mvarVelSecNew(XSec) ^ 2 / 25036.849038259825
+            mvarEnthalpyStagSecNew(XSec) = mvarEnthalpyStaticSecNew(XSec) + 0.5 * mvarVelSecNew(XSec) ^ 2 / GasProperties_Mod.GcJ
             mvarRhoStagSecNew(XSec) = mvarRhoStaticSecNew(XSec) * (1 + (mvarGammaSecNew(XSec) - 1.0) * mvarMachSecNew(XSec) ^ 2 / 2.0) ^ (1.0 / mvarGammaSecNew(XSec))
             ' The second argument is mass flow, density times velocity times the reduced flow
             ' area.

@@ -590,7 +590,7 @@ Module SolverGasTransFluidProperties
                             'if the state model is tables, we need to use the compressibility factor instead
                             Dim RgTable As Double = GlobalDeclarations.PipeObj(Index).OutputRg(1)
                             ' The first guess treats Z as 1.
-                            Dim TRankine As Double = Pressure_psia / (Density_lbmft3 * RgTable * 5.40395279239963)
+                            Dim TRankine As Double = Pressure_psia / (Density_lbmft3 * RgTable * GasProperties_Mod.PsiaPerBtuFt3)
                             Dim BetaSolve As Double = 0.0
                             Dim ErrorTol As Double = 0.000001
                             Dim dampening As Double = 0.5
@@ -602,10 +602,10 @@ Module SolverGasTransFluidProperties
                             For x As Integer = 1 To 100
                                 SolveMod.SolverError = SolverErrorEnum.NO_ERRORS 'make sure we start fresh
                                 ' Fixed-point solve of T = P / (rho * Rg * Z(T) *
-                                ' 5.40395279239963), with the previous T fed into Z. Each pass
+                                ' PsiaPerBtuFt3), with the previous T fed into Z. Each pass
                                 ' clears the solver error first, so a flag left by an earlier pass
                                 ' or call is not read as this pass failing.
-                                BetaSolve = Pressure_psia / (Density_lbmft3 * RgTable * SOLVMOD2.Z(Convert.ToInt16(Index), Pressure_psia, TRankine, 1) * 5.40395279239963)
+                                BetaSolve = Pressure_psia / (Density_lbmft3 * RgTable * SOLVMOD2.Z(Convert.ToInt16(Index), Pressure_psia, TRankine, 1) * GasProperties_Mod.PsiaPerBtuFt3)
                                 If FatalSolverErrorExists() Then
                                     ' A fatal error from the Z lookup is handled by doubling the
                                     ' guess and retrying, so recovery only ever moves T upward.

@@ -280,7 +280,7 @@ Partial Friend Class TransientOutputFile
                             ' The shaft work comes from the slot after the stored speed value.
                             FileGet(OutFileNum, WS, rtn + 1)
                         End If
-                        Dim pumpSpeed! = GetJctSpecInputData(JctIndex, jctspecinputdataEnum.jctspecdatainputGasAccumTankVol)
+                        Dim pumpSpeed! = GetJctSpecInputData(JctIndex, jctspecinputdataEnum.jctspecdatainputPumpRatedSpeed)
                         ' The 2 * pi / 60 factor turns rev/min into rad/s, so 1800 rev/min becomes
                         ' about 188.5 rad/s. A stored value of 0 returns 0 instead of dividing by
                         ' zero.
