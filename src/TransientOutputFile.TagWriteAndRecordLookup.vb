@@ -629,7 +629,10 @@ Partial Friend Class TransientOutputFile
         ElseIf timeStepStart >= 0 And timeStepEnd >= 0 Then
             NumSteps = timeStepEnd - timeStepStart + 1
         Else
-            NumSteps = GetNearestTimeStepInFile(timeEnd) - GetNearestTimeStepInFile(timeStart) + 1
+            ' The steps nearest the times are passed back through the ByRef step parameters.
+            timeStepStart = GetNearestTimeStepInFile(timeStart)
+            timeStepEnd = GetNearestTimeStepInFile(timeEnd)
+            NumSteps = timeStepEnd - timeStepStart + 1
         End If
 
         ' Returns 0 when the range is empty or reversed.

@@ -141,6 +141,11 @@ Public Class OutputFileTests
 
         Assert.Equal(Pressure(1, 2, Steps), TransOutFile.GetMaxMinTransWHSummaryValue(transFilePipeEnum.transFilePipePressureStatic, 1, 2, MaxMinEnum.MaxFlag, "None", True))
         Assert.Equal(Steps * Dt, TransOutFile.GetMaxMinXStreamSummaryValueTime(transFilePipeEnum.transFilePipePressureStatic, 1, 2, MaxMinEnum.MaxFlag, "None", True))
+        ' A time range alone picks its steps. Axial points are kept for the start only, so steps 1
+        ' to 3 hold none.
+        Dim FirstStep As Integer = -1, LastStep As Integer = -1
+        Assert.Equal(0F, TransOutFile.GetMaxMinAxialPointValue(1, GraphProfileEnum.GraphProfilePressureStatic, 1, MaxMinEnum.MaxFlag, False, Dt, Steps * Dt, FirstStep, LastStep))
+        Assert.Equal({1, Steps}, {FirstStep, LastStep})
 
         TransOutFile.GetRangeJunctionXStreamValues(transJctOutEnum.transJctOutValveCv, 20, NumPoints, Values, , , 0, Steps, , True)
         Assert.Equal(New Single() {0, 170, 160, 150, 140}, Values)
