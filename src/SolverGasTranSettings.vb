@@ -1175,6 +1175,8 @@ Friend Class SolverGasTranSettings
                 Return MinSectionsInShortestPipe
             Case GasTransSettingParamID.AutoSectionEnabled
                 Return If(ShowAdvancedOptions, AutomaticSectioningEnabled, "N/A")
+            Case GasTransSettingParamID.EstMaxTemp
+                Return EstimatedMaxTempRankine & " deg. R"
             Case GasTransSettingParamID.EstMaxMach
                 Return EstimatedMaxMachNumber
             Case GasTransSettingParamID.AdvancedParamsGeneral

@@ -37,4 +37,10 @@ Public Class SolverGasTranSettingsTests
         Assert.Equal("0.5", Differences.Values.Single)
     End Sub
 
+    <Fact>
+    Public Sub TheSectioningRowsShowTheEstimatedMaximumTemperature()
+        Dim Settings As New SolverGasTranSettings With {.EstimatedMaxTempRankine = 600}
+        Assert.Equal("600 deg. R", Settings.GetGasTranSettingParameterValue(SolverGasTranSettings.GasTransSettingParamID.EstMaxTemp))
+    End Sub
+
 End Class
