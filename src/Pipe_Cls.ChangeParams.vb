@@ -808,7 +808,7 @@ UnitError2:
 					' Unlike the outside coefficient, the inside coefficient is also open to
 					' the U_Specified model.
 					Case Is = HT.Convection, HT.CalcHeatFluxWithConv, HT.CalcHeatFluxWithConvSimple, HT.U_Specified
-						If UnitsExist(U_Units) AndAlso HTResistance(ThermalResistanceEnum.Outside).ConductivitySourceType = ConvocationSourceBasis.Specified Then
+						If UnitsExist(U_Units) AndAlso HTResistance(ThermalResistanceEnum.Inside).ConductivitySourceType = ConvocationSourceBasis.Specified Then
 							TempSingle = HTResistance(ThermalResistanceEnum.Inside).ConvectionCoeff
 							' Make change and check for error
 							ChangeSingleValue(ChangeCode, NewSingleParam, TempSingle, ChangeObjErr)

@@ -177,6 +177,22 @@ Public Class PipeTests
     End Sub
 
     <Fact>
+    Public Sub InsideConvectionCoefficientChangesOnlyWhenTheInsideLayerIsSpecified()
+        Dim P = AddPipe(1)
+        P.HeatTransferModel = GlobalDeclarations.HT.Convection
+        P.HTResistance(1).ConductivitySourceType = 0
+        P.HTResistance(6).ConductivitySourceType = 1
+        Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeUserIntConvectionCoeff, ComponentData.ChangeCodeEnum.chngSet, 4, 0, ""))
+        Assert.Equal(4.0!, P.HTResistance(1).ConvectionCoeff)
+
+        ' A calculated inside layer holds a model selector, which the change must not overwrite.
+        P.HTResistance(1).ConductivitySourceType = 1 : P.HTResistance(1).ConvectionCoeff = 1
+        P.HTResistance(6).ConductivitySourceType = 0
+        Assert.Equal(ChangeObjErrorEnum.chngerrParamConflict, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeUserIntConvectionCoeff, ComponentData.ChangeCodeEnum.chngSet, 4, 0, ""))
+        Assert.Equal(1.0!, P.HTResistance(1).ConvectionCoeff)
+    End Sub
+
+    <Fact>
     Public Sub RenumberingMovesTheJunctionReferencesAndRenamingKeepsTheName()
         Dim P = AddPipe(1)
         Dim Up = AddJunction(10, 0), Down = AddJunction(20, 0)
