@@ -937,9 +937,11 @@ Module ComponentData
             Return 0
         End Function
 
-        ''' <summary>The category of loss ID RefID; user defined when the library has no such item.</summary>
+        ''' <summary>The category of loss ID RefID; general for ID 800 (a miscellaneous loss), user defined
+        ''' for another ID the library has no item for.</summary>
         Friend Function GetAddLossCatFromRef(ByVal RefID As Integer) As FittingLossItem.addlossCatEnum
             Dim Index As Integer = GetAddLossIndex(RefID)
+            If RefID = 800 Then Return FittingLossItem.addlossCatEnum.addlossCatGeneral
             If Index = 0 Then Return FittingLossItem.addlossCatEnum.addlossCatUserDefined
             Return mItems(Index).Category
         End Function

@@ -466,10 +466,10 @@ Partial Friend Class Pipe_Cls
 								' CDecimalWrite. It is then parsed back so that AddLossObj
 								' matches the string.
 								PipeLossString = ToSTR(800) & ":1:" _
-												& CDecimalWrite(ToSTR(NewSingleParam)) & ":-1"
+												& CDecimalWrite(ToSTR(TempSingle)) & ":-1"
 							End If
 							AddLossObj.ParseLossString(PipeLossString, False)
-							Losses = NewSingleParam
+							Losses = TempSingle
 						Else
 							ChangeObjErr = ChangeObjErrorEnum.chngerrParamValueInvalid
 						End If

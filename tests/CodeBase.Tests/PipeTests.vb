@@ -177,6 +177,19 @@ Public Class PipeTests
     End Sub
 
     <Fact>
+    Public Sub SpecifiedLossCanBeChangedAgainBySetIncrementAndScale()
+        Dim P = AddPipe(1)
+        Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeSpecifiedLoss, ComponentData.ChangeCodeEnum.chngSet, 2, 0, ""))
+        Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeSpecifiedLoss, ComponentData.ChangeCodeEnum.chngSet, 3, 0, ""))
+        Assert.Equal(3.0!, P.Losses)
+        Assert.Equal("800:1:3:-1", P.PipeLossString)
+        Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeSpecifiedLoss, ComponentData.ChangeCodeEnum.chngIncrement, 0.5, 0, ""))
+        Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeSpecifiedLoss, ComponentData.ChangeCodeEnum.chngScale, 2, 0, ""))
+        Assert.Equal(7.0!, P.Losses)
+        Assert.Equal("800:1:7:-1", P.PipeLossString)
+    End Sub
+
+    <Fact>
     Public Sub InsideConvectionCoefficientChangesOnlyWhenTheInsideLayerIsSpecified()
         Dim P = AddPipe(1)
         P.HeatTransferModel = GlobalDeclarations.HT.Convection
