@@ -437,7 +437,7 @@ Partial Friend Class Pipe_Cls
             ' stagnation value below.
             mvarMachSecNew(XSec) = mvarVelSecNew(XSec) / mvarSonicVelStaticSecNew(XSec)
 
-            mvarPStagSecNew(XSec) = mvarPStaticSecNew(XSec) * (1 + (mvarGammaSecNew(XSec) - 1.0) * mvarMachSecNew(XSec) ^ 2 / 2.0) ^ ((mvarGammaSecNew(XSec) - 1.0) / mvarGammaSecNew(XSec))
+            mvarPStagSecNew(XSec) = mvarPStaticSecNew(XSec) * (1 + (mvarGammaSecNew(XSec) - 1.0) * mvarMachSecNew(XSec) ^ 2 / 2.0) ^ (mvarGammaSecNew(XSec) / (mvarGammaSecNew(XSec) - 1.0))
             ' For gamma = 1.4 and Mach 0.5, the factor is 1 + 0.2 * 0.25 = 1.05.
             mvarTStagSecNew(XSec) = mvarTStaticSecNew(XSec) * (1 + ((mvarGammaSecNew(XSec) - 1.0) * (mvarMachSecNew(XSec) ^ 2) / 2))
             ' Add KE Sp Enthalpy to Sp Enthalpy to get Sp Enthalpy Stag

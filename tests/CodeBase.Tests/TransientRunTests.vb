@@ -429,6 +429,9 @@ Public Class TransientRunTests
         Assert.Equal(97, History(transFilePipeEnum.transFilePipePressureStatic, 2, 5)(1), 3)
         Assert.Equal(20, History(transFilePipeEnum.transFilePipeVelocity, 2, 5)(1), 3)
         Assert.Equal(540, History(transFilePipeEnum.transFilePipeTemperature, 2, 5)(1), 2)
+        ' Set up again from the same values, the pipe's stagnation state is the one the file gives at time 0.
+        PipeObj(2).SetupTransientData_XStream(False)
+        Assert.Equal(History(transFilePipeEnum.transFilePipePressureStag, 2, 5)(1), PipeObj(2).PStagSecNew(5), 0.001)
     End Sub
 
     <Theory>
