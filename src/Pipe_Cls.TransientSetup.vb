@@ -442,7 +442,7 @@ Partial Friend Class Pipe_Cls
             mvarTStagSecNew(XSec) = mvarTStaticSecNew(XSec) * (1 + ((mvarGammaSecNew(XSec) - 1.0) * (mvarMachSecNew(XSec) ^ 2) / 2))
             ' Add KE Sp Enthalpy to Sp Enthalpy to get Sp Enthalpy Stag
             mvarEnthalpyStagSecNew(XSec) = mvarEnthalpyStaticSecNew(XSec) + 0.5 * mvarVelSecNew(XSec) ^ 2 / GasProperties_Mod.GcJ
-            mvarRhoStagSecNew(XSec) = mvarRhoStaticSecNew(XSec) * (1 + (mvarGammaSecNew(XSec) - 1.0) * mvarMachSecNew(XSec) ^ 2 / 2.0) ^ (1.0 / mvarGammaSecNew(XSec))
+            mvarRhoStagSecNew(XSec) = mvarRhoStaticSecNew(XSec) * (1 + (mvarGammaSecNew(XSec) - 1.0) * mvarMachSecNew(XSec) ^ 2 / 2.0) ^ (1.0 / (mvarGammaSecNew(XSec) - 1.0))
             ' The second argument is mass flow, density times velocity times the reduced flow
             ' area.
             mvarREUpSecNew(XSec) = SOLVMOD2.Re_Arrow(PipeIndex, mvarRhoStaticSecNew(XSec) * mvarVelSecNew(XSec) * Area(diaChangeEnum.diaSolverReduced), mvarTStaticSecNew(XSec), mvarPStaticSecNew(XSec), False, False, 0, 0, 0, 0)

@@ -432,6 +432,7 @@ Public Class TransientRunTests
         ' Set up again from the same values, the pipe's stagnation state is the one the file gives at time 0.
         PipeObj(2).SetupTransientData_XStream(False)
         Assert.Equal(History(transFilePipeEnum.transFilePipePressureStag, 2, 5)(1), PipeObj(2).PStagSecNew(5), 0.001)
+        Assert.Equal(History(transFilePipeEnum.transFilePipeDensityStag, 2, 5)(1), PipeObj(2).RhoStagSecNew(5), 0.000001)
     End Sub
 
     <Theory>
