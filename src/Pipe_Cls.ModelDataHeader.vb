@@ -58,9 +58,9 @@ Partial Friend Class Pipe_Cls
             For i = 1 To mvarNumMDParameters
 
                 'check if more columns needed
-                If D >= .Cols - 3 Then
-                    ' Growth happens in steps of 35 once D reaches Cols - 3, checked before each
-                    ' parameter. Example: with Cols = 40, D = 36 passes unchanged and D = 37 makes
+                If D >= .Cols - 4 Then
+                    ' Growth happens in steps of 35 once D reaches Cols - 4, checked before each
+                    ' parameter. Example: with Cols = 40, D = 35 passes unchanged and D = 36 makes
                     ' Cols 75. The final trim removes whatever was not used, so the step size only
                     ' affects how often the grid is resized.
                     .Cols = .Cols + 35

@@ -249,6 +249,15 @@ Public Class PipeTests
             Assert.True("Name" = CStr(Grid.Cell(CellPropertySettings.flexcpText, 0, Grid.Cols - 1)), "header of column " & Key)
             Assert.True("Probe" = CStr(Grid.Cell(CellPropertySettings.flexcpText, 1, Grid.Cols - 1)), "row of column " & Key)
         Next
+        ' Six columns and then the four of soil conductivity fill a new grid's ten columns and one more.
+        GlobalDeclarations.GeneralPipeDataObj.ClearAllMDParams()
+        For Each Key In {7, 11, 1, 143}
+            GlobalDeclarations.GeneralPipeDataObj.SetMDParam(Key, True)
+        Next
+        P.TransferMDSettings()
+        Dim Full As New AFTGrid With {.Rows = 1}
+        P.LoadMDHeader(Full)
+        Assert.Equal("Buried Pipe" & vbNewLine & "Depth Units", CStr(Full.Cell(CellPropertySettings.flexcpText, 0, 10)))
     End Sub
 
     <Fact>
