@@ -897,11 +897,12 @@ Partial Module SolverGasTransCalc
         'Do sonic choking test.
         If TransientSolverError Then Exit Sub
 
-        ' When the sonic test reports choking, Cv and XT are recomputed from the iterated mass
-        ' flow, so the stored values reflect the choked state.
+        ' When the sonic test reports choking, Cv and XT are recomputed from the mass flow of the
+        ' choked inflow state, so the stored values reflect the choked state.
         If chokeStat Then
 
             'update to the most choked condition available
+            massFlow = upRho * upVel * PipeObj(iPipeNum).Area(diaChangeEnum.diaSolverReduced)
             finalCV = Get_ControlValveCvFromFlow(upPressure, upRho, massFlow, dnPressure, iPipeNum, iCellNum, jct)
             finalXT = Get_ControlValveXTFromCv(finalCV, jct)
         End If

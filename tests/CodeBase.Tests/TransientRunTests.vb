@@ -540,6 +540,18 @@ Public Class TransientRunTests
         Assert.InRange(PipeObj(2).FlowUpSecNew(0), NoBore * 0.99999, NoBore * 1.00001)
     End Sub
 
+    <Fact>
+    Public Sub AChokedFullyOpenControlValveKeepsTheCvOfItsFlow()
+        BuildJunctionModel("ControlValve")
+        ' Fully open (Cv 5000) into a 12 in pipe at 15 psia: the flow chokes at pipe 1's outlet.
+        JctObj(2).JControlValve.FullyOpenCV = 5000
+        JctObj(3).JPresKnown.Pressure = 15 : JctObj(3).JPresKnown.PressureSolver = 15
+        PipeObj(2).ID = 12 : PipeObj(2).UpdatePipeOnMSTAndIDChange()
+        RunFromMenu()
+        Assert.True(JctObj(2).TransientChoked)
+        Assert.InRange(JctObj(2).JControlValve.LastCv, 1, 5000)
+    End Sub
+
     ''' <summary>File > Save and File > Open of the built model, so the run reads it from its file.</summary>
     Private Shared Sub SaveAndReopen(ByVal Name As String)
         Dim ModelFile As String = IO.Path.Combine(OutDir, Name & ".xstm")
