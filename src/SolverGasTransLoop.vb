@@ -328,6 +328,10 @@ Module SolverGasTransLoop
             ForceSetManager.CheckandUpdatePipeOutputStations()
         End If
 
+        ' An invalid grid or force set halts the run here, before SetupTransientInput clears
+        ' the error code.
+        If TransientSolverError <> SolverErrorEnum.NO_ERRORS Then Exit Sub
+
         For jct As Integer = 1 To MaxJctIndex
             If JctObj(jct).JctSupportsTransientDataInOutfile() Then
                 JctObj(jct).TransientOutput = -1

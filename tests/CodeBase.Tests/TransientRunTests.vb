@@ -473,6 +473,15 @@ Public Class TransientRunTests
         TestModel.WatchMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
         Assert.Equal(SolutionStageEnum.SolutionError, SolutionStage)
         Assert.StartsWith("Error occurred while running Transient Solver.", Assert.Single(TestModel.Shown))
+        ' So does a force set on a pipe the model does not have.
+        Using New TestModel
+            BuildModelA(0.04F, 10)
+            ForceSetManager = New ForceSetManager_Cls
+            ForceSetManager.AddForceSet(New ForceSet With {.FromPipeTag = 1, .ToPipeTag = 9})
+            TestModel.WatchMessageBoxes(AddressOf RunTransient_Mod.RunTransientFromMenu)
+            Assert.Equal(SolutionStageEnum.SolutionError, SolutionStage)
+            Assert.StartsWith("Error occurred while running Transient Solver.", TestModel.Shown.Last())
+        End Using
     End Sub
 
 #End Region
