@@ -439,7 +439,7 @@ Friend Sub JctCalc_Orifice(jct As Integer, CurrentTime As Single)
             End If
           Else
             ' When the stored value is not positive, the sonic area is computed from the product
-            ' of the pressure slot, that value and the reduced pipe area, evaluated at the orifice
+            ' of the density slot, that value and the reduced pipe area, evaluated at the orifice
             ' stagnation conditions.
             If Not Cd = 0 Then
               If (Xstream_SonicArea(DummyGasVelStaticPress_Solver * DummyGasVelDensitySolverOld * PipeObj(UpPipeIndex).Area(diaChangeEnum.diaSolverReduced), StagnationPressure, StagnationTemperature, PipeObj(UpPipeIndex).Area(diaChangeEnum.diaSolverReduced))) > Cd Then
