@@ -2893,14 +2893,16 @@ Friend Class GraphTransient
                 Dim MaxVal As Double
                 ' From here on, MinYAxis holds the upper end of the axis and MaxYAxis the
                 ' lower end: MaxVal takes MinYAxis and MinVal takes MaxYAxis. When the lower
-                ' end is at or above zero, the tick spacing is the span divided by xtics.
-                ' Example: upper 400, lower 300 and xtics 4 give a spacing of 25.
-                If MaxYAxis >= 0 Then
+                ' end is at or above zero, or the upper end at or below it, the tick spacing is
+                ' the span divided by xtics. Example: upper 400, lower 300 and xtics 4 give a
+                ' spacing of 25; upper 0, lower -400 and xtics 8 give 50.
+                If MaxYAxis >= 0 Or MinYAxis <= 0 Then
                     Increment = (MinYAxis - MaxYAxis) / xtics 'Increment is changed to xtics to control graph
                     MaxVal = MinYAxis
                     MinVal = (MaxYAxis)
                 Else
-                    ' With a negative lower end, the spacing comes from the upper end alone.
+                    ' With a negative lower end and a positive upper end, the spacing comes
+                    ' from the upper end alone.
                     ' The lower bound then becomes the first multiple of that spacing, trying
                     ' up to ten, whose size passes the lower end's magnitude, so zero falls on
                     ' a tick. Example: upper 400 and xtics 8 give 50, and for a lower end of

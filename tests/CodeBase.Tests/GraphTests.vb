@@ -59,6 +59,20 @@ Public Class GraphTests
         Assert.Equal(1500.0, Steady.Points.Last.NumericalArgument, 2)
     End Sub
 
+    ''' <summary>Only the chart's points set the scale here (no gradeline paths).</summary>
+    <Theory>
+    <InlineData(0.0, -347.0, 0.0, -400.0)>
+    <InlineData(-310.0, -347.0, -300.0, -400.0)>
+    Public Sub ScaleOfValuesAtOrBelowZeroSpansThem(ByVal High As Double, ByVal Low As Double, ByVal Top As Double, ByVal Bottom As Double)
+        Graph.GRA_Data.Series.Clear()
+        Dim Line As New Series("Line")
+        Line.Points.Add(New SeriesPoint(0, High)) : Line.Points.Add(New SeriesPoint(1, Low))
+        Graph.GRA_Data.Series.Add(Line)
+        Graph.GraphGrTransObj.SetupMaxMinScale(Graph.GRA_Data, ProfilePlotTypeEnum.pDS_PlotGradeline)
+        Assert.Equal(Top, CDbl(Graph.GraphAxisY.WholeRange.MaxValue), 6)
+        Assert.Equal(Bottom, CDbl(Graph.GraphAxisY.WholeRange.MinValue), 6)
+    End Sub
+
     <Fact>
     Public Sub MassFlowLinesReadTheStoredFlowNotAnotherRecord()
         ' The file stores one flow per section: the max line is the file's mass-flow summary and
