@@ -2976,18 +2976,17 @@ Friend Class GraphTransient
 
                     If yplots = 1 Then
                         FirstYAxis = 1
-                        ' Rows 1 to NumProfilePlots belong to the first axis and rows
-                        ' NumProfilePlots + 1 to 2 * NumProfilePlots to the second. With a Y2
-                        ' axis, the first pass scans both halves. ProfileFlowPathIndexForPlot
-                        ' returns 0 for indices above NumProfilePlots, so the upper half reads
-                        ' flow path 0.
+                        ' With a Y2 axis, the first pass runs on to 2 * NumProfilePlots.
+                        ' ProfileFlowPathIndexForPlot returns 0 for indices above
+                        ' NumProfilePlots, so that upper half reads flow path 0.
                         If numYPlots = 1 Then LastYAxis = NumProfilePlots Else LastYAxis = NumProfilePlots + NumProfilePlots
                         OutputParameterEnum0 = OutputParameter
                         FactorY0 = FactorY
                         OffSeT0 = OffSetY
                     Else
-                        FirstYAxis = NumProfilePlots + 1
-                        LastYAxis = NumProfilePlots + NumProfilePlots
+                        ' The second axis plots the same flow paths, 1 to NumProfilePlots.
+                        FirstYAxis = 1
+                        LastYAxis = NumProfilePlots
                         OutputParameterEnum0 = OutputParameterY2
                         FactorY0 = mvarFactorYY2
                         OffSeT0 = mvarOffSetYY2

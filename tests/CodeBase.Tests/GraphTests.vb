@@ -39,6 +39,11 @@ Public Class GraphTests
         Assert.All(Lines("Design alert max").Points, Sub(P) Assert.Equal(150.0, P.Values(0), 3))
         Assert.All(Lines("Design alert min").Points, Sub(P) Assert.Equal(20.0, P.Values(0), 3))
         Assert.True(CDbl(Graph.GraphAxisY.WholeRange.MaxValue) >= 150 And CDbl(Graph.GraphAxisY.WholeRange.MinValue) <= 20)
+        ' A second axis of the same parameter along the same path has the same extrema.
+        Graph.GraphGrTransObj.SetupGraph(transFilePipeEnum.transFilePipePressureStatic, "feet", "psia", True)
+        Graph.GraphGrTransObj.SetupMaxMinVals(ProfilePlotTypeEnum.pDS_PlotProfile)
+        Assert.Equal(Summary, Graph.GraphGrTransObj.Y2Max, 3)
+        Assert.Equal(Graph.GraphGrTransObj.YMin, Graph.GraphGrTransObj.Y2Min, 3)
         ' The junctions along the path are labelled where the pipes meet.
         Assert.Equal({0.0F, 1000.0F, 1500.0F}, Graph.JunctionLabels.Select(Function(L) L.XValue).OrderBy(Function(X) X).ToArray)
     End Sub
