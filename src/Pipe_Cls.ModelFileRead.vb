@@ -345,7 +345,7 @@ Partial Friend Class Pipe_Cls
                     End If
             End Select
 
-            If CommonStrings.EmptyString(tmpStr) Then
+            If CommonStrings.EmptyString(tmpStr) OrElse tmpStr = "None" Then
                 PipeLossString = ""
             Else
                 PipeLossString = tmpStr

@@ -179,6 +179,8 @@ Public Class PipeTests
     <Fact>
     Public Sub SpecifiedLossCanBeChangedAgainBySetIncrementAndScale()
         Dim P = AddPipe(1)
+        ' A pipe without losses, as its record reads back from a model file.
+        P.ParseData(P.BuildData())
         Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeSpecifiedLoss, ComponentData.ChangeCodeEnum.chngSet, 2, 0, ""))
         Assert.Equal(ChangeObjErrorEnum.chngerrNone, P.ChangePipeParams(ComponentData.ChangeParamsEnum.prmPipeSpecifiedLoss, ComponentData.ChangeCodeEnum.chngSet, 3, 0, ""))
         Assert.Equal(3.0!, P.Losses)
