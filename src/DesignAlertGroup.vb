@@ -658,6 +658,7 @@ Friend Class DesignAlertGroup
                             Select Case Me.DesignAlertParam(DAParamIndex).Parameter
                                 Case ComponentData.dalertTypeEnum.dalertPump_dPEnd, ComponentData.dalertTypeEnum.dalertPump_dPAmb 'Upstag - DnStag or BackDn Stag
                                     If Is_Exit_Type(JctIndex) OrElse UpPipeIndex = 0 Then
+                                        Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                         ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0) - ParamValue
                                     Else    'No special case since this could be the end of a pump at the end of the system
                                         ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0) -

@@ -193,6 +193,43 @@ Public Class ExampleRunTests
         Assert.Equal(Hit.Text, Assert.Single(MessageManager.Messages).Text)
     End Sub
 
+    ''' <summary>Junction J1 (index 1) of type JctType with pipes of two sections, each {upstream junction, downstream junction, stagnation psia}, static 5 psi less.</summary>
+    Private Shared Function AlertJunction(ByVal JctType As Integer, ByVal ParamArray Pipes As Integer()()) As JunctionCommon
+        PipeObj = New List(Of Pipe_Cls) From {Nothing}
+        JctObj = New List(Of JunctionCommon) From {Nothing, New JunctionCommon With {.Number = 1, .JctType = JctType}}
+        MaxJctIndex = 1
+        For Each Pipe As Integer() In Pipes
+            Dim P As New Pipe_Cls With {.Number = PipeObj.Count, .UpstreamJctLabel = Pipe(0), .DownstreamJctLabel = Pipe(1), .NSections = 2}
+            PipeObj.Add(P) : MaxPipeIndex = P.Number
+            P.DimensionTransientPropertyArrays()
+            For s As Integer = 0 To 2
+                P.PStagSecNew(s) = Pipe(2) : P.PStaticSecNew(s) = Pipe(2) - 5
+            Next
+        Next
+        JctObj(1).SetConnectedPipes(False, True)
+        Return JctObj(1)
+    End Function
+
+    ''' <summary>One alert of a summary group on J1, checked once at step 1; True when it is posted.</summary>
+    Private Shared Function SummaryAlertHit(ByVal GroupType As ComponentData.objtypesEnum, ByVal Parameter As ComponentData.dalertTypeEnum, ByVal MinMax As Integer, ByVal Limit As Single, ByVal Units As String) As Boolean
+        Dim Group As New DesignAlertGroup With {.DASetObjType = GroupType}
+        Group.AddDAParameter(Parameter, MinMax, Limit, Units)
+        Group.AddObjectIndex(1)
+        Group.ResetAllDAHitStatus()
+        Group.CheckDAHitStatus(1)
+        Return Group.DesignAlertParam(1).HasObjectDAHitAlready(1)
+    End Function
+
+    <Fact>
+    Public Sub PumpAndValveSummaryAlertsTakeThePressureOfEachSide()
+        ' A submerged pump (surface at 20 psia) feeding P1 at 100 psia rises 80 psid.
+        With AlertJunction(JunctionTypes.jnctypPUMP, {1, 0, 100}).JPump
+            .SubmergedPump = True : .SubmergedPumpPressure = 20 : .SubmergedPumpPressureUnits = "psia"
+        End With
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPEnd, 0, 90, "psid"))
+        Assert.False(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPAmb, 0, 70, "psid"))
+    End Sub
+
     <Fact>
     Public Sub AForceSetsMaximumAndMinimumAreWrittenAndReadBack()
         OpenCopy("a-reservoir-valve.xstm")
