@@ -752,7 +752,6 @@ Friend Class DesignAlertGroup
                                         ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) -
                                                 PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
-                                    ParamValue *= HToP(UpPipeIndex, G, True, False)
 
                                 Case ComponentData.dalertTypeEnum.dalertValveCv  'Cv of valves or rv only
                                     Select Case JctObj(JctIndex).JctType

@@ -195,7 +195,7 @@ Public Class ExampleRunTests
 
     ''' <summary>Junction J1 (index 1) of type JctType with pipes of two sections, each {upstream junction, downstream junction, stagnation psia}, static 5 psi less.</summary>
     Private Shared Function AlertJunction(ByVal JctType As Integer, ByVal ParamArray Pipes As Integer()()) As JunctionCommon
-        PipeObj = New List(Of Pipe_Cls) From {Nothing}
+        PipeObj = New List(Of Pipe_Cls) From {Nothing} : ComponentData.PipeTagRegister = New ComponentData.TagRegister
         JctObj = New List(Of JunctionCommon) From {Nothing, New JunctionCommon With {.Number = 1, .JctType = JctType}}
         MaxJctIndex = 1
         For Each Pipe As Integer() In Pipes
@@ -228,6 +228,9 @@ Public Class ExampleRunTests
         End With
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPEnd, 0, 90, "psid"))
         Assert.False(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPAmb, 0, 70, "psid"))
+        ' A valve from P1 at 100 psia to P2 at 60 psia drops 40 psid.
+        AlertJunction(JunctionTypes.jnctypVALVE, {0, 1, 100}, {1, 0, 60})
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValve_dPAmb, 1, 30, "psid"))
     End Sub
 
     <Fact>
