@@ -747,7 +747,7 @@ Friend Class DesignAlertGroup
                                 Case ComponentData.dalertTypeEnum.dalertValve_dPAmb
                                     If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
-                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0) - ParamValue
+                                        ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) - ParamValue
                                     Else
                                         ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections) -
                                                 PipeObj(DnPipeIndex).PStagSecNew(0)

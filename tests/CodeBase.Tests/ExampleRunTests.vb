@@ -231,6 +231,9 @@ Public Class ExampleRunTests
         ' A valve from P1 at 100 psia to P2 at 60 psia drops 40 psid.
         AlertJunction(JunctionTypes.jnctypVALVE, {0, 1, 100}, {1, 0, 60})
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValve_dPAmb, 1, 30, "psid"))
+        ' At a system exit (back pressure 20 psia) it drops 80 psid from P1.
+        AlertJunction(JunctionTypes.jnctypVALVE, {0, 1, 100}).JValve.BackPressureSolver = 20
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValve_dPAmb, 1, 70, "psid"))
     End Sub
 
     <Fact>
