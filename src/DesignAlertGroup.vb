@@ -929,7 +929,7 @@ Friend Class DesignAlertGroup
                                     If Is_Exit_Type(JctIndex) OrElse DnPipeIndex = 0 Then
                                         Call Junction_Mod.GetJctBackOrExitPressure(JctIndex, ParamValue, Pressure_Is_Known)
                                     Else
-                                        ParamValue = PipeObj(DnPipeIndex).PStaticSecNew(0)
+                                        ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
 
                                 Case ComponentData.dalertTypeEnum.dalertEnd_By_Pass_Valve_Active

@@ -228,9 +228,10 @@ Public Class ExampleRunTests
         End With
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPEnd, 0, 90, "psid"))
         Assert.False(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPAmb, 0, 70, "psid"))
-        ' A valve from P1 at 100 psia to P2 at 60 psia drops 40 psid.
+        ' A valve from P1 at 100 psia to P2 at 60 psia (55 static) drops 40 psid.
         AlertJunction(JunctionTypes.jnctypVALVE, {0, 1, 100}, {1, 0, 60})
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValve_dPAmb, 1, 30, "psid"))
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValvePStagDn, 1, 58, "psia"))
         ' At a system exit (back pressure 20 psia) it drops 80 psid from P1.
         AlertJunction(JunctionTypes.jnctypVALVE, {0, 1, 100}).JValve.BackPressureSolver = 20
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValve_dPAmb, 1, 70, "psid"))
