@@ -576,7 +576,8 @@ Friend Class DesignAlertGroup
                                 Case ComponentData.dalertTypeEnum.dalertPstagInHt     'Pstag in ht of H2O of last upstream section
                                     ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
                                     ' Heights use JctElevation(1) with the upstream pipe's HToP,
-                                    ' and JctElevation(2) with the downstream pipe's HToP.
+                                    ' and JctElevation(2) with the downstream pipe's HToP (the
+                                    ' upstream pipe's where there is no downstream pipe).
                                     ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(1), 0)) / PipeObj(UpPipeIndex).HToP + JctObj(JctIndex).JctElevation(1)
 
                                 Case ComponentData.dalertTypeEnum.dalertPstatInHt     'Pstatic in ht of H2O of nearest downstream section
@@ -585,7 +586,7 @@ Friend Class DesignAlertGroup
                                     Else
                                         ParamValue = PipeObj(DnPipeIndex).PStaticSecNew(0)
                                     End If
-                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(DnPipeIndex).HToP + JctObj(JctIndex).JctElevation(2)
+                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(If(DnPipeIndex = 0, UpPipeIndex, DnPipeIndex)).HToP + JctObj(JctIndex).JctElevation(2)
 
                                 Case ComponentData.dalertTypeEnum.dalertPstagUpInHt     'Pstag in ht of H2O of last upstream section
                                     ParamValue = PipeObj(UpPipeIndex).PStagSecNew(PipeObj(UpPipeIndex).NSections)
@@ -597,7 +598,7 @@ Friend Class DesignAlertGroup
                                     Else
                                         ParamValue = PipeObj(DnPipeIndex).PStagSecNew(0)
                                     End If
-                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(DnPipeIndex).HToP + JctObj(JctIndex).JctElevation(2)
+                                    ParamValue = (ParamValue - GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(JctIndex).JctElevation(2), 0)) / PipeObj(If(DnPipeIndex = 0, UpPipeIndex, DnPipeIndex)).HToP + JctObj(JctIndex).JctElevation(2)
 
                             End Select
 

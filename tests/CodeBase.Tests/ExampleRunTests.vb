@@ -221,7 +221,7 @@ Public Class ExampleRunTests
     End Function
 
     <Fact>
-    Public Sub PumpAndValveSummaryAlertsTakeThePressureOfEachSide()
+    Public Sub JunctionAlertsTakeThePressureOfEachSide()
         ' A submerged pump (surface at 20 psia) feeding P1 at 100 psia rises 80 psid.
         With AlertJunction(JunctionTypes.jnctypPUMP, {1, 0, 100}).JPump
             .SubmergedPump = True : .SubmergedPumpPressure = 20 : .SubmergedPumpPressureUnits = "psia"
@@ -235,6 +235,9 @@ Public Class ExampleRunTests
         ' At a system exit (back pressure 20 psia) it drops 80 psid from P1.
         AlertJunction(JunctionTypes.jnctypVALVE, {0, 1, 100}).JValve.BackPressureSolver = 20
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValve_dPAmb, 1, 70, "psid"))
+        ' Its downstream hydraulic grade line is taken with P1's density.
+        PipeObj(1).rho = 0.5
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeJct, ComponentData.dalertTypeEnum.dalertPstatInHt, 1, 0, "feet"))
     End Sub
 
     <Fact>
