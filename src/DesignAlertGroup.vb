@@ -438,6 +438,7 @@ Friend Class DesignAlertGroup
 
                                     Case ComponentData.dalertTypeEnum.dalertFlowUp, ComponentData.dalertTypeEnum.dalertFlowDn, ComponentData.dalertTypeEnum.dalertFlowUpAbs
                                         ParamValue = PipeObj(JctIndex).FlowUpSecNew(SectionIndex)
+                                        If Me.DesignAlertParam(DAParamIndex).Parameter = ComponentData.dalertTypeEnum.dalertFlowUpAbs Then ParamValue = System.Math.Abs(ParamValue)
 
                                     Case ComponentData.dalertTypeEnum.dalertPStatSec
                                         ParamValue = PipeObj(JctIndex).PStaticSecNew(SectionIndex)
@@ -669,6 +670,7 @@ Friend Class DesignAlertGroup
                                 Case ComponentData.dalertTypeEnum.dalertFlow, ComponentData.dalertTypeEnum.dalertFlowAbs
                                     ' Pump flow is taken at section 0 of the downstream pipe.
                                     ParamValue = PipeObj(DnPipeIndex).FlowUpSecNew(0)
+                                    If Me.DesignAlertParam(DAParamIndex).Parameter = ComponentData.dalertTypeEnum.dalertFlowAbs Then ParamValue = System.Math.Abs(ParamValue)
 
                                 Case ComponentData.dalertTypeEnum.dalertPump_RPM
                                     ParamValue = JctObj(JctIndex).JPump.LastSpeed
@@ -921,7 +923,7 @@ Friend Class DesignAlertGroup
                                     ParamValue = PipeObj(UpPipeIndex).FlowUpSecNew(PipeObj(UpPipeIndex).NSections)
 
                                 Case ComponentData.dalertTypeEnum.dalertValveFlowAbs
-                                    ParamValue = PipeObj(UpPipeIndex).FlowUpSecNew(PipeObj(UpPipeIndex).NSections)
+                                    ParamValue = System.Math.Abs(PipeObj(UpPipeIndex).FlowUpSecNew(PipeObj(UpPipeIndex).NSections))
 
                                 Case ComponentData.dalertTypeEnum.dalertValvePStatUp
                                     ParamValue = PipeObj(UpPipeIndex).PStaticSecNew(PipeObj(UpPipeIndex).NSections)

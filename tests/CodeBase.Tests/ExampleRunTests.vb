@@ -226,6 +226,8 @@ Public Class ExampleRunTests
         With AlertJunction(JunctionTypes.jnctypPUMP, {1, 0, 100}).JPump
             .SubmergedPump = True : .SubmergedPumpPressure = 20 : .SubmergedPumpPressureUnits = "psia"
         End With
+        PipeObj(1).FlowUpSecNew(0) = -5
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertFlowAbs, 1, 3, "lbm/sec"))
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPEnd, 0, 90, "psid"))
         Assert.False(SummaryAlertHit(ComponentData.objtypesEnum.objtypePumpSummary, ComponentData.dalertTypeEnum.dalertPump_dPAmb, 0, 70, "psid"))
         ' A valve from P1 at 100 psia to P2 at 60 psia (55 static) drops 40 psid.
@@ -238,6 +240,10 @@ Public Class ExampleRunTests
         ' Its downstream hydraulic grade line is taken with P1's density.
         PipeObj(1).rho = 0.5
         Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeJct, ComponentData.dalertTypeEnum.dalertPstatInHt, 1, 0, "feet"))
+        ' Flowing back at 5 lbm/sec, P1 and the valve pass the magnitude limit of 3.
+        For s As Integer = 0 To 2 : PipeObj(1).FlowUpSecNew(s) = -5 : Next
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypePipe, ComponentData.dalertTypeEnum.dalertFlowUpAbs, 1, 3, "lbm/sec"))
+        Assert.True(SummaryAlertHit(ComponentData.objtypesEnum.objtypeValveSummary, ComponentData.dalertTypeEnum.dalertValveFlowAbs, 1, 3, "lbm/sec"))
     End Sub
 
     <Fact>
