@@ -1,10 +1,7 @@
 ''' <summary>
-''' Ambient pressure, head and valve-coefficient relations the design-alert checks use.
+''' Ambient pressure and valve-coefficient relations the design-alert checks use.
 ''' </summary>
 Module Hydraulics_Mod
-
-    ''' <summary>Standard gravity, ft/s2.</summary>
-    Friend Const G As Single = 32.174
 
     Friend Enum PressureAmbientLocationEnum
         UseElevation = 0
@@ -22,11 +19,6 @@ Module Hydraulics_Mod
                     Return CSng(.AmbientPressureTable.GetInterpolatedValueSolverUnits(Elevation, 1, True, 1, False, False, False))
             End Select
         End With
-    End Function
-
-    ''' <summary>The pipe's head-to-pressure factor (psi per foot of fluid) at gravity Gravity (ft/s2).</summary>
-    Friend Function HToP(ByVal PipeIndex As Integer, ByVal Gravity As Single, ByVal UseStatic As Boolean, ByVal UseOutlet As Boolean) As Single
-        Return PipeObj(PipeIndex).HToP * Gravity / G
     End Function
 
     ''' <summary>The K factor of a valve with flow coefficient Cv on the pipe PipeIndex (K = 891 d^4 / Cv^2, d in inches).</summary>
