@@ -1562,8 +1562,8 @@ Friend Class GraphTransient
                                             End If
                                         End If
                                         If Not AlertExists Then
-                                            'DIR--Set it to small value so the math works out right
-                                            YVal = Single.MinValue
+                                            ' No alert: the point is a gap, as in PlotProfile.
+                                            YVal = Single.NaN
                                         Else
                                             YVal = tempOffsetY + tempFactorY * YVal
                                         End If

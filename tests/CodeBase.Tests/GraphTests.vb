@@ -64,6 +64,14 @@ Public Class GraphTests
         Assert.Equal(1500.0, Steady.Points.Last.NumericalArgument, 2)
     End Sub
 
+    ''' <summary>Steady velocity has no design alert on any pipe: the alert lines stay empty, and the axis stays on the velocities.</summary>
+    <Fact>
+    Public Sub SteadyAlertLinesOfAParameterWithoutAlertsStayOffTheAxis()
+        Dim Lines = Profile(14, False, False, True, True)
+        Assert.All(Lines("Design alert max").Points, Sub(P) Assert.True(Double.IsNaN(P.Values(0))))
+        Assert.True(CDbl(Graph.GraphAxisY.WholeRange.MinValue) >= 0)
+    End Sub
+
     ''' <summary>Only the chart's points set the scale here (no gradeline paths).</summary>
     <Theory>
     <InlineData(0.0, -347.0, 0.0, -400.0)>
